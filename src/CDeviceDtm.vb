@@ -311,10 +311,10 @@ Public MustInherit Class CDeviceDtm
             Case RTDtmEventType.ComPlugInUploadNotify
                 ' The value returned by the counter update is passed to the GUIs as the event
                 ' argument.
-                IsOnLine = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.IsOffline)
+                IsOnLine = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.InProgress)
                 m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.CommunicationInProgress, IsOnLine)
             Case RTDtmEventType.ComPlugInUploadFinishedNotify
-                WasOnLine = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.InProgress)
+                WasOnLine = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.IsOffline)
                 m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.CommunicationInProgress, WasOnLine)
 
                 m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.DataUpload, aEventParameter)
@@ -324,11 +324,11 @@ Public MustInherit Class CDeviceDtm
                 End If
 
             Case RTDtmEventType.ComPlugInDownloadNotify
-                BeginUpDownload = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.IsOffline)
+                BeginUpDownload = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.InProgress)
                 m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.CommunicationInProgress, BeginUpDownload)
 
             Case RTDtmEventType.ComPlugInDownloadFinishedNotify
-                EndUpDownload = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.InProgress)
+                EndUpDownload = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.IsOffline)
                 m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.CommunicationInProgress, EndUpDownload)
 
                 m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.DataDownload, aEventParameter)

@@ -1,6 +1,6 @@
-Imports LANTAVIA.Libraries.EventLog
+Imports ICS.Libraries.EventLog
 Imports MIDETRA.DTM.Model.DataModel
-Imports MIDETRA.DTM.PrivateFunctions
+Imports MIDETRA.DTM.Model.PrivateFunctions
 Imports MIDETRA.DTM.GUI.Interface.Remoting
 Imports System.Windows.Forms
 Imports MIDETRA.DTM.Global.Tracing
@@ -129,7 +129,7 @@ Public Class CDtmAppEnvironment
            End Get
        End Property
 
-	Public Overloads Function DisplayMessage(ByVal aMsgText As String, Optional ByVal aTitle As String = Nothing, Optional ByVal aButtons As MessageBoxButtons = MessageBoxButtons.OK, Optional ByVal aIcon As MessageBoxIcon = MessageBoxIcon.Exclamation, Optional ByVal aDefButton As MessageBoxDefaultButton = MessageBoxDefaultButton.Button1, Optional ByVal aHelpFile As String = Nothing, Optional ByVal aHelpContext As String = Nothing) As DialogResult
+	Public Overloads Function DisplayMessage(ByVal aMsgText As String, Optional ByVal aTitle As String = Nothing, Optional ByVal aButtons As MessageBoxButtons = MessageBoxButtons.OK, Optional ByVal aIcon As MessageBoxIcon = MessageBoxIcon.Exclamation, Optional ByVal aDefButton As MessageBoxDefaultButton = MessageBoxDefaultButton.Button1, Optional ByVal aHelpFile As String = Nothing, Optional ByVal aHelpContext As String = Nothing) As DialogResult Implements IGUIAppEnvironment.DisplayMessage
            ' Without an FDT container the text goes to the error log and DialogResult.None is
            ' returned. Callers must handle None as well as the button results.
            If m_RtContext.FDTContainer Is Nothing OrElse m_RtContext.FDTContainer.FdtContainer Is Nothing Then
@@ -140,17 +140,17 @@ Public Class CDtmAppEnvironment
                                                  aHelpContext)
 	End Function
 	
-	Public Sub LogErrorMessage(ByVal aMsgText As String)
+	Public Sub LogErrorMessage(ByVal aMsgText As String) Implements IGUIAppEnvironment.LogErrorMessage
 		m_RtContext.LogErrorMessage(aMsgText)
 	End Sub
 	
-	Public Overrides ReadOnly Property AppPath() As String
+	Public Overrides ReadOnly Property AppPath() As String Implements IGUIAppEnvironment.ApplicationPath
 		Get
 			AppPath = m_RtContext.XmlHelpers.AppPath
 		End Get
        End Property
 
-       Public Overrides Function GetConfigValue(ByVal aKey As String, ByVal aDefaultValue As Object) As Object
+       Public Overrides Function GetConfigValue(ByVal aKey As String, ByVal aDefaultValue As Object) As Object Implements IGUIAppEnvironment.GetConfigValue
            ' DtmInterface must be a CDtmBusiness, otherwise CType throws InvalidCastException.
            Return CType(m_RtContext.DtmInterface, CDtmBusiness).DTMConfigFile.GetConfigValue(aKey, aDefaultValue)
        End Function

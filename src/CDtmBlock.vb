@@ -1,6 +1,6 @@
-Imports MIDETRA.DTM.PrivateFunctions
-Imports LANTAVIA.Libraries.Core
-Imports LANTAVIA.Libraries.ProcessModel
+Imports MIDETRA.DTM.Model.PrivateFunctions
+Imports ICS.Libraries.Core
+Imports ICS.Libraries.ProcessModel
 Imports System.Windows.Forms
 Imports MIDETRA.DTM.FDT.Runtime
 Imports MIDETRA.DTM.Model.DataModel

@@ -48,7 +48,7 @@ Public Class CDtmCommandList
 
 		m_Comms = New Collection
 
-		Dim lTransIdList As LANTAVIA.Libraries.ProcessModel.CProcessTransIdList
+		Dim lTransIdList As ICS.Libraries.ProcessModel.CProcessTransIdList
 		lTransIdList = aCommandList.TransIdList
 		pCommList = aCommandList
 		' For a mixed list the commands of any class are fetched first, and that list is
@@ -59,7 +59,7 @@ Public Class CDtmCommandList
 		
 		Dim lCommand As Integer
 		Dim lNotReqList As CCommandList
-		Dim lPNotReqList As LANTAVIA.Libraries.ProcessModel.CProcessTransIdList
+		Dim lPNotReqList As ICS.Libraries.ProcessModel.CProcessTransIdList
 		Dim lElement As Integer
 		
 		For lCommand = 0 To pCommList.Count - 1
@@ -89,7 +89,7 @@ Public Class CDtmCommandList
 						m_Comms.Add(lDtmCommand)
 					Next lElement
 				Else
-					Dim lVar As LANTAVIA.Libraries.ProcessModel.CProcessTagList
+					Dim lVar As ICS.Libraries.ProcessModel.CProcessTagList
 					lVar = aMirror.GetParameters(lPNotReqList)
 					Dim lCount As Integer
 					For lCount = 0 To lVar.Count - 1

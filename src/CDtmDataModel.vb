@@ -1,7 +1,7 @@
 Imports MIDETRA.DTM.FDT.Runtime
 Imports MIDETRA.DTM.GUI.Interface
 Imports MIDETRA.DTM.[Global]
-Imports LANTAVIA.Libraries.ProcessModel
+Imports ICS.Libraries.ProcessModel
 
 
 ''' <summary>

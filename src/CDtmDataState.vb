@@ -282,7 +282,7 @@ Imports ICS.Libraries.Core
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function LockData(ByVal aClientFunctionId As String) As Boolean
+    Public Function LockData(ByVal aClientFunctionId As String) As Boolean Implements GUI.Interface.Remoting.IGUIDataState.LockData
         ' With an attached data state, the function id is ignored. Otherwise, observer
         ' functions and functions that are not online report success without taking the lock.
         If Not m_DataState Is Nothing Then
@@ -313,7 +313,7 @@ Imports ICS.Libraries.Core
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function UnlockData(ByVal aClientFunctionId As String) As Boolean
+    Public Function UnlockData(ByVal aClientFunctionId As String) As Boolean Implements GUI.Interface.Remoting.IGUIDataState.UnlockData
         ' The skip condition must stay identical to LockData, so calls that were granted
         ' without a lock are also released without an unlock.
         If Not m_DataState Is Nothing Then

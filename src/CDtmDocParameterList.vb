@@ -240,7 +240,7 @@ Public Class CDtmDocParameterList
 
     ''' <summary>
     ''' Returns the first item when aFirst is set, else the item after aCurrentGroupItem. Unless
-    ''' GUI.ShowInvisibleParameter is set, items that are not IsVrintable at the mirror's user level
+    ''' GUI.ShowInvisibleParameter is set, items that are not IsPrintable at the mirror's user level
     ''' are skipped. Returns Nothing when no item is left.
     ''' </summary>
     Private Function GetNextNodeItem(aCurrentNode As CDtmGroup, aCurrentGroupItem As CDtmGroupItem, aFirst As Boolean) As CDtmGroupItem
@@ -274,7 +274,7 @@ Public Class CDtmDocParameterList
         If Not lShowInvisibleParameter Then
 
             While (GetNextNodeItem IsNot Nothing) AndAlso _
-                  (Not GetNextNodeItem.IsVrintable(lCurrentLevel))
+                  (Not GetNextNodeItem.IsPrintable(lCurrentLevel))
 
                 lNodeItemIdx += 1
                 GetNextNodeItem = GetNodeItemByIndex(lNodeItems, lNodeItemIdx)
@@ -322,7 +322,7 @@ Public Class CDtmDocParameterList
 #Region "CDtmDocParameterList.GetFirstChildNode (Private)"
 
     ''' <summary>
-    ''' Returns the first child that is IsVrintable at the mirror's user level. Returns Nothing when
+    ''' Returns the first child that is IsPrintable at the mirror's user level. Returns Nothing when
     ''' there are no children, PrintChilds is off, or no child is visible.
     ''' </summary>
     Private Function GetFirstChildNode(aNode As CDtmGroup) As CDtmGroup
@@ -356,7 +356,7 @@ Public Class CDtmDocParameterList
                 Return GetFirstChildNode
             End If
 
-            If GetFirstChildNode.IsVrintable(lCurrentLevel) Then
+            If GetFirstChildNode.IsPrintable(lCurrentLevel) Then
                 Return GetFirstChildNode
             End If
 
@@ -371,7 +371,7 @@ Public Class CDtmDocParameterList
 #Region "CDtmDocParameterList.GetNextSiblingNode (Private)"
 
     ''' <summary>
-    ''' Returns the next sibling that is IsVrintable, skipping hidden ones, or Nothing when none is
+    ''' Returns the next sibling that is IsPrintable, skipping hidden ones, or Nothing when none is
     ''' left. aNode must not be Nothing.
     ''' </summary>
     Private Function GetNextSiblingNode(aNode As CDtmGroup) As CDtmGroup
@@ -386,7 +386,7 @@ Public Class CDtmDocParameterList
                 Return GetNextSiblingNode
             End If
 
-            If GetNextSiblingNode.IsVrintable(lCurrentLevel) Then
+            If GetNextSiblingNode.IsPrintable(lCurrentLevel) Then
                 Return GetNextSiblingNode
             End If
 
@@ -572,7 +572,7 @@ Public Class CDtmDocParameterList
 
         Dim lCurrentLevel As Integer
         lCurrentLevel = m_Mirror.UserLevel
-        If m_RootNode.IsVrintable(lCurrentLevel) Then
+        If m_RootNode.IsPrintable(lCurrentLevel) Then
             m_CurrentNode = m_RootNode
         End If
         Initialize()
@@ -668,6 +668,12 @@ Public Class CDtmDocParameterList
     End Function  'Lookup (IRTParameterList)
 
 #End Region  'CDtmDocParameterList.Lookup (IRTParameterList)
+
+    ReadOnly Property ParameterNames As String() Implements IRTParameterList.ParameterNames
+        Get
+            Return New String() {}
+        End Get
+    End Property  'ParameterNames (IRTParameterList)
 
 #Region "CDtmDocParameterList.NextOf (IRTParameterList)"
 

@@ -107,7 +107,7 @@ Friend Class CDtmFunctionProvider
                 Dim lstrTextRef As String = String.Empty
                 ' A text reference is replaced by what IsTextRef returns; any other name is
                 ' kept as written.
-                If CZenvitecLanguageTable.IsTextRef(lstrName, lstrTextRef) Then
+                If CTrovisLanguageTable.IsTextRef(lstrName, lstrTextRef) Then
                     lstrName = lstrTextRef
                 End If 'if name is textref
 
@@ -374,7 +374,7 @@ Partial Friend Class CDtmInfoProvider
     ''' the text as given, is then translated. The prefix check is ordinal and so
     ''' case-sensitive, and a Nothing text throws.
     ''' </summary>
-    Public Function TryResolve(ByVal aVersionTable As CZenvitecTable, ByVal anVersionRow As Integer, ByVal aStr As String) As String
+    Public Function TryResolve(ByVal aVersionTable As CTrovisTable, ByVal anVersionRow As Integer, ByVal aStr As String) As String
         If aStr.StartsWith("&VER.", StringComparison.Ordinal) Then
             Dim lstrInfoItemName As String = aStr.Substring("&VER.".Length)
             aStr = aVersionTable.GetItemString(anVersionRow, lstrInfoItemName)
@@ -408,7 +408,7 @@ Partial Friend Class CDtmInfoProvider
     ''' <summary>
     ''' An empty _MAIN cell in the version row falls back to the table named _MAIN.
     ''' </summary>
-    Private Function GetMainTable(ByVal aVersionTable As CZenvitecTable, ByVal anVersionRow As Integer) As Hashtable
+    Private Function GetMainTable(ByVal aVersionTable As CTrovisTable, ByVal anVersionRow As Integer) As Hashtable
         Dim lstrMainTableName As String = aVersionTable.GetItemString(anVersionRow, "_MAIN")
         If lstrMainTableName = "" Then
             lstrMainTableName = "_MAIN"
@@ -426,7 +426,7 @@ Partial Friend Class CDtmInfoProvider
     Private Function CreateDeviceTypeIdentInfos() As Hashtable
         Dim lInfos As New Hashtable
 
-        Dim lVersiontable As CZenvitecTable = m_DataServer.GetDtmTable("_VERSION")
+        Dim lVersiontable As CTrovisTable = m_DataServer.GetDtmTable("_VERSION")
         If lVersiontable IsNot Nothing Then
             Try 'protection against emtpy or malformed deviceTypeGuid
                 For lIndex As Integer = 0 To lVersiontable.RowCount - 1

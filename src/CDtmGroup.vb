@@ -25,7 +25,7 @@ Public Class CDtmGroup
   ''' <summary>
   ''' Copy constructor, reached only through SelfClone so clones keep the derived type.
   ''' </summary>
-  Protected Sub New(ByVal aGroup As CDtmGroup, ByVal aProvider As LANTAVIA.Libraries.Core.ICloneProvider)
+  Protected Sub New(ByVal aGroup As CDtmGroup, ByVal aProvider As ICS.Libraries.Core.ICloneProvider)
     MyBase.New(aGroup, aProvider)
   End Sub
 
@@ -52,7 +52,7 @@ Public Class CDtmGroup
   ''' </summary>
   Public Function IdPath(ByVal aSpecificRootNode As CDtmGroup) As String
     Dim strPath As String = Me.Id
-    Dim Node As LANTAVIA.Libraries.ProcessModel.CProcessGroup = Me
+    Dim Node As ICS.Libraries.ProcessModel.CProcessGroup = Me
     Dim ReachedSpecificRootNode As Boolean = (Node Is aSpecificRootNode)
 
     ' The id of the stopping node is combined before the test ends the loop, so the stopping
@@ -74,7 +74,7 @@ Public Class CDtmGroup
     Dim strLabelPath As String = Me.UiLabel
     ' Starts at 1, so even a group that stops on itself gets one marker.
     Dim nodeIndent As Integer = 1
-    Dim Node As LANTAVIA.Libraries.ProcessModel.CProcessGroup = Me
+    Dim Node As ICS.Libraries.ProcessModel.CProcessGroup = Me
     Dim ReachedSpecificRootNode As Boolean = (Node Is aSpecificRootNode)
 
     While Not Node Is Nothing AndAlso Not Node.IsRoot AndAlso Not ReachedSpecificRootNode
@@ -140,7 +140,7 @@ Public Class CDtmGroup
   ''' <summary>
   ''' Raises InvalidCastException when the child is not a CDtmGroup.
   ''' </summary>
-  Protected ReadOnly Property IGUINavigationNode_ChildNode(ByVal aChildNodeIndex As Integer) As MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.Item
+  Protected ReadOnly Property IGUINavigationNode_ChildNode(ByVal aChildNodeIndex As Integer) As MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.ChildNode
     Get
       Dim Node As CDtmGroup = CType(Me.GetChild(aChildNodeIndex), CDtmGroup)
 
@@ -164,11 +164,11 @@ Public Class CDtmGroup
   ''' ArrayList.Adapter wraps the list without copying, so changes made through the result reach
   ''' this group's items.
   ''' </summary>
-  Public Function GetNodeItems() As System.Collections.ArrayList
+  Public Function GetNodeItems() As System.Collections.ArrayList Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.GetNodeItems
     Return System.Collections.ArrayList.Adapter(MyBase.Items)
   End Function
 
-  Protected ReadOnly Property IGUINavigationNode_HasReadParameters(ByVal aUserLevel As Integer, ByVal aNodeChildOption As MIDETRA.DTM.GUI.Interface.NodeChildOption) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.HasReadParameters
+  Protected ReadOnly Property IGUINavigationNode_HasReadParameters(ByVal aUserLevel As Integer, ByVal aNodeChildOption As MIDETRA.DTM.GUI.Interface.NodeChildOption) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.IsReadable
     Get
       Select Case aNodeChildOption
         Case MIDETRA.DTM.GUI.Interface.NodeChildOption.Self
@@ -217,7 +217,7 @@ Public Class CDtmGroup
     End Get
   End Property
 
-  Protected ReadOnly Property IGUINavigationNode_HasWriteParameters(ByVal aUserLevel As Integer, ByVal aNodeChildOption As MIDETRA.DTM.GUI.Interface.NodeChildOption) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.HasWriteParameters
+  Protected ReadOnly Property IGUINavigationNode_HasWriteParameters(ByVal aUserLevel As Integer, ByVal aNodeChildOption As MIDETRA.DTM.GUI.Interface.NodeChildOption) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.IsWriteable
     Get
       Select Case aNodeChildOption
         Case MIDETRA.DTM.GUI.Interface.NodeChildOption.Self
@@ -242,7 +242,7 @@ Public Class CDtmGroup
   ''' <summary>
   ''' IsPrintable takes no child flag, so Self and SelfAndOneChildLevel give the same answer here.
   ''' </summary>
-  Protected ReadOnly Property IGUINavigationNode_HasPrintParameters(ByVal aUserLevel As Integer, ByVal aNodeChildOption As MIDETRA.DTM.GUI.Interface.NodeChildOption) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.HasPrintParameters
+  Protected ReadOnly Property IGUINavigationNode_HasPrintParameters(ByVal aUserLevel As Integer, ByVal aNodeChildOption As MIDETRA.DTM.GUI.Interface.NodeChildOption) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.IsPrintable
     Get
       Select Case aNodeChildOption
         Case MIDETRA.DTM.GUI.Interface.NodeChildOption.Self
@@ -291,7 +291,7 @@ Public Class CDtmGroup
   End Property
 
   Private Sub IGUINavigationNode_SetParameter(ByVal aParameterName As String, ByVal aUserLevel As Integer, ByVal aValue As String) Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.SetParameter
-    Dim Key As New LANTAVIA.Libraries.ProcessModel.CProcessKey(Me.Id, "_PARAMETER", String.Empty)
+    Dim Key As New ICS.Libraries.ProcessModel.CProcessKey(Me.Id, "_PARAMETER", String.Empty)
   End Sub
 
   ''' <summary>
@@ -366,7 +366,7 @@ End Property
     End Get
   End Property
 
-  Public ReadOnly Property IGUINavigationNode_GetViewOptionDepend(Optional ByVal aName As String = "ViewOption") As String Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.GetViewOptionDepend
+  Public ReadOnly Property IGUINavigationNode_GetViewOptionDepend(Optional ByVal aName As String = "ViewOption") As String Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.ControlViewOption
     Get
       Return MyBase.GetStringDepend(aName)
     End Get
@@ -430,7 +430,7 @@ End Function
   ''' <summary>
   ''' Clones through the protected copy constructor so that the clone keeps the CDtmGroup type.
   ''' </summary>
-  Public Overrides Function SelfClone(ByVal aProvider As LANTAVIA.Libraries.Core.ICloneProvider) As LANTAVIA.Libraries.Core.ICloneSource
+  Public Overrides Function SelfClone(ByVal aProvider As ICS.Libraries.Core.ICloneProvider) As ICS.Libraries.Core.ICloneSource
     Return New CDtmGroup(Me, aProvider)
   End Function
 

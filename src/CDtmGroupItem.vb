@@ -13,7 +13,7 @@ Friend Class CDtmGroupItem
     MyBase.New(aItem)
   End Sub
 
-  Protected Sub New(ByVal aItem As MIDETRA.DTM.Model.DataModel.CGroupItem, ByVal aProvider As LANTAVIA.Libraries.Core.ICloneProvider)
+  Protected Sub New(ByVal aItem As MIDETRA.DTM.Model.DataModel.CGroupItem, ByVal aProvider As ICS.Libraries.Core.ICloneProvider)
     MyBase.New(aItem, aProvider)
   End Sub
 
@@ -21,7 +21,7 @@ Friend Class CDtmGroupItem
   ''' Clones through the protected copy constructor so the clone stays a CDtmGroupItem and keeps
   ''' its IGUINodeItem implementation.
   ''' </summary>
-  Public Overrides Function Clone(ByVal aProvider As LANTAVIA.Libraries.Core.ICloneProvider) As MIDETRA.DTM.Model.DataModel.CGroupItem
+  Public Overrides Function Clone(ByVal aProvider As ICS.Libraries.Core.ICloneProvider) As MIDETRA.DTM.Model.DataModel.CGroupItem
     Return New CDtmGroupItem(Me, aProvider)
   End Function
 
@@ -32,7 +32,7 @@ Friend Class CDtmGroupItem
   ''' call through a CGroupItem reference reaches the base Name directly, but the result is the
   ''' same because this getter just forwards to it.
   ''' </summary>
-  Public Shadows ReadOnly Property Name() As String
+  Public Shadows ReadOnly Property Name() As String Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINodeItem.Name
     Get
       Return MyBase.Name()
     End Get

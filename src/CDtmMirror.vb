@@ -361,7 +361,7 @@ Public Class CDtmMirror
     End Function
 
     ''' <inheritdoc/>
-    Public Function GetParameters(ByVal astrParameterPath As String) As System.Collections.ArrayList
+    Public Overloads Function GetParameters(ByVal astrParameterPath As String) As System.Collections.ArrayList
         ' ParameterPath is equal to MIP.Location in FDT 2. In FDT1.2.x it looks like: "DeviceType/<RevisionCounter>/<PD>/"
         Dim daArrayList As New ArrayList
         Dim daBlock As CDtmBlock

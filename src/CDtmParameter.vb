@@ -485,19 +485,19 @@ Public Class CDtmParameter
 
 #Region "IParameterEx"
 
-	Public ReadOnly Property FullName() As String
+	Public ReadOnly Property FullName() As String Implements IRTParameter2.FullName
 		Get
       Return Name
 		End Get
 	End Property
 
-	Public Overrides ReadOnly Property Label() As String
+	Public Overrides ReadOnly Property Label() As String Implements IGUIParameter.Label, IRTParameter2.Label
 		Get
       Return MyBase.Label
 		End Get
 	End Property
 
-  Public Property Value As Object
+  Public Property Value As Object Implements IRTParameter2.Value
     Get
       Dim lVarValue As Object = Nothing
       GetValue(lVarValue)
@@ -523,7 +523,7 @@ Public Class CDtmParameter
     End Set
   End Property
 
-	Public ReadOnly Property IsDirectory() As Boolean
+	Public ReadOnly Property IsDirectory() As Boolean Implements IRTParameter2.IsDirectory
 		Get
       Return False
 		End Get
@@ -805,7 +805,7 @@ Public Class CDtmParameter
 
 #End Region
 
-	Public Overrides ReadOnly Property ShortName() As String Implements IRTParameter2.ShortName
+	Public Overrides ReadOnly Property ShortName() As String Implements IRTParameter2.ShortName, IGUIParameter.ShortName
 		Get
       Return MyBase.ShortName
 		End Get
@@ -813,7 +813,7 @@ Public Class CDtmParameter
 
 #Region "IGUIParameter"
 
-	Private ReadOnly Property GetValueString(ByVal aNode As IGUINavigationNode) As String Implements IGUIParameter.Value
+	Private ReadOnly Property GetValueString(ByVal aNode As IGUINavigationNode) As String Implements IGUIParameter.UiLabel
 		Get
 			Return MyBase.GetUiLabel(Me(aNode))
 		End Get
@@ -873,7 +873,7 @@ Public Class CDtmParameter
     End Get
   End Property
 
-	Private ReadOnly Property LastValidValue(ByVal aNode As IGUINavigationNode) As String Implements IGUIParameter.LastValidValue
+	Private ReadOnly Property LastValidValue(ByVal aNode As IGUINavigationNode) As String Implements IGUIParameter.PersistentValue
 		Get
       Return aNode.GetParameterPersistentValue(MyBase.Name)
 		End Get
@@ -949,7 +949,7 @@ Public Class CDtmParameter
 		End Get
 	End Property
 
-	Public ReadOnly Property RawDisplayList() As String()
+	Public ReadOnly Property RawDisplayList() As String() Implements IGUIParameter.RawDisplayList
 		Get
 			Return MyBase.RawDisplayList
 		End Get
@@ -1016,7 +1016,7 @@ Public Class CDtmParameter
 		End Get
 	End Property
 
-	Private ReadOnly Property GetToolTip(ByVal aNode As IGUINavigationNode) As String Implements IGUIParameter.ToolTip
+	Private ReadOnly Property GetToolTip(ByVal aNode As IGUINavigationNode) As String Implements IGUIParameter.ToolTipText
 		Get
 			If aNode Is Nothing Then
 				Return String.Empty

@@ -2,7 +2,7 @@ Option Strict
 Option Explicit
 
 Imports System.Collections.Generic
-Imports MIDETRA.DTM.PrivateFunctions
+Imports MIDETRA.DTM.Model.PrivateFunctions
 Imports MIDETRA.DTM.Global.Tracing
 Imports MIDETRA.DTM.Remoting
 

@@ -82,7 +82,7 @@ Imports ICS.Libraries.EventLog
     ''' <remarks></remarks>
     Private ReadOnly Property GUISeparator_Visible( _
         ByVal aNode As IGUINavigationNode) As String _
-        Implements IGUISeparator.Item
+        Implements IGUISeparator.UiLabel
         Get
             ' Me.Item resolves to the inherited Item, not to this private implementation,
             ' which is reachable only through the interface.

@@ -225,6 +225,14 @@ Namespace Remoting
             End Get
         End Property
 
+        Public Function GetRootNode() As IGUINavigationNode Implements IGUIDataServer.GetRootNode
+            Return m_DataServer.GetRootNode
+        End Function
+
+        Public Function GetNode(ByVal aNodeId As String) As IGUINavigationNode Implements IGUIDataServer.GetNode
+            Return m_DataServer.GetNode(aNodeId)
+        End Function
+
     End Class
 
     ''' <summary>
@@ -316,6 +324,14 @@ Namespace Remoting
                 Return m_FunctionCall.IsOnline
             End Get
         End Property
+
+        Public Function CreateXML(ByVal aRtContext As FDT.Runtime.CRTContext) As String Implements IGUIFunctionCall.CreateXML
+            Return m_FunctionCall.CreateXML(aRtContext)
+        End Function
+
+        Public Sub ReleaseAssociatedInformation(ByVal aRtContext As FDT.Runtime.CRTContext) Implements IGUIFunctionCall.ReleaseAssociatedInformation
+            m_FunctionCall.ReleaseAssociatedInformation(aRtContext)
+        End Sub
 
     End Class
 

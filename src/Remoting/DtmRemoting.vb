@@ -421,6 +421,18 @@ Namespace Remoting
             m_Communicator.SetDisturbed(abValue)
         End Sub
 
+        Public Function OpenConnection() As Boolean Implements IGUICommunicator.OpenConnection
+            Return m_Communicator.OpenConnection()
+        End Function
+
+        Public Sub CloseConnection() Implements IGUICommunicator.CloseConnection
+            m_Communicator.CloseConnection()
+        End Sub
+
+        Public Function EvaluateTransactionResults(ByVal aTransGroup As CRTTransactionGroup) As Model.CommunicationModel.CCommandList.eTransResult Implements IGUICommunicator.EvaluateTransactionResults
+            Return m_Communicator.EvaluateTransactionResults(aTransGroup)
+        End Function
+
         Public Overrides ReadOnly Property DispatchInterface() As Object
             Get
                 ' This exposes the wrapped communicator itself rather than this stub.

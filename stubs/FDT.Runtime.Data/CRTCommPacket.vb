@@ -1,0 +1,69 @@
+' Stand-in for the outside assembly MIDETRA.DTM.FDT.Runtime (namespace Comm): the communication packet, the protocol object and the command interfaces.
+Namespace MIDETRA.DTM.FDT.Runtime.Comm
+
+    ''' <summary>
+    ''' A request or response frame exchanged with the device through the protocol object.
+    ''' </summary>
+    Public Class CRTCommPacket
+
+        ''' <summary>
+        ''' Communication error codes. 0 means no error. Codes named "cec..." are the FDT
+        ''' communication errors.
+        ''' </summary>
+        Public Enum RTCommErrorCode
+            cecTimeout = 1
+            cecRTP_MS_SpABORTED
+            cecRTP_MS_SpCONNECT
+            cecRTP_MS_SpOTHER
+            ErrorFromDevice
+        End Enum
+
+        ''' <summary>
+        ''' The text of a communication error code for an FDT CommunicationError element.
+        ''' </summary>
+        Public Shared Function EncodeCommunicationError(ByVal aCode As RTCommErrorCode) As String
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' The protocol object of a bus category; the protocol plug-in derives its own.
+    ''' </summary>
+    Public Class CRTCommProtocol
+
+        ''' <summary>
+        ''' True if the device is to be validated before the first transaction.
+        ''' </summary>
+        Public Property ValidateDevice() As Boolean
+
+    End Class
+
+    Public Interface IRTCommand
+        Property CommError() As CRTCommPacket.RTCommErrorCode
+        ReadOnly Property FullName() As String
+        Function BuildTransactionRequest(ByVal aRTContext As CRTContext, ByVal aRequestObj As CRTCommPacket, ByVal aDownload As Boolean) As Boolean
+        Function EvaluateTransactionResponse(ByVal aRTContext As CRTContext, ByVal aResponseObj As CRTCommPacket, ByVal aDownload As Boolean) As Boolean
+    End Interface
+
+    Public Interface IRTCommandList
+        Sub First(ByRef aCommand As IRTCommand, ByRef aDownLoad As Boolean)
+        Sub NextElement(ByRef aCommand As IRTCommand, ByRef aDownLoad As Boolean)
+    End Interface
+
+    ''' <summary>
+    ''' Conversions between byte arrays and hexadecimal strings.
+    ''' </summary>
+    Public Class CRTConvStr
+
+        Public Shared Function ByteArrayToHexStr(ByVal aBytes As Byte()) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function HexStrToByteArray(ByVal aHexStr As String, ByVal abPadOdd As Boolean) As Byte()
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

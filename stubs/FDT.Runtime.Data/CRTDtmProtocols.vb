@@ -1,0 +1,37 @@
+' Stand-in for the outside assembly MIDETRA.DTM.FDT.Runtime: the supported protocols document of a communication channel and the FDT parameter helpers.
+Namespace MIDETRA.DTM.FDT.Runtime
+
+    ''' <summary>
+    ''' The protocols a communication channel supports, read from its XML document.
+    ''' </summary>
+    Public Class CRTDtmProtocols
+
+        Private m_BusCategories() As String
+
+        Public Function ReadXML(ByVal aXmlDocument As String, ByVal aRTContext As CRTContext) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        ''' <summary>
+        ''' The bus category ids of the supported protocols, as ReadXML found them.
+        ''' </summary>
+        Public ReadOnly Property BusCategories() As String()
+            Get
+                Return m_BusCategories
+            End Get
+        End Property
+
+    End Class
+
+    Public Class CRTDtmParameters
+
+        ''' <summary>
+        ''' True if the semantic domain is one of the FDT application domains.
+        ''' </summary>
+        Public Shared Function IsFDTApplicationDomain(ByVal aDomain As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

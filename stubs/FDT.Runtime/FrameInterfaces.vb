@@ -1,0 +1,82 @@
+' Stand-in for the outside assembly MIDETRA.DTM.FDT.Runtime: the DTM's side of the frame's container and of the parent communication channel.
+Namespace MIDETRA.DTM.FDT.Runtime
+
+    ''' <summary>
+    ''' Passes the DTM's requests to the frame's container (Jigfdt.Fdt100.IFdtContainer).
+    ''' </summary>
+    Public Class CRTFdtContainerInterface
+
+        Public Enum RTLogErrorsMode
+            no_logging
+            logging_and_evaluation_required
+            MessageBox
+        End Enum
+
+        ''' <summary>
+        ''' Invoke ids of the applications that were closed.
+        ''' </summary>
+        Public Class CRTTaskList
+            Public Sub AddTask(ByVal aInvokeId As String)
+                Throw New NotImplementedException()
+            End Sub
+        End Class
+
+        Private ReadOnly m_RtContext As CRTContext
+
+        Public Sub New(ByVal aRTContext As CRTContext)
+            m_RtContext = aRTContext
+        End Sub
+
+        ''' <summary>
+        ''' The frame's container from IDtm.Environment; Nothing before.
+        ''' </summary>
+        Public ReadOnly Property FdtContainer As Jigfdt.Fdt100.IFdtContainer
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public Property LogErrorsMode As RTLogErrorsMode
+
+        Public ReadOnly Property AppClosedTasks As CRTTaskList
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public Function SaveRequest(ByVal aSystemTag As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Sub OnPrint(ByVal aSystemTag As String, ByVal aFunctionCall As String)
+            Throw New NotImplementedException()
+        End Sub
+
+        Public Function OpenActiveXControlRequest(ByVal aSystemTag As String, ByVal aFunctionCall As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function CloseActiveXControlRequest(ByVal aInvokeId As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Sub OnApplicationClosed(ByVal aInvokeId As String)
+            Throw New NotImplementedException()
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' Receives the answers of the parent communication channel (the communicator's CommunicationSink).
+    ''' </summary>
+    Public Class CRTFdtCommunicationInterface
+
+        Private ReadOnly m_RtContext As CRTContext
+
+        Public Sub New(ByVal aRTContext As CRTContext)
+            m_RtContext = aRTContext
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,124 @@
+' Stand-in for the outside assembly MIDETRA.DTM.FDT.Runtime: persistence of the instance data set and its data state.
+Namespace MIDETRA.DTM.FDT.Runtime
+
+    ''' <summary>
+    ''' An object that is saved with the instance data set (registered with
+    ''' CRTDtmDataState.RegisterPersistObject).
+    ''' </summary>
+    Public Interface IRTPersist
+
+        ''' <summary>
+        ''' Persistence state of the instance data set. Names that mean the same share one value.
+        ''' </summary>
+        Enum RTDataPersistState
+            Persistent
+            Modified
+            NotSaved
+            Dirty
+            IsDirty = Dirty
+        End Enum
+
+        Sub InitNew(ByVal aDtmInit As CRTDtmInit)
+        Sub ReadFromPropBag(ByVal aPropBag As CRTPropertyBag)
+        Sub WriteToPropBag(ByVal aPropBag As CRTPropertyBag)
+
+    End Interface
+
+    ''' <summary>
+    ''' Named values of the instance data set.
+    ''' </summary>
+    Public Class CRTPropertyBag
+
+        Private ReadOnly m_Properties As New Hashtable()
+
+        ''' <summary>
+        ''' The stored value, or aDefaultValue when the key is missing.
+        ''' </summary>
+        Public Function ReadProperty(ByVal aKey As String, ByVal aDefaultValue As Object) As Object
+            If m_Properties.ContainsKey(aKey) Then Return m_Properties(aKey)
+            Return aDefaultValue
+        End Function
+
+        Public Sub WriteProperty(ByVal aKey As String, ByVal aValue As Object, Optional ByVal aDefaultValue As Object = Nothing)
+            m_Properties(aKey) = aValue
+        End Sub
+
+        Public Function Contains(ByVal aKey As String) As Boolean
+            Return m_Properties.ContainsKey(aKey)
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' State of the instance data set: data set state, persistence state, locking, and the
+    ''' objects saved with it.
+    ''' </summary>
+    Public Class CRTDtmDataState
+
+        Public Enum RTDtmDataSetState
+            Online
+            Ready
+            FloatingCheck
+            Valid
+            PartialValid
+            PartialInvalid
+            ChangeVerificationWaiting
+            DataChangedSinceDownload
+            DataRejectedWaiting
+            DataVerifiedWaiting
+            UploadFromDeviceWaiting
+        End Enum
+
+        Public Property DataSetState As RTDtmDataSetState
+        Public Property DataPersistState As IRTPersist.RTDataPersistState
+        Public Property TransientAfterDataSetStateChanged As Boolean
+
+        Public ReadOnly Property IsForeignLocked As Boolean
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property HaveLocked As Boolean
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public Function LockData() As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function UnlockData() As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        ''' <summary>
+        ''' The callers pass the object, its type's full name, and Nothing for the last two arguments.
+        ''' </summary>
+        Public Sub RegisterPersistObject(ByVal aObject As IRTPersist, ByVal aName As String, ByVal aArgument3 As Object, ByVal aArgument4 As Object)
+            Throw New NotImplementedException()
+        End Sub
+
+        Public Sub UnregisterPersistObject(ByVal aObject As IRTPersist)
+            Throw New NotImplementedException()
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' Loads and saves the DTM parameters from and to a file (the functions LoadDataFromFile and SaveDataToFile).
+    ''' </summary>
+    Public Class CRTDtmParamPersist
+
+        Public Shared Function LoadDataFromFile(ByVal aRtContext As CRTContext, ByVal aFileName As String, ByVal aAskUser As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Shared Function SaveDataToFile(ByVal aRtContext As CRTContext, ByVal aFileName As String, ByVal aAskUser As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

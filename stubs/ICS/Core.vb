@@ -1,0 +1,115 @@
+' Stand-in for the outside assembly ICS.Libraries.Core: cloning interfaces, the language table and the variant value.
+Namespace ICS.Libraries.Core
+
+    ''' <summary>
+    ''' An object that can clone itself with the help of a clone provider.
+    ''' </summary>
+    Public Interface ICloneSource
+        Function SelfClone(ByVal aProvider As ICloneProvider) As ICloneSource
+        Function [Resume](ByVal aReEntryPoint As ICloneReEntryPoint, ByVal aOriginal As ICloneSource, ByVal aProvider As ICloneProvider) As Boolean
+    End Interface
+
+    ''' <summary>
+    ''' Pairs originals with their clones while an object graph is cloned.
+    ''' </summary>
+    Public Interface ICloneProvider
+        Sub Register(ByVal aOriginal As ICloneSource, ByVal aClone As ICloneSource)
+        Function SelfCloneOf(ByVal aOriginal As ICloneSource) As ICloneSource
+    End Interface
+
+    ''' <summary>
+    ''' The point where an interrupted clone resumes.
+    ''' </summary>
+    Public Interface ICloneReEntryPoint
+    End Interface
+
+    ''' <summary>
+    ''' A dictionary of texts in one language.
+    ''' </summary>
+    Public Class CLanguageTable
+    End Class
+
+    ''' <summary>
+    ''' A value of one data type (a TypeCode). It is empty until a value is set.
+    ''' </summary>
+    Public Class CVariantValue
+
+        Public Enum eConvertValue
+            Ok
+            ENUM_NOT_FOUND
+            RAW_CHANGED
+        End Enum
+
+        Private ReadOnly m_DataType As System.TypeCode
+        Private m_Value As Object
+
+        Public Sub New(ByVal aDataType As System.TypeCode)
+            m_DataType = aDataType
+        End Sub
+
+        ''' <summary>
+        ''' Text that does not convert to the data type gives an empty value.
+        ''' </summary>
+        Public Shared Function Parse(ByVal astrValue As String, ByVal aDataType As System.TypeCode) As CVariantValue
+            Dim lValue As New CVariantValue(aDataType)
+            lValue.SetValue(astrValue)
+            Return lValue
+        End Function
+
+        Public ReadOnly Property DataType() As System.TypeCode
+            Get
+                Return m_DataType
+            End Get
+        End Property
+
+        Public ReadOnly Property IsEmpty() As Boolean
+            Get
+                Return m_Value Is Nothing
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Returns False and leaves aValue as it is when the value is empty.
+        ''' </summary>
+        Public Function GetValue(ByRef aValue As Object) As Boolean
+            If m_Value Is Nothing Then Return False
+            aValue = m_Value
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Stores aValue converted to the data type; a value that does not convert leaves the
+        ''' variant empty.
+        ''' </summary>
+        Public Sub SetValue(ByVal aValue As Object)
+            m_Value = ConvertTo(aValue, m_DataType)
+        End Sub
+
+        Public Function GetConvertValue(ByRef anValue As Integer) As eConvertValue
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function SetConvertValue(ByVal astrValue As String) As eConvertValue
+            Throw New NotImplementedException()
+        End Function
+
+        Private Shared Function ConvertTo(ByVal aValue As Object, ByVal aDataType As System.TypeCode) As Object
+            If aValue Is Nothing OrElse TypeOf aValue Is System.DBNull Then Return Nothing
+            Select Case aDataType
+                Case System.TypeCode.Empty, System.TypeCode.Object, System.TypeCode.DBNull
+                    Return aValue
+            End Select
+            Try
+                Return System.Convert.ChangeType(aValue, aDataType, System.Globalization.CultureInfo.InvariantCulture)
+            Catch ex As System.FormatException
+                Return Nothing
+            Catch ex As System.InvalidCastException
+                Return Nothing
+            Catch ex As System.OverflowException
+                Return Nothing
+            End Try
+        End Function
+
+    End Class
+
+End Namespace

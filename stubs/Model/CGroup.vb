@@ -1,0 +1,325 @@
+' Stand-in for the outside assembly MIDETRA.DTM.Model.DataModel: the group tree (groups, group items, separators).
+Namespace MIDETRA.DTM.Model.DataModel
+
+    ''' <summary>
+    ''' Access of a group item to the group that owns it.
+    ''' </summary>
+    Public Interface IGroupItemAccessor
+    End Interface
+
+    ''' <summary>
+    ''' A node of the group tree, with its items (parameters and separators) and its properties
+    ''' and dependencies from the device description.
+    ''' </summary>
+    Public MustInherit Class CGroup
+        Inherits Global.ICS.Libraries.ProcessModel.CProcessGroup
+        Implements IGroupItemAccessor
+
+        Protected m_GlobalData As IMirrorGlobalData
+        Private ReadOnly m_Items As New System.Collections.Generic.List(Of CGroupItem)
+
+        Protected Sub New()
+            MyBase.New()
+        End Sub
+
+        Public Sub New(ByVal aGlobalData As IMirrorGlobalData)
+            MyBase.New()
+            m_GlobalData = aGlobalData
+        End Sub
+
+        Protected Sub New(ByVal aGroup As CGroup, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider)
+            MyBase.New()
+            m_GlobalData = aGroup.m_GlobalData
+            Throw New NotImplementedException()
+        End Sub
+
+#Region " Factories "
+
+        Protected MustOverride Function CreateGroupItem() As CGroupItem
+
+        Protected MustOverride Function CreateSeparator(ByVal astrName As String) As CSeparator
+
+        Public MustOverride Function SelfClone(ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider) As Global.ICS.Libraries.Core.ICloneSource
+
+#End Region
+
+#Region " Tree "
+
+        Public Function Successor() As CGroup
+            Throw New NotImplementedException()
+        End Function
+
+        Public ReadOnly Property Items() As System.Collections.Generic.List(Of CGroupItem)
+            Get
+                Return m_Items
+            End Get
+        End Property
+
+        Public Function GetItemOfParameter(ByVal astrParameterName As String) As CGroupItem
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetItemOfSeparator(ByVal astrSeparatorName As String) As CGroupItem
+            Throw New NotImplementedException()
+        End Function
+
+#End Region
+
+#Region " Texts and properties "
+
+        Public ReadOnly Property Name() As String
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property Text() As String
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property UiLabel() As String
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property HelpID() As String
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public Function GetPropertyString(ByVal astrProperty As String) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetPropertyString(ByVal astrItemKey As String, ByVal astrProperty As String) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetStringDepend(ByVal astrName As String) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsControl(ByVal astrName As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetExternalControlDepend(ByVal astrName As String) As Global.MIDETRA.DTM.Model.PrivateFunctions.CFunctionDepend
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetPersistentValue(ByVal astrParameterName As String) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public ReadOnly Property Environment() As CAppEnvironment
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+#End Region
+
+#Region " State and access "
+
+        Public Function IsVisible(ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsExpanded(ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsLocked(ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsReadable(ByVal anUserLevel As Integer, ByVal abCheckChildren As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsWriteable(ByVal anUserLevel As Integer, ByVal abCheckChildren As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsPrintable(ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function HasEditableParameters(ByVal anUserLevel As Integer, ByVal abCheckChildren As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public ReadOnly Property IsInvalid() As Boolean
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property IsModified() As Boolean
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public Function IsInvalidModified(ByVal abCheckChildren As Boolean, ByVal anUserLevel As Integer, ByVal abCheckWriteable As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsValidModified(ByVal abCheckChildren As Boolean, ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function DoPreEdit(ByVal astrClient As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function DoPostEdit(ByVal astrClient As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+#End Region
+
+    End Class
+
+    ''' <summary>
+    ''' An item of a group: a parameter or a separator.
+    ''' </summary>
+    Public Class CGroupItem
+
+        Private m_Accessor As IGroupItemAccessor
+
+        Public Sub New(ByVal aAccessor As IGroupItemAccessor)
+            MyBase.New()
+            m_Accessor = aAccessor
+        End Sub
+
+        Protected Sub New(ByVal aItem As CGroupItem, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider)
+            MyBase.New()
+            Throw New NotImplementedException()
+        End Sub
+
+        Public Overridable Function Clone(ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider) As CGroupItem
+            Return New CGroupItem(Me, aProvider)
+        End Function
+
+        Public ReadOnly Property Name() As String
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property Key() As String
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The group that owns the item.
+        ''' </summary>
+        Public ReadOnly Property Accessor() As IGroupItemAccessor
+            Get
+                Return m_Accessor
+            End Get
+        End Property
+
+        Public ReadOnly Property GetParameter() As CParameter
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property GetSeparator() As CSeparator
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property IsParameter() As Boolean
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property IsSeparator() As Boolean
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public Function IsVisible(ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsLocked(ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsExecutable(ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsEditable(ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsReadable(ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsPrintable(ByVal anUserLevel As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' A separator between the items of a group.
+    ''' </summary>
+    Public Class CSeparator
+
+        Private m_Name As String
+        Protected m_GlobalData As IMirrorGlobalData
+
+        Public Sub New(ByVal astrName As String, ByVal aGlobalData As IMirrorGlobalData)
+            MyBase.New()
+            m_Name = astrName
+            m_GlobalData = aGlobalData
+        End Sub
+
+        Protected Sub New(ByVal aSeparator As CSeparator, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider)
+            MyBase.New()
+            m_Name = aSeparator.m_Name
+            m_GlobalData = aSeparator.m_GlobalData
+        End Sub
+
+        Public Overridable Function Clone(ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider) As CSeparator
+            Return New CSeparator(Me, aProvider)
+        End Function
+
+        Public ReadOnly Property Name() As String
+            Get
+                Return m_Name
+            End Get
+        End Property
+
+        Public ReadOnly Property Label() As String
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Text of the separator for the given navigation node.
+        ''' </summary>
+        Public ReadOnly Property Item(ByVal aNode As Global.MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode) As String
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+    End Class
+
+End Namespace

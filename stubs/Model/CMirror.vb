@@ -1,0 +1,337 @@
+' Stand-in for the outside assembly MIDETRA.DTM.Model.DataServer: the mirror of the device data and its transaction clients.
+Namespace MIDETRA.DTM.Model.DataServer
+
+    ''' <summary>
+    ''' A client of a transaction (a read or write of parameters or groups).
+    ''' </summary>
+    Public Class CTransClient
+
+        Public ReadOnly Property InvokeId() As String
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' Transaction client of a group read or write, one-shot or cyclic.
+    ''' </summary>
+    Public Class CTransGroup
+        Inherits CTransClient
+
+        ''' <summary>
+        ''' The cyclic job of a cyclic group transaction.
+        ''' </summary>
+        Public Class CJob
+
+            Public ReadOnly Property IsStopped() As Boolean
+                Get
+                    Throw New NotImplementedException()
+                End Get
+            End Property
+        End Class
+
+        Public ReadOnly Property IsCyclic() As Boolean
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property Job() As CJob
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' Mirror of the device data: blocks of parameters, the group tree, the dependency tables,
+    ''' and the transactions of the GUIs and of the frame. Blocks, groups and parameters are
+    ''' created through the overridable factories of the derived mirror.
+    ''' </summary>
+    Public MustInherit Class CMirror
+        Inherits Global.ICS.Libraries.ProcessModel.CProcessMirror
+        Implements Global.MIDETRA.DTM.Model.DataModel.IMirrorGlobalData
+
+        Private m_Server As CTransServer
+
+        ''' <summary>
+        ''' Current user level of the mirror.
+        ''' </summary>
+        Protected m_nUserLevel As Integer
+
+        Public Sub New(ByVal aServer As CTransServer)
+            MyBase.New()
+            m_Server = aServer
+        End Sub
+
+        Protected Sub New(ByVal aMirror As CMirror, ByVal aServer As CTransServer, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider)
+            MyBase.New()
+            m_Server = aServer
+            Throw New NotImplementedException()
+        End Sub
+
+#Region " Factories and cloning "
+
+        Protected MustOverride Function CreateBlock() As Global.ICS.Libraries.ProcessModel.CProcessBlock
+
+        Protected MustOverride Function CreateGroup() As Global.ICS.Libraries.ProcessModel.CProcessGroup
+
+        Protected MustOverride Function CreateIComParameter(ByVal aTransId As Global.ICS.Libraries.ProcessModel.IProcessTransId) As Global.ICS.Libraries.ProcessModel.CProcessTag
+
+        Public MustOverride Function Clone(ByVal aTransProvider As Global.ICS.Libraries.ProcessModel.IProcessTransProvider, ByVal aCloneProvider As Global.ICS.Libraries.Core.ICloneProvider) As Global.ICS.Libraries.ProcessModel.CProcessMirror
+
+#End Region
+
+#Region " Global data and environment "
+
+        Public ReadOnly Property LabelFormatter() As Global.MIDETRA.DTM.Model.DataModel.CLabelFormatter Implements Global.MIDETRA.DTM.Model.DataModel.IMirrorGlobalData.LabelFormatter
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The application environment of the mirror (a CAppEnvironment of the host).
+        ''' </summary>
+        Public ReadOnly Property Environment() As Object
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property EventLog() As Global.ICS.Libraries.EventLog.IEventLog
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property CallContext() As Global.MIDETRA.DTM.Model.DataModel.CCallContext
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property ParamHistory() As Global.ICS.Libraries.ProcessModel.IProcessHistory
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property UserLevel() As Integer
+            Get
+                Return m_nUserLevel
+            End Get
+        End Property
+
+        Public Sub SetUserLevelFromUserRole(ByVal aUserRole As Global.MIDETRA.DTM.GUI.Interface.UserRoleStates)
+            Throw New NotImplementedException()
+        End Sub
+
+        Public Property SuppressValidation() As Boolean
+            Get
+                Throw New NotImplementedException()
+            End Get
+            Set(ByVal Value As Boolean)
+                Throw New NotImplementedException()
+            End Set
+        End Property
+
+        Public Sub SetInstanceInfo(ByVal astrSystemTag As String, ByVal astrDeviceName As String)
+            Throw New NotImplementedException()
+        End Sub
+
+        Protected Overridable Sub SetLogErrorMode(ByVal nLoggingMode As Integer)
+            Throw New NotImplementedException()
+        End Sub
+
+#End Region
+
+#Region " Texts "
+
+        Public Function GetDictonaryText(ByVal astrKey As String) As String
+            Throw New NotImplementedException()
+        End Function
+
+        ''' <summary>
+        ''' The texts of a multi-text key from the given dictionary.
+        ''' </summary>
+        Public Shared Function GetAllDictonaryText(ByVal aDictionary As Global.ICS.Libraries.Core.CLanguageTable, ByVal astrKey As String) As String
+            Throw New NotImplementedException()
+        End Function
+
+#End Region
+
+#Region " Blocks, parameters, groups and tables "
+
+        Public ReadOnly Property Blocks() As System.Collections.Generic.List(Of Global.ICS.Libraries.ProcessModel.CProcessBlock)
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public Function GetParameter(ByVal astrName As String) As Global.MIDETRA.DTM.Model.DataModel.CParameter
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetParameters(ByVal aTransIdList As Global.ICS.Libraries.ProcessModel.CProcessTransIdList) As Global.ICS.Libraries.ProcessModel.CProcessTagList
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function IsReferencedMainParameter(ByVal astrName As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function SelectParameters(ByVal aCondition As Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition) As Global.ICS.Libraries.ProcessModel.CProcessTagList
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function SelectReadableParameters(ByVal aCondition As Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition) As Global.ICS.Libraries.ProcessModel.CProcessTagList
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetCompareCondition(ByVal aCompare As Global.MIDETRA.DTM.Model.DataModel.CParameter.eCompare) As Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetGroup(ByVal astrGroupId As String) As Global.MIDETRA.DTM.Model.DataModel.CGroup
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetRootGroup() As Global.MIDETRA.DTM.Model.DataModel.CGroup
+            Throw New NotImplementedException()
+        End Function
+
+        Public ReadOnly Property MainDependTable() As Global.MIDETRA.DTM.Model.DataModel.CMainDependTable
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public ReadOnly Property SDCDependTable() As Global.MIDETRA.DTM.Model.DataModel.CSDCDependTable
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
+        Public Sub Synchronize(ByVal abForce As Boolean, ByVal abNotify As Boolean)
+            Throw New NotImplementedException()
+        End Sub
+
+        Public Sub ResolveTagsWait()
+            Throw New NotImplementedException()
+        End Sub
+
+        Public Function IsInvalidModified(ByVal abCheckAll As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetDeviceDiagnosisState() As Integer
+            Throw New NotImplementedException()
+        End Function
+
+#End Region
+
+#Region " History "
+
+        Public Sub RestoreFromHistory(ByVal aOriginator As Global.ICS.Libraries.ProcessModel.IHistoryLinkOriginator)
+            Throw New NotImplementedException()
+        End Sub
+
+#End Region
+
+#Region " Registration "
+
+        Public Function RegisterControling(ByVal anContext As Global.MIDETRA.DTM.Model.DataModel.CParameter.eControlingContext, ByVal astrGroupId As String, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function DeregisterControling(ByVal anContext As Global.MIDETRA.DTM.Model.DataModel.CParameter.eControlingContext, ByVal astrGroupId As String, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function RegisterGroup(ByVal astrGroupId As String, ByVal astrAspect As String, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger, ByVal abNotify As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function DeregisterGroup(ByVal astrGroupId As String, ByVal astrAspect As String, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger, ByVal abNotify As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+#End Region
+
+#Region " Transactions "
+
+        Public Function ReadGroup(ByVal astrClient As String, ByVal aGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup, ByVal abReadChildren As Boolean, ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function WriteGroup(ByVal astrClient As String, ByVal aGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup, ByVal abWriteChildren As Boolean, ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function StartReadGroupCyclic(ByVal astrClient As String, ByVal aGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup, ByVal abReadChildren As Boolean, ByVal abNotify As Boolean, ByVal anMilliseconds As Integer) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function StopReadGroupCyclic(ByVal astrClient As String, ByVal abNotify As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function WriteParameter(ByVal astrClient As String, ByVal astrName As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function ReadParamList(ByVal astrClient As String, ByVal aParamList As Global.ICS.Libraries.ProcessModel.CProcessTagList) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function WriteParamList(ByVal astrClient As String, ByVal aParamList As Global.ICS.Libraries.ProcessModel.CProcessTagList) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function DoOnlineDiagnosis(ByVal astrClient As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function CancelTransaction(ByVal astrClient As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Protected Overridable Function CheckGroupReadCondition(ByVal aGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup, ByVal abReadChildren As Boolean, ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Protected Overridable Function CheckGroupWriteCondition(ByVal aGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup, ByVal abWriteChildren As Boolean, ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Protected Overridable Function IsParamListWriteable(ByVal aParamList As Global.ICS.Libraries.ProcessModel.CProcessTagList, ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Protected Overridable Function DoneReadGroup(ByVal aTransClient As CTransClient, ByVal aOrder As Global.ICS.Libraries.ProcessModel.CProcessOrder) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Protected Overridable Function DoneReadParamList(ByVal aTransClient As CTransClient, ByVal aOrder As Global.ICS.Libraries.ProcessModel.CProcessOrder) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Protected Overridable Function DoneWriteGroup(ByVal aTransClient As CTransClient, ByVal aOrder As Global.ICS.Libraries.ProcessModel.CProcessOrder) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Protected Overridable Function DoneWriteParamList(ByVal aTransClient As CTransClient, ByVal aOrder As Global.ICS.Libraries.ProcessModel.CProcessOrder) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Protected Overridable Function IParameterNotify_SetValue(ByVal astrClient As String, ByVal aParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter, ByVal aValue As Global.ICS.Libraries.ProcessModel.CProcessValue, ByVal abForced As Boolean) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+#End Region
+
+    End Class
+
+End Namespace
