@@ -12,12 +12,21 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' The information about the DTM itself.
     ''' </summary>
     Public Class RTDtmInfo
+        Public Name As String
+        Public Vendor As String
+        Public Version As String
     End Class
 
     ''' <summary>
     ''' The information about one supported device version.
     ''' </summary>
     Public Class RTDeviceVersionInfo
+        Public DeviceTypeId As String
+        Public ManufacturerId As String
+        Public DeviceVersion As String
+        Public SubDeviceType As String
+        Public Name As String
+        Public BusCategories As String()
     End Class
 
     ''' <summary>

@@ -12,21 +12,83 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' data state, audit trail ...).
         ''' </summary>
         Public Sub New()
-            Throw New NotImplementedException()
+            m_Tracer = New MIDETRA.DTM.[Global].Tracing.CMethodTracer()
+            m_XmlHelpers = New CRTXmlHelpers()
+            m_Communicator = New CRTCommunicator()
+            m_OnlineParameters = New CRTOnlineParameters(Me)
+            m_DtmDataState = New CRTDtmDataState()
+            m_AuditTrail = New CRTAuditTrail()
+            m_UserInformation = New CRTUserInformation()
+            m_PersistMan = New CRTPersistMan()
+            m_DtmDeviceInfo = New CRTDtmDeviceInfo()
+            m_DtmInformation = New CRTDtmInformation()
+            CurrentLanguageId = 1033
         End Sub
+
+        Private ReadOnly m_Tracer As MIDETRA.DTM.[Global].Tracing.CMethodTracer
+        Private ReadOnly m_XmlHelpers As CRTXmlHelpers
+        Private ReadOnly m_Communicator As CRTCommunicator
+        Private ReadOnly m_OnlineParameters As CRTOnlineParameters
+        Private ReadOnly m_DtmDataState As CRTDtmDataState
+        Private ReadOnly m_AuditTrail As CRTAuditTrail
+        Private ReadOnly m_UserInformation As CRTUserInformation
+        Private ReadOnly m_PersistMan As CRTPersistMan
+        Private ReadOnly m_DtmDeviceInfo As CRTDtmDeviceInfo
+        Private ReadOnly m_DtmInformation As CRTDtmInformation
+        Private m_SystemTag As String
 
 #Region "Objects handed out"
 
         Public ReadOnly Property Tracer As MIDETRA.DTM.[Global].Tracing.CMethodTracer
+            Get
+                Return m_Tracer
+            End Get
+        End Property
         Public ReadOnly Property XmlHelpers As CRTXmlHelpers
+            Get
+                Return m_XmlHelpers
+            End Get
+        End Property
         Public ReadOnly Property Communicator As CRTCommunicator
+            Get
+                Return m_Communicator
+            End Get
+        End Property
         Public ReadOnly Property OnlineParameters As CRTOnlineParameters
+            Get
+                Return m_OnlineParameters
+            End Get
+        End Property
         Public ReadOnly Property DtmDataState As CRTDtmDataState
+            Get
+                Return m_DtmDataState
+            End Get
+        End Property
         Public ReadOnly Property AuditTrail As CRTAuditTrail
+            Get
+                Return m_AuditTrail
+            End Get
+        End Property
         Public ReadOnly Property UserInformation As CRTUserInformation
+            Get
+                Return m_UserInformation
+            End Get
+        End Property
         Public ReadOnly Property PersistMan As CRTPersistMan
+            Get
+                Return m_PersistMan
+            End Get
+        End Property
         Public ReadOnly Property DtmDeviceInfo As CRTDtmDeviceInfo
+            Get
+                Return m_DtmDeviceInfo
+            End Get
+        End Property
         Public ReadOnly Property DtmInformation As CRTDtmInformation
+            Get
+                Return m_DtmInformation
+            End Get
+        End Property
 
 #End Region
 
@@ -48,7 +110,14 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' <summary>
         ''' The system tag the frame gave in IDtm.Environment.
         ''' </summary>
-        Public ReadOnly Property SystemTag As String
+        Public Property SystemTag As String
+            Get
+                Return m_SystemTag
+            End Get
+            Friend Set(ByVal value As String)
+                m_SystemTag = value
+            End Set
+        End Property
         Public Property CurrentLanguageId As Integer
         Public Property AsyncSaveBehavior As Boolean
         Public Property AcceptCommRequestWhileGoingOffline As Boolean
@@ -75,8 +144,11 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' Passes the text to the frame's container; without a container (before Environment) it is dropped.
+        ''' </summary>
         Public Sub LogErrorMessage(ByVal aMessageText As String)
-            Throw New NotImplementedException()
+            If FDTContainer IsNot Nothing Then FDTContainer.LogErrorMessage(aMessageText)
         End Sub
 
         Public Function DisplayMessage(ByVal aMsgText As String, _
@@ -93,7 +165,8 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' True when both strings name the same GUID.
         ''' </summary>
         Public Shared Function GuidStringsMatch(ByVal aGuid1 As String, ByVal aGuid2 As String) As Boolean
-            Throw New NotImplementedException()
+            If aGuid1 Is Nothing OrElse aGuid2 Is Nothing Then Return False
+            Return String.Equals(aGuid1.Trim().Trim("{"c, "}"c), aGuid2.Trim().Trim("{"c, "}"c), StringComparison.OrdinalIgnoreCase)
         End Function
 
 #End Region
@@ -116,10 +189,52 @@ Namespace MIDETRA.DTM.FDT.Runtime
             End Sub
         End Class
 
+        Private m_AppPath As String
+        Private m_AppDataPath As String
+        Private m_XMLFormPath As String
+        Private m_SharedXMLFormPath As String
+
+        ''' <summary>
+        ''' The paths are kept with a trailing directory separator (callers append file names), an empty path stays empty.
+        ''' </summary>
         Public Property AppPath As String
+            Get
+                Return m_AppPath
+            End Get
+            Set(ByVal value As String)
+                m_AppPath = WithTrailingSeparator(value)
+            End Set
+        End Property
         Public Property AppDataPath As String
+            Get
+                Return m_AppDataPath
+            End Get
+            Set(ByVal value As String)
+                m_AppDataPath = WithTrailingSeparator(value)
+            End Set
+        End Property
         Public Property XMLFormPath As String
+            Get
+                Return m_XMLFormPath
+            End Get
+            Set(ByVal value As String)
+                m_XMLFormPath = WithTrailingSeparator(value)
+            End Set
+        End Property
         Public Property SharedXMLFormPath As String
+            Get
+                Return m_SharedXMLFormPath
+            End Get
+            Set(ByVal value As String)
+                m_SharedXMLFormPath = WithTrailingSeparator(value)
+            End Set
+        End Property
+
+        Private Shared Function WithTrailingSeparator(ByVal aPath As String) As String
+            If String.IsNullOrEmpty(aPath) Then Return aPath
+            If aPath.EndsWith(System.IO.Path.DirectorySeparatorChar) OrElse aPath.EndsWith(System.IO.Path.AltDirectorySeparatorChar) Then Return aPath
+            Return aPath & System.IO.Path.DirectorySeparatorChar
+        End Function
 
         Public Function ValueToString(ByVal aValue As Object) As String
             Throw New NotImplementedException()
@@ -173,14 +288,51 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' </summary>
     Public Class CRTDtmDeviceInfo
 
-        Public ReadOnly Property DeviceName As String
+        Private m_DeviceName As String
+        Private m_BusCategories As String()
+        Private m_BusCategoryObjects As CRTDtmInit.RTBusCategory()
+
+        Public Property DeviceName As String
+            Get
+                Return m_DeviceName
+            End Get
+            Friend Set(ByVal value As String)
+                m_DeviceName = value
+            End Set
+        End Property
+
         Public ReadOnly Property DeviceDescriptor As String
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
         Public ReadOnly Property LanguageIds As Integer()
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+
         ''' <summary>
         ''' The device's bus category GUIDs as strings.
         ''' </summary>
-        Public ReadOnly Property BusCategories As String()
-        Public ReadOnly Property BusCategoryObjects As CRTDtmInit.RTBusCategory()
+        Public Property BusCategories As String()
+            Get
+                Return m_BusCategories
+            End Get
+            Friend Set(ByVal value As String())
+                m_BusCategories = value
+            End Set
+        End Property
+
+        Public Property BusCategoryObjects As CRTDtmInit.RTBusCategory()
+            Get
+                Return m_BusCategoryObjects
+            End Get
+            Friend Set(ByVal value As CRTDtmInit.RTBusCategory())
+                m_BusCategoryObjects = value
+            End Set
+        End Property
 
     End Class
 
@@ -189,8 +341,47 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' </summary>
     Public Class CRTDtmInformation
 
+        Private m_DtmInfo As RTDtmInfo
+        Private m_DeviceVersions As RTDeviceVersionInfo()
+
+        ''' <summary>
+        ''' The device versions read by LoadInformationFromDataModel; Nothing before.
+        ''' </summary>
+        Friend ReadOnly Property DeviceVersions As RTDeviceVersionInfo()
+            Get
+                Return m_DeviceVersions
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Keeps the DTM info and the device versions of the context's data model and fills the
+        ''' context's device info from the first device version.
+        ''' </summary>
         Public Sub LoadInformationFromDataModel(ByVal aRtContext As CRTContext)
-            Throw New NotImplementedException()
+            Dim information As IRTDtmInformation = aRtContext.DataModel.DtmInformation
+            m_DtmInfo = information.GetDtmInfo()
+            m_DeviceVersions = information.GetDeviceVersions()
+
+            Dim deviceInfo As CRTDtmDeviceInfo = aRtContext.DtmDeviceInfo
+            If m_DeviceVersions Is Nothing OrElse m_DeviceVersions.Length = 0 Then
+                deviceInfo.DeviceName = Nothing
+                deviceInfo.BusCategories = Nothing
+                deviceInfo.BusCategoryObjects = Nothing
+                Return
+            End If
+
+            Dim firstVersion As RTDeviceVersionInfo = m_DeviceVersions(0)
+            deviceInfo.DeviceName = firstVersion.Name
+            deviceInfo.BusCategories = firstVersion.BusCategories
+            If firstVersion.BusCategories Is Nothing Then
+                deviceInfo.BusCategoryObjects = Nothing
+            Else
+                Dim busCategoryObjects(firstVersion.BusCategories.Length - 1) As CRTDtmInit.RTBusCategory
+                For index As Integer = 0 To firstVersion.BusCategories.Length - 1
+                    busCategoryObjects(index) = New CRTDtmInit.RTBusCategory(firstVersion.BusCategories(index), CRTDtmInit.RTBusCategory.RTDTMCommunicationType.Protocol)
+                Next
+                deviceInfo.BusCategoryObjects = busCategoryObjects
+            End If
         End Sub
 
     End Class

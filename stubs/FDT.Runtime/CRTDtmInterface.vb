@@ -14,6 +14,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' the project overrides (CDtmInterface, CDtmBusiness, CDeviceDtm).
     ''' </summary>
     Public MustInherit Class CRTDtmInterface
+        Implements Jigfdt.Fdt100.IDtm
 
         ''' <summary>
         ''' Events passed to DtmEvent.
@@ -56,6 +57,8 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Enum
 
         Private ReadOnly m_RtContext As CRTContext
+        ' Nothing until InitNew or ReleaseEnvironment moves the state.
+        Private m_FdtState As RTDtmFdtState?
 
         Public Sub New(ByVal aRtContext As CRTContext)
             m_RtContext = aRtContext
@@ -83,7 +86,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' </summary>
         Public ReadOnly Property FdtState As RTDtmFdtState
             Get
-                Throw New NotImplementedException()
+                Return m_FdtState.GetValueOrDefault()
             End Get
         End Property
 
@@ -109,8 +112,24 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
 #Region "Events and key operations"
 
+        ''' <summary>
+        ''' The runtime's own handling after the overrides: StatusChanged and rtLanguageChanged need nothing more here.
+        ''' </summary>
         Public Overridable Sub DtmEvent(ByVal aEvent As RTDtmEventType, Optional ByVal aEventParameter As Object = Nothing)
-            Throw New NotImplementedException()
+            Select Case aEvent
+                Case RTDtmEventType.StatusChanged, RTDtmEventType.rtLanguageChanged
+                Case Else
+                    Throw New NotImplementedException()
+            End Select
+        End Sub
+
+        ''' <summary>
+        ''' Moves FdtState and raises StatusChanged when the state changes.
+        ''' </summary>
+        Private Sub SetFdtState(ByVal aState As RTDtmFdtState)
+            If m_FdtState.HasValue AndAlso m_FdtState.Value = aState Then Return
+            m_FdtState = aState
+            DtmEvent(RTDtmEventType.StatusChanged)
         End Sub
 
         Public Overridable Function ProhibitKeyOperation(ByVal aOperationKey As RTKeyOperation) As Boolean
@@ -121,12 +140,23 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
 #Region "Frame calls"
 
+        ''' <summary>
+        ''' Keeps the system tag and hands the container to RTContext.FDTContainer (created here if the DTM made none).
+        ''' </summary>
         Protected Overridable Function IDtm_Environment(ByVal SystemTag As String, ByVal container As Jigfdt.Fdt100.IFdtContainer) As Boolean
-            Throw New NotImplementedException()
+            m_RtContext.SystemTag = SystemTag
+            If m_RtContext.FDTContainer Is Nothing Then m_RtContext.FDTContainer = New CRTFdtContainerInterface(m_RtContext)
+            m_RtContext.FDTContainer.SetFdtContainer(container)
+            Return True
         End Function
 
+        ''' <summary>
+        ''' Sets the context's current language and raises rtLanguageChanged.
+        ''' </summary>
         Protected Overridable Function IDtm_SetLanguage(ByVal LanguageId As Integer) As Boolean
-            Throw New NotImplementedException()
+            m_RtContext.CurrentLanguageId = LanguageId
+            DtmEvent(RTDtmEventType.rtLanguageChanged)
+            Return True
         End Function
 
         Protected Overridable Function IDtm_PrepareToDelete() As Boolean
@@ -152,14 +182,88 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Throw New NotImplementedException()
         End Sub
 
+        ''' <summary>
+        ''' Called after CLOSE: lets go of the frame's container.
+        ''' </summary>
         Protected Overridable Sub ReleaseEnvironment()
-            Throw New NotImplementedException()
+            If m_RtContext.FDTContainer IsNot Nothing Then m_RtContext.FDTContainer.SetFdtContainer(Nothing)
         End Sub
 
         ''' <summary>
         ''' The object that the DTM's GUIs connect to through remoting.
         ''' </summary>
         Protected MustOverride Function GetRemotingRoot() As MarshalByRefObject
+
+#End Region
+
+#Region "Jigfdt.Fdt100.IDtm (the frame's calls, traced)"
+
+        Private Function Fdt_Environment(ByVal systemTag As String, ByVal container As Jigfdt.Fdt100.IFdtContainer) As Boolean Implements Jigfdt.Fdt100.IDtm.Environment
+            Dim result As Boolean = False
+            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), systemTag, container)
+            Try
+                result = IDtm_Environment(systemTag, container)
+            Catch ex As Exception
+                Tracer.ReportException(ex)
+            Finally
+                Tracer.LeaveMethod(result)
+            End Try
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' Builds the init data from the first device version, passes it to every persist object
+        ''' and to the data model, then moves to FDT_DTM_STATUS_INIT. False when the data model refuses.
+        ''' </summary>
+        Private Function Fdt_InitNew(ByVal deviceType As String) As Boolean Implements Jigfdt.Fdt100.IDtm.InitNew
+            Dim result As Boolean = False
+            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), deviceType)
+            Try
+                Dim versions As RTDeviceVersionInfo() = m_RtContext.DtmInformation.DeviceVersions
+                If versions Is Nothing OrElse versions.Length = 0 Then Throw New InvalidOperationException("The DTM information names no device version.")
+                Dim dtmInit As New CRTDtmInit(versions(0))
+                m_RtContext.DtmDataState.InitNew(dtmInit)
+                m_RtContext.DataModel.CreateDataModel(dtmInit)
+                SetFdtState(RTDtmFdtState.FDT_DTM_STATUS_INIT)
+                result = True
+            Catch ex As Exception
+                Tracer.ReportException(ex)
+            Finally
+                Tracer.LeaveMethod(result)
+            End Try
+            Return result
+        End Function
+
+        Private Function Fdt_SetLanguage(ByVal languageId As Integer) As Boolean Implements Jigfdt.Fdt100.IDtm.SetLanguage
+            Dim result As Boolean = False
+            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), languageId)
+            Try
+                result = IDtm_SetLanguage(languageId)
+            Catch ex As Exception
+                Tracer.ReportException(ex)
+            Finally
+                Tracer.LeaveMethod(result)
+            End Try
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' Moves to FDT_DTM_STATUS_CLOSE, then calls ReleaseEnvironment().
+        ''' </summary>
+        Private Function Fdt_ReleaseEnvironment() As Boolean Implements Jigfdt.Fdt100.IDtm.ReleaseEnvironment
+            Dim result As Boolean = False
+            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod())
+            Try
+                SetFdtState(RTDtmFdtState.FDT_DTM_STATUS_CLOSE)
+                ReleaseEnvironment()
+                result = True
+            Catch ex As Exception
+                Tracer.ReportException(ex)
+            Finally
+                Tracer.LeaveMethod(result)
+            End Try
+            Return result
+        End Function
 
 #End Region
 
@@ -211,9 +315,29 @@ Namespace MIDETRA.DTM.FDT.Runtime
                 Protocol
             End Enum
 
+            Friend Sub New(ByVal aBusCategoryGUID As String, ByVal aCommunicationTypes As RTDTMCommunicationType)
+                BusCategoryGUID = aBusCategoryGUID
+                CommunicationTypes = aCommunicationTypes
+            End Sub
+
             Public ReadOnly Property BusCategoryGUID As String
             Public ReadOnly Property CommunicationTypes As RTDTMCommunicationType
         End Class
+
+        ''' <summary>
+        ''' The init data of a device version; its bus category strings become GUIDs.
+        ''' </summary>
+        Friend Sub New(ByVal aVersion As RTDeviceVersionInfo)
+            DeviceTypeId = aVersion.DeviceTypeId
+            ManufacturerId = aVersion.ManufacturerId
+            DeviceVersion = aVersion.DeviceVersion
+            SubDeviceType = aVersion.SubDeviceType
+            If aVersion.BusCategories Is Nothing Then
+                BusCategories = New Guid() {}
+            Else
+                BusCategories = Array.ConvertAll(aVersion.BusCategories, Function(aCategory As String) New Guid(aCategory))
+            End If
+        End Sub
 
         Public ReadOnly Property BusCategories As Guid()
         Public ReadOnly Property ManufacturerId As String

@@ -22,6 +22,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Class
 
         Private ReadOnly m_RtContext As CRTContext
+        Private m_FdtContainer As Jigfdt.Fdt100.IFdtContainer
 
         Public Sub New(ByVal aRTContext As CRTContext)
             m_RtContext = aRTContext
@@ -32,9 +33,20 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' </summary>
         Public ReadOnly Property FdtContainer As Jigfdt.Fdt100.IFdtContainer
             Get
-                Throw New NotImplementedException()
+                Return m_FdtContainer
             End Get
         End Property
+
+        Friend Sub SetFdtContainer(ByVal aContainer As Jigfdt.Fdt100.IFdtContainer)
+            m_FdtContainer = aContainer
+        End Sub
+
+        ''' <summary>
+        ''' Passes an error text to the frame's container (its error log); without a container it is dropped.
+        ''' </summary>
+        Public Sub LogErrorMessage(ByVal aMessageText As String)
+            If m_FdtContainer IsNot Nothing Then m_FdtContainer.OnErrorMessage(m_RtContext.SystemTag, aMessageText)
+        End Sub
 
         Public Property LogErrorsMode As RTLogErrorsMode
 

@@ -69,6 +69,8 @@ Namespace MIDETRA.DTM.FDT.Runtime
             UploadFromDeviceWaiting
         End Enum
 
+        Private ReadOnly m_PersistObjects As New System.Collections.Generic.List(Of IRTPersist)()
+
         Public Property DataSetState As RTDtmDataSetState
         Public Property DataPersistState As IRTPersist.RTDataPersistState
         Public Property TransientAfterDataSetStateChanged As Boolean
@@ -97,11 +99,20 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' The callers pass the object, its type's full name, and Nothing for the last two arguments.
         ''' </summary>
         Public Sub RegisterPersistObject(ByVal aObject As IRTPersist, ByVal aName As String, ByVal aArgument3 As Object, ByVal aArgument4 As Object)
-            Throw New NotImplementedException()
+            m_PersistObjects.Add(aObject)
         End Sub
 
         Public Sub UnregisterPersistObject(ByVal aObject As IRTPersist)
-            Throw New NotImplementedException()
+            m_PersistObjects.Remove(aObject)
+        End Sub
+
+        ''' <summary>
+        ''' A new data set: InitNew on every registered object, in the order they were registered.
+        ''' </summary>
+        Friend Sub InitNew(ByVal aDtmInit As CRTDtmInit)
+            For Each persistObject As IRTPersist In m_PersistObjects.ToArray()
+                persistObject.InitNew(aDtmInit)
+            Next
         End Sub
 
     End Class

@@ -24,9 +24,28 @@ Namespace ICS.Libraries.Core
     End Interface
 
     ''' <summary>
-    ''' A dictionary of texts in one language.
+    ''' A dictionary of texts in one language. A key may hold several texts (a multi-text key).
     ''' </summary>
     Public Class CLanguageTable
+
+        Private ReadOnly m_Texts As New System.Collections.Generic.Dictionary(Of String, System.Collections.Generic.List(Of String))
+
+        ''' <summary>
+        ''' Adds a text to the key; a key added again gets one more text.
+        ''' </summary>
+        Friend Sub AddText(ByVal astrKey As String, ByVal astrText As String)
+            If Not m_Texts.ContainsKey(astrKey) Then m_Texts.Add(astrKey, New System.Collections.Generic.List(Of String))
+            m_Texts(astrKey).Add(astrText)
+        End Sub
+
+        ''' <summary>
+        ''' The texts of the key in the order they were added; Nothing for an unknown key.
+        ''' </summary>
+        Friend Function GetTexts(ByVal astrKey As String) As System.Collections.Generic.List(Of String)
+            If astrKey Is Nothing OrElse Not m_Texts.ContainsKey(astrKey) Then Return Nothing
+            Return m_Texts(astrKey)
+        End Function
+
     End Class
 
     ''' <summary>

@@ -68,6 +68,10 @@ Namespace ICS.Libraries.ProcessModel
             End Get
         End Property
 
+        Friend Sub Add(ByVal aTag As CProcessTag)
+            m_Tags.Add(aTag)
+        End Sub
+
     End Class
 
     ''' <summary>
@@ -140,9 +144,14 @@ Namespace ICS.Libraries.ProcessModel
     ''' </summary>
     Public MustInherit Class CProcessTag
 
+        ''' <summary>
+        ''' The value the tag holds (Nothing until one is set).
+        ''' </summary>
+        Friend m_Value As CProcessValue
+
         Public ReadOnly Property Value() As CProcessValue
             Get
-                Throw New NotImplementedException()
+                Return m_Value
             End Get
         End Property
 
@@ -159,9 +168,11 @@ Namespace ICS.Libraries.ProcessModel
     ''' </summary>
     Public MustInherit Class CProcessBlock
 
+        Friend m_Name As String
+
         Public ReadOnly Property Name() As String
             Get
-                Throw New NotImplementedException()
+                Return m_Name
             End Get
         End Property
 
@@ -172,32 +183,39 @@ Namespace ICS.Libraries.ProcessModel
     ''' </summary>
     Public MustInherit Class CProcessGroup
 
+        Friend m_Id As String
+        Friend m_Parent As CProcessGroup
+        Friend ReadOnly m_Children As New System.Collections.Generic.List(Of CProcessGroup)
+
         Public ReadOnly Property Id() As String
             Get
-                Throw New NotImplementedException()
+                Return m_Id
             End Get
         End Property
 
+        ''' <summary>
+        ''' The root is the group without a parent.
+        ''' </summary>
         Public ReadOnly Property IsRoot() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Parent Is Nothing
             End Get
         End Property
 
         Public ReadOnly Property Parent() As CProcessGroup
             Get
-                Throw New NotImplementedException()
+                Return m_Parent
             End Get
         End Property
 
         Public ReadOnly Property ChildCount() As Integer
             Get
-                Throw New NotImplementedException()
+                Return m_Children.Count
             End Get
         End Property
 
         Public Function GetChild(ByVal anIndex As Integer) As CProcessGroup
-            Throw New NotImplementedException()
+            Return m_Children(anIndex)
         End Function
 
     End Class

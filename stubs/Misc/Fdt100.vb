@@ -5,6 +5,20 @@ Namespace Jigfdt.Fdt100
     ''' The frame application's container interface, handed to the DTM with its environment.
     ''' </summary>
     Public Interface IFdtContainer
+        ''' <summary>
+        ''' An error message of the DTM with the given system tag, for the frame's error log.
+        ''' </summary>
+        Sub OnErrorMessage(ByVal systemTag As String, ByVal errorMessage As String)
+    End Interface
+
+    ''' <summary>
+    ''' The DTM as the frame application calls it.
+    ''' </summary>
+    Public Interface IDtm
+        Function Environment(ByVal systemTag As String, ByVal container As IFdtContainer) As Boolean
+        Function InitNew(ByVal deviceType As String) As Boolean
+        Function SetLanguage(ByVal languageId As Integer) As Boolean
+        Function ReleaseEnvironment() As Boolean
     End Interface
 
     ''' <summary>

@@ -56,8 +56,11 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' A host that keeps no configuration gives the default value.
+        ''' </summary>
         Public Overridable Function GetConfigValue(ByVal aKey As String, ByVal aDefaultValue As Object) As Object
-            Throw New NotImplementedException()
+            Return aDefaultValue
         End Function
 
         Public Overridable Function ShowMessage(ByVal aMsgText As String, ByVal aTitle As String, ByVal aButtons As System.Windows.Forms.MessageBoxButtons, ByVal aIcon As System.Windows.Forms.MessageBoxIcon, ByVal aDefButton As System.Windows.Forms.MessageBoxDefaultButton) As System.Windows.Forms.DialogResult

@@ -25,6 +25,7 @@ Namespace MIDETRA.DTM.Model.DataModel
         Inherits Global.ICS.Libraries.ProcessModel.CProcessBlock
 
         Protected m_GlobalData As IMirrorGlobalData
+        Private ReadOnly m_Tags As New Global.ICS.Libraries.ProcessModel.CProcessTagList
 
         Public Sub New(ByVal aGlobalData As IMirrorGlobalData)
             MyBase.New()
@@ -44,9 +45,23 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         Public ReadOnly Property Tags() As Global.ICS.Libraries.ProcessModel.CProcessTagList
             Get
-                Throw New NotImplementedException()
+                Return m_Tags
             End Get
         End Property
+
+        ''' <summary>
+        ''' Takes name and parameters from the description's Block element; each Parameter
+        ''' element becomes a tag through CreateTag (Type is a System.TypeCode name).
+        ''' </summary>
+        Friend Sub Load(ByVal aBlock As System.Xml.XmlElement)
+            m_Name = aBlock.GetAttribute("Name")
+            For Each lDesc As System.Xml.XmlElement In aBlock.SelectNodes("Parameter")
+                Dim lType As System.TypeCode = CType([Enum].Parse(GetType(System.TypeCode), lDesc.GetAttribute("Type")), System.TypeCode)
+                Dim lParameter As CParameter = CType(CreateTag(lDesc.GetAttribute("Name"), lType), CParameter)
+                lParameter.Load(lDesc)
+                m_Tags.Add(lParameter)
+            Next
+        End Sub
 
         Public ReadOnly Property Key() As Global.ICS.Libraries.ProcessModel.CProcessKey
             Get

@@ -17,6 +17,28 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         Protected m_GlobalData As IMirrorGlobalData
         Private ReadOnly m_Items As New System.Collections.Generic.List(Of CGroupItem)
+        Private m_Desc As System.Xml.XmlElement
+
+        ''' <summary>
+        ''' Takes id and items from the description's Group element and hangs the group under
+        ''' aParent. A Parameter element names a mirror parameter ("Block.Name"), a Separator
+        ''' element a separator; each becomes an item through CreateGroupItem.
+        ''' </summary>
+        Friend Sub Load(ByVal aDesc As System.Xml.XmlElement, ByVal aParent As CGroup, ByVal aParameters As System.Collections.Generic.Dictionary(Of String, CParameter))
+            m_Desc = aDesc
+            m_Id = aDesc.GetAttribute("Id")
+            m_Parent = aParent
+            If aParent IsNot Nothing Then aParent.m_Children.Add(Me)
+            For Each lNode As System.Xml.XmlElement In aDesc.SelectNodes("Parameter|Separator")
+                Dim lItem As CGroupItem = CreateGroupItem()
+                If lNode.Name = "Separator" Then
+                    lItem.m_Separator = CreateSeparator(lNode.GetAttribute("Name"))
+                Else
+                    If Not aParameters.TryGetValue(lNode.GetAttribute("Name"), lItem.m_Parameter) Then Continue For
+                End If
+                m_Items.Add(lItem)
+            Next
+        End Sub
 
         Protected Sub New()
             MyBase.New()
@@ -69,7 +91,7 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         Public ReadOnly Property Name() As String
             Get
-                Throw New NotImplementedException()
+                Return m_Desc.GetAttribute("Name")
             End Get
         End Property
 
@@ -191,6 +213,8 @@ Namespace MIDETRA.DTM.Model.DataModel
     Public Class CGroupItem
 
         Private m_Accessor As IGroupItemAccessor
+        Friend m_Parameter As CParameter
+        Friend m_Separator As CSeparator
 
         Public Sub New(ByVal aAccessor As IGroupItemAccessor)
             MyBase.New()
@@ -206,9 +230,13 @@ Namespace MIDETRA.DTM.Model.DataModel
             Return New CGroupItem(Me, aProvider)
         End Function
 
+        ''' <summary>
+        ''' The name of the item's parameter or separator.
+        ''' </summary>
         Public ReadOnly Property Name() As String
             Get
-                Throw New NotImplementedException()
+                If m_Parameter IsNot Nothing Then Return m_Parameter.Name
+                Return m_Separator.Name
             End Get
         End Property
 
@@ -229,25 +257,25 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         Public ReadOnly Property GetParameter() As CParameter
             Get
-                Throw New NotImplementedException()
+                Return m_Parameter
             End Get
         End Property
 
         Public ReadOnly Property GetSeparator() As CSeparator
             Get
-                Throw New NotImplementedException()
+                Return m_Separator
             End Get
         End Property
 
         Public ReadOnly Property IsParameter() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Parameter IsNot Nothing
             End Get
         End Property
 
         Public ReadOnly Property IsSeparator() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Separator IsNot Nothing
             End Get
         End Property
 

@@ -54,6 +54,13 @@ Namespace MIDETRA.DTM.Model.DataServer
         Implements Global.MIDETRA.DTM.Model.DataModel.IMirrorGlobalData
 
         Private m_Server As CTransServer
+        Private ReadOnly m_Blocks As New System.Collections.Generic.List(Of Global.ICS.Libraries.ProcessModel.CProcessBlock)
+        Private ReadOnly m_Parameters As New System.Collections.Generic.Dictionary(Of String, Global.MIDETRA.DTM.Model.DataModel.CParameter)
+        Private ReadOnly m_Groups As New System.Collections.Generic.Dictionary(Of String, Global.MIDETRA.DTM.Model.DataModel.CGroup)
+        Private ReadOnly m_ComParameters As New System.Collections.Generic.List(Of Global.MIDETRA.DTM.Model.DataModel.CParameter)
+        Private m_RootGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup
+        Private m_strSystemTag As String
+        Private m_strDeviceName As String
 
         ''' <summary>
         ''' Current user level of the mirror.
@@ -70,6 +77,42 @@ Namespace MIDETRA.DTM.Model.DataServer
             m_Server = aServer
             Throw New NotImplementedException()
         End Sub
+
+        ''' <summary>
+        ''' Fills the mirror from the description: every Block through CreateBlock (its
+        ''' parameters through the block's CreateTag), the Group tree through CreateGroup (items
+        ''' through the group's CreateGroupItem and CreateSeparator), and every Com element of a
+        ''' command's Request or Response through CreateIComParameter.
+        ''' </summary>
+        Friend Sub Load(ByVal aDatabase As CTrovisModelDatabase)
+            For Each lDesc As System.Xml.XmlElement In aDatabase.Document.SelectNodes("/DataModel/Blocks/Block")
+                Dim lBlock As Global.MIDETRA.DTM.Model.DataModel.CBlock = CType(CreateBlock(), Global.MIDETRA.DTM.Model.DataModel.CBlock)
+                lBlock.Load(lDesc)
+                m_Blocks.Add(lBlock)
+                For lIndex As Integer = 0 To lBlock.Tags.Count - 1
+                    Dim lParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter = CType(lBlock.Tags(lIndex), Global.MIDETRA.DTM.Model.DataModel.CParameter)
+                    m_Parameters(lBlock.Name & "." & lParameter.Name) = lParameter
+                Next
+            Next
+            Dim lRoot As System.Xml.XmlElement = CType(aDatabase.Document.SelectSingleNode("/DataModel/Groups/Group"), System.Xml.XmlElement)
+            If lRoot IsNot Nothing Then m_RootGroup = LoadGroup(lRoot, Nothing)
+            For Each lCommand As System.Xml.XmlElement In aDatabase.Document.SelectNodes("/DataModel/Commands/Command")
+                For Each lCom As System.Xml.XmlElement In lCommand.SelectNodes("Request/Com|Response/Com")
+                    Dim lTransId As New Global.MIDETRA.DTM.Model.DataModel.CComTransId(lCommand.GetAttribute("Name"), lCom)
+                    m_ComParameters.Add(CType(CreateIComParameter(lTransId), Global.MIDETRA.DTM.Model.DataModel.CParameter))
+                Next
+            Next
+        End Sub
+
+        Private Function LoadGroup(ByVal aDesc As System.Xml.XmlElement, ByVal aParent As Global.MIDETRA.DTM.Model.DataModel.CGroup) As Global.MIDETRA.DTM.Model.DataModel.CGroup
+            Dim lGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup = CType(CreateGroup(), Global.MIDETRA.DTM.Model.DataModel.CGroup)
+            lGroup.Load(aDesc, aParent, m_Parameters)
+            m_Groups(lGroup.Id) = lGroup
+            For Each lChild As System.Xml.XmlElement In aDesc.SelectNodes("Group")
+                LoadGroup(lChild, lGroup)
+            Next
+            Return lGroup
+        End Function
 
 #Region " Factories and cloning "
 
@@ -102,7 +145,7 @@ Namespace MIDETRA.DTM.Model.DataServer
 
         Public ReadOnly Property EventLog() As Global.ICS.Libraries.EventLog.IEventLog
             Get
-                Throw New NotImplementedException()
+                Return m_Server.EventLog
             End Get
         End Property
 
@@ -137,8 +180,27 @@ Namespace MIDETRA.DTM.Model.DataServer
             End Set
         End Property
 
+        ''' <summary>
+        ''' The instance's system tag and device name, as SetInstanceInfo keeps them.
+        ''' </summary>
+        Public ReadOnly Property SystemTag() As String
+            Get
+                Return m_strSystemTag
+            End Get
+        End Property
+
+        Public ReadOnly Property DeviceName() As String
+            Get
+                Return m_strDeviceName
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Keeps the instance's system tag and device name.
+        ''' </summary>
         Public Sub SetInstanceInfo(ByVal astrSystemTag As String, ByVal astrDeviceName As String)
-            Throw New NotImplementedException()
+            m_strSystemTag = astrSystemTag
+            m_strDeviceName = astrDeviceName
         End Sub
 
         Protected Overridable Sub SetLogErrorMode(ByVal nLoggingMode As Integer)
@@ -149,15 +211,22 @@ Namespace MIDETRA.DTM.Model.DataServer
 
 #Region " Texts "
 
+        ''' <summary>
+        ''' The text of the key in the server's current language (see CTransServer.GetLanguageText).
+        ''' </summary>
         Public Function GetDictonaryText(ByVal astrKey As String) As String
-            Throw New NotImplementedException()
+            Return m_Server.GetLanguageText(astrKey)
         End Function
 
         ''' <summary>
-        ''' The texts of a multi-text key from the given dictionary.
+        ''' The texts of a multi-text key from the given dictionary, one per line; the key itself
+        ''' when the dictionary does not hold it.
         ''' </summary>
         Public Shared Function GetAllDictonaryText(ByVal aDictionary As Global.ICS.Libraries.Core.CLanguageTable, ByVal astrKey As String) As String
-            Throw New NotImplementedException()
+            Dim lTexts As System.Collections.Generic.List(Of String) = Nothing
+            If aDictionary IsNot Nothing Then lTexts = aDictionary.GetTexts(astrKey)
+            If lTexts Is Nothing Then Return astrKey
+            Return String.Join(System.Environment.NewLine, lTexts.ToArray())
         End Function
 
 #End Region
@@ -166,12 +235,17 @@ Namespace MIDETRA.DTM.Model.DataServer
 
         Public ReadOnly Property Blocks() As System.Collections.Generic.List(Of Global.ICS.Libraries.ProcessModel.CProcessBlock)
             Get
-                Throw New NotImplementedException()
+                Return m_Blocks
             End Get
         End Property
 
+        ''' <summary>
+        ''' The parameter by its full name "Block.Name"; Nothing when there is none.
+        ''' </summary>
         Public Function GetParameter(ByVal astrName As String) As Global.MIDETRA.DTM.Model.DataModel.CParameter
-            Throw New NotImplementedException()
+            Dim lParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter = Nothing
+            If astrName IsNot Nothing Then m_Parameters.TryGetValue(astrName, lParameter)
+            Return lParameter
         End Function
 
         Public Function GetParameters(ByVal aTransIdList As Global.ICS.Libraries.ProcessModel.CProcessTransIdList) As Global.ICS.Libraries.ProcessModel.CProcessTagList
@@ -194,12 +268,17 @@ Namespace MIDETRA.DTM.Model.DataServer
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The group by its Id; Nothing when there is none.
+        ''' </summary>
         Public Function GetGroup(ByVal astrGroupId As String) As Global.MIDETRA.DTM.Model.DataModel.CGroup
-            Throw New NotImplementedException()
+            Dim lGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup = Nothing
+            If astrGroupId IsNot Nothing Then m_Groups.TryGetValue(astrGroupId, lGroup)
+            Return lGroup
         End Function
 
         Public Function GetRootGroup() As Global.MIDETRA.DTM.Model.DataModel.CGroup
-            Throw New NotImplementedException()
+            Return m_RootGroup
         End Function
 
         Public ReadOnly Property MainDependTable() As Global.MIDETRA.DTM.Model.DataModel.CMainDependTable

@@ -2,6 +2,22 @@
 Namespace MIDETRA.DTM.Model.DataModel
 
     ''' <summary>
+    ''' Transaction id of a parameter that only a command carries (a Com element of the
+    ''' description's Request or Response).
+    ''' </summary>
+    Friend Class CComTransId
+        Implements Global.ICS.Libraries.ProcessModel.IProcessTransId
+
+        Friend ReadOnly Command As String
+        Friend ReadOnly Desc As System.Xml.XmlElement
+
+        Friend Sub New(ByVal astrCommand As String, ByVal aDesc As System.Xml.XmlElement)
+            Command = astrCommand
+            Desc = aDesc
+        End Sub
+    End Class
+
+    ''' <summary>
     ''' Semantic information of a parameter: FDT data type, item kind and semantic ids per
     ''' application domain.
     ''' </summary>
@@ -86,13 +102,18 @@ Namespace MIDETRA.DTM.Model.DataModel
         Private m_Name As String
         Private m_DataType As System.TypeCode
         Private m_GlobalData As IMirrorGlobalData
+        Private m_Desc As System.Xml.XmlElement
+        Private m_strDefault As String = String.Empty
 
         ''' <summary>
         ''' Parameter created for a communication transaction id.
         ''' </summary>
         Public Sub New(ByVal aTransId As Global.ICS.Libraries.ProcessModel.IProcessTransId)
             MyBase.New()
-            Throw New NotImplementedException()
+            Dim lTransId As CComTransId = CType(aTransId, CComTransId)
+            m_Name = lTransId.Desc.GetAttribute("Name")
+            m_DataType = CType([Enum].Parse(GetType(System.TypeCode), lTransId.Desc.GetAttribute("Type")), System.TypeCode)
+            Load(lTransId.Desc)
         End Sub
 
         Public Sub New(ByVal astrName As String, ByVal aDataType As System.TypeCode, ByVal aGlobalData As IMirrorGlobalData)
@@ -105,6 +126,15 @@ Namespace MIDETRA.DTM.Model.DataModel
         Protected Sub New(ByVal aParam As CParameter, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider)
             MyBase.New()
             Throw New NotImplementedException()
+        End Sub
+
+        ''' <summary>
+        ''' Keeps the description of the parameter; the value starts as its Default.
+        ''' </summary>
+        Friend Sub Load(ByVal aDesc As System.Xml.XmlElement)
+            m_Desc = aDesc
+            m_strDefault = aDesc.GetAttribute("Default")
+            m_Value = New Global.ICS.Libraries.ProcessModel.CProcessValue(m_strDefault, m_DataType)
         End Sub
 
 #Region " Selection conditions "
@@ -200,7 +230,7 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         Public ReadOnly Property DefaultValue() As String
             Get
-                Throw New NotImplementedException()
+                Return m_strDefault
             End Get
         End Property
 
@@ -237,16 +267,30 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Set
         End Property
 
+        ''' <summary>
+        ''' False, aValue unchanged, while the value is empty.
+        ''' </summary>
         Public Function GetValue(ByRef aValue As Object) As Boolean
-            Throw New NotImplementedException()
+            If m_Value Is Nothing Then Return False
+            Return m_Value.GetValue(aValue)
         End Function
 
         Public Function GetValue(ByVal aOriginator As Global.ICS.Libraries.ProcessModel.IHistoryOriginator, ByVal aHistory As Global.ICS.Libraries.ProcessModel.IProcessHistory) As Global.ICS.Libraries.ProcessModel.CProcessValue
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' Stores the value converted to the parameter's data type, with its time stamp; False
+        ''' (value unchanged) for an empty value or one that does not convert.
+        ''' </summary>
         Public Function SetValue(ByVal aValue As Global.ICS.Libraries.ProcessModel.CProcessValue, Optional ByVal abForced As Boolean = False) As Boolean
-            Throw New NotImplementedException()
+            Dim lObject As Object = Nothing
+            If aValue Is Nothing OrElse Not aValue.GetValue(lObject) Then Return False
+            Dim lValue As New Global.ICS.Libraries.ProcessModel.CProcessValue(lObject, m_DataType)
+            If lValue.IsEmpty Then Return False
+            lValue.TimeStamp = aValue.TimeStamp
+            m_Value = lValue
+            Return True
         End Function
 
         Public Function SetValueModified(ByVal astrClient As String, ByVal aValue As Global.ICS.Libraries.ProcessModel.CProcessValue) As Boolean

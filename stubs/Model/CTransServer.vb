@@ -12,6 +12,10 @@ Namespace MIDETRA.DTM.Model.DataServer
         Private m_ModelBase As Global.ICS.Libraries.ProcessModel.CProcessModelBase
         Private m_Mirror As Global.ICS.Libraries.ProcessModel.CProcessMirror
         Private ReadOnly m_ModelBaseCacheSyncObject As New Object
+        Private m_CachedModelBase As CModelBase
+        Private m_EventLog As Global.ICS.Libraries.EventLog.IEventLog
+        Private m_bEventLogCreated As Boolean
+        Private m_bIsSubServer As Boolean
 
         ''' <summary>
         ''' Communication module of the server, set by CreateCommunicationModule.
@@ -28,20 +32,25 @@ Namespace MIDETRA.DTM.Model.DataServer
         ''' </summary>
         Protected Sub New(ByVal aServer As CTransServer)
             MyBase.New()
+            m_bIsSubServer = True
             Throw New NotImplementedException()
         End Sub
 
 #Region " Startup and factories "
 
         ''' <summary>
-        ''' Verifies the model (VerifyModel), then creates the model base (CreateModelBase) and the
-        ''' mirror (CreateMirror). Filling the mirror from the device description follows.
+        ''' Verifies the model (VerifyModel), then takes the model base from the cache (built by
+        ''' CreateModelBase), creates the mirror (CreateMirror) and fills it from the device
+        ''' description. False when the model is refused or the description cannot be opened.
         ''' </summary>
         Public Function Startup() As Boolean
             If Not VerifyModel() Then Return False
-            m_ModelBase = CreateModelBase()
+            Dim lModelBase As CModelBase = GetCachedModelBase()
+            m_ModelBase = lModelBase
+            If lModelBase Is Nothing OrElse Not lModelBase.IsOpen Then Return False
             m_Mirror = CreateMirror()
-            Throw New NotImplementedException()
+            CType(m_Mirror, CMirror).Load(lModelBase.ModelDatabase)
+            Return True
         End Function
 
         Protected Overridable Function VerifyModel() As Boolean
@@ -49,10 +58,11 @@ Namespace MIDETRA.DTM.Model.DataServer
         End Function
 
         ''' <summary>
-        ''' Checks that the DTM is licensed to run on this system.
+        ''' Checks that the DTM is licensed to run on this system. This stands in for the
+        ''' licensing check and always refuses: no key is made or accepted.
         ''' </summary>
         Protected Function VerifyModel(ByVal aType As System.Type, ByVal astrAppPath As String, ByVal astrFormPath As String) As Boolean
-            Throw New NotImplementedException()
+            Return False
         End Function
 
         Protected MustOverride Function CreateModelBase() As Global.ICS.Libraries.ProcessModel.CProcessModelBase
@@ -71,13 +81,31 @@ Namespace MIDETRA.DTM.Model.DataServer
             End Get
         End Property
 
+        ''' <summary>
+        ''' The cached model base; the first call after a reset builds it with CreateModelBase.
+        ''' </summary>
         Protected Function GetCachedModelBase() As Global.MIDETRA.DTM.Model.DataServer.CModelBase
-            Throw New NotImplementedException()
+            SyncLock m_ModelBaseCacheSyncObject
+                If m_CachedModelBase Is Nothing Then m_CachedModelBase = CType(CreateModelBase(), CModelBase)
+                Return m_CachedModelBase
+            End SyncLock
         End Function
 
         Protected Sub ResetModelBaseCache()
-            Throw New NotImplementedException()
+            SyncLock m_ModelBaseCacheSyncObject
+                m_CachedModelBase = Nothing
+            End SyncLock
         End Sub
+
+        ''' <summary>
+        ''' The texts of the key in the cached model base's dictionary; Nothing when the model
+        ''' base is not open or the key is unknown.
+        ''' </summary>
+        Private Function GetTexts(ByVal astrKey As String) As System.Collections.Generic.List(Of String)
+            Dim lModelBase As CModelBase = GetCachedModelBase()
+            If lModelBase Is Nothing OrElse Not lModelBase.IsOpen Then Return Nothing
+            Return lModelBase.m_Dictionary.GetTexts(astrKey)
+        End Function
 
 #End Region
 
@@ -89,15 +117,22 @@ Namespace MIDETRA.DTM.Model.DataServer
             End Get
         End Property
 
+        ''' <summary>
+        ''' The event log the environment creates (CreateEventLog), made at first use.
+        ''' </summary>
         Public ReadOnly Property EventLog() As Global.ICS.Libraries.EventLog.IEventLog
             Get
-                Throw New NotImplementedException()
+                If Not m_bEventLogCreated Then
+                    m_EventLog = m_Environment.CreateEventLog()
+                    m_bEventLogCreated = True
+                End If
+                Return m_EventLog
             End Get
         End Property
 
         Public ReadOnly Property IsSubServer() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_bIsSubServer
             End Get
         End Property
 
@@ -137,8 +172,13 @@ Namespace MIDETRA.DTM.Model.DataServer
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The channel module works on the opened description: True once Startup has opened
+        ''' the model base. The channels themselves come from the concrete DTM.
+        ''' </summary>
         Public Function CreateChannelModule() As Boolean
-            Throw New NotImplementedException()
+            Dim lModelBase As CModelBase = TryCast(m_ModelBase, CModelBase)
+            Return lModelBase IsNot Nothing AndAlso lModelBase.IsOpen
         End Function
 
         Protected Function GetReadValidatedCommandList(ByVal astrInvokeId As String, ByVal astrParameterPath As String, ByVal abComplete As Boolean) As Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList
@@ -169,16 +209,33 @@ Namespace MIDETRA.DTM.Model.DataServer
 
 #Region " Language and texts "
 
+        ''' <summary>
+        ''' The texts follow the model base, which the derived server builds for its current
+        ''' language (CreateModelBase) after resetting the cache. True when that model base is
+        ''' open.
+        ''' </summary>
         Public Overridable Function SetLanguage(ByVal anLCID As Integer) As Boolean
-            Throw New NotImplementedException()
+            Dim lModelBase As CModelBase = GetCachedModelBase()
+            Return lModelBase IsNot Nothing AndAlso lModelBase.IsOpen
         End Function
 
+        ''' <summary>
+        ''' The (first) text of the key in the current language; the key itself when unknown.
+        ''' </summary>
         Public Function GetLanguageText(ByVal astrKey As String) As String
-            Throw New NotImplementedException()
+            Dim lTexts As System.Collections.Generic.List(Of String) = GetTexts(astrKey)
+            If lTexts Is Nothing Then Return astrKey
+            Return lTexts(0)
         End Function
 
+        ''' <summary>
+        ''' All texts of a multi-text key in the current language, one per line; the key itself
+        ''' when unknown. Read through the model base cache, so it works before the mirror exists.
+        ''' </summary>
         Public Function GetAllDictonaryText(ByVal astrKey As String) As String
-            Throw New NotImplementedException()
+            Dim lTexts As System.Collections.Generic.List(Of String) = GetTexts(astrKey)
+            If lTexts Is Nothing Then Return astrKey
+            Return String.Join(System.Environment.NewLine, lTexts.ToArray())
         End Function
 
         Public Function GetDictionaryTexts(ByVal astrDictionary As String, ByVal astrKeys() As String) As String()
@@ -193,8 +250,13 @@ Namespace MIDETRA.DTM.Model.DataServer
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' MainServerId gives this server; no sub-server has been started, so any other id gives
+        ''' Nothing.
+        ''' </summary>
         Public Function GetSubServer(ByVal aServerId As System.Guid) As Global.ICS.Libraries.ProcessModel.CProcessTransServer
-            Throw New NotImplementedException()
+            If aServerId = MainServerId Then Return Me
+            Return Nothing
         End Function
 
         Public Sub DoGlobalValidate(ByVal anAction As Global.MIDETRA.DTM.Model.DataModel.CCallContext.eAction)
@@ -220,8 +282,13 @@ Namespace MIDETRA.DTM.Model.DataServer
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' Ends the server: the model base and the mirror are released.
+        ''' </summary>
         Public Sub Shutdown()
-            Throw New NotImplementedException()
+            ResetModelBaseCache()
+            m_ModelBase = Nothing
+            m_Mirror = Nothing
         End Sub
 
 #End Region

@@ -12,6 +12,10 @@ Namespace MIDETRA.DTM.Model.DataModel
         ''' </summary>
         Protected m_EventLog As Global.ICS.Libraries.EventLog.IEventLog
 
+        Private m_strTableName As String = String.Empty
+        Private m_Columns As New System.Collections.Generic.List(Of String)
+        Private m_Rows As New System.Collections.Generic.List(Of String())
+
         Public Sub New()
             MyBase.New()
         End Sub
@@ -21,43 +25,83 @@ Namespace MIDETRA.DTM.Model.DataModel
         ''' </summary>
         Public Sub New(ByVal aTable As CTrovisTable)
             MyBase.New()
-            Throw New NotImplementedException()
+            m_EventLog = aTable.m_EventLog
+            m_strTableName = aTable.m_strTableName
+            m_Columns = New System.Collections.Generic.List(Of String)(aTable.m_Columns)
+            m_Rows = New System.Collections.Generic.List(Of String())(aTable.m_Rows)
         End Sub
 
+        ''' <summary>
+        ''' Like TryOpen; a missing table is also reported to the event log.
+        ''' </summary>
         Public Function Open(ByVal aDatabase As Global.MIDETRA.DTM.Model.DataServer.CTrovisModelDatabase, ByVal astrTableName As String) As Boolean
-            Throw New NotImplementedException()
+            If TryOpen(aDatabase, astrTableName) Then Return True
+            Global.ICS.Libraries.EventLog.CTraceLog.TraceErrorCC(aDatabase.EventLog, "Table '{0}' not found in the device description.", astrTableName)
+            Return False
         End Function
 
+        ''' <summary>
+        ''' Reads the description's Table element of that name: the columns named in its Columns
+        ''' attribute (comma-separated), one row per Row element, a cell being the Row's
+        ''' attribute of the column's name ("" when absent). False when there is no such table.
+        ''' </summary>
         Public Function TryOpen(ByVal aDatabase As Global.MIDETRA.DTM.Model.DataServer.CTrovisModelDatabase, ByVal astrTableName As String) As Boolean
-            Throw New NotImplementedException()
+            Dim lTable As System.Xml.XmlElement = aDatabase.FindTable(astrTableName)
+            If lTable Is Nothing Then Return False
+            m_EventLog = aDatabase.EventLog
+            m_strTableName = astrTableName
+            m_Columns.Clear()
+            m_Rows.Clear()
+            For Each lstrColumn As String In lTable.GetAttribute("Columns").Split(","c)
+                m_Columns.Add(lstrColumn.Trim())
+            Next
+            For Each lRow As System.Xml.XmlElement In lTable.SelectNodes("Row")
+                Dim lCells(m_Columns.Count - 1) As String
+                For lCol As Integer = 0 To m_Columns.Count - 1
+                    lCells(lCol) = lRow.GetAttribute(m_Columns(lCol))
+                Next
+                m_Rows.Add(lCells)
+            Next
+            Return True
         End Function
 
+        ''' <summary>
+        ''' Drops the rows; the table is empty afterwards.
+        ''' </summary>
         Public Sub Close()
-            Throw New NotImplementedException()
+            m_Rows.Clear()
         End Sub
 
         Public ReadOnly Property TableName() As String
             Get
-                Throw New NotImplementedException()
+                Return m_strTableName
             End Get
         End Property
 
         Public ReadOnly Property RowCount() As Integer
             Get
-                Throw New NotImplementedException()
+                Return m_Rows.Count
             End Get
         End Property
 
+        ''' <summary>
+        ''' Index of the column, -1 when the table has no such column.
+        ''' </summary>
         Public Function GetColIndex(ByVal astrColumn As String) As Integer
-            Throw New NotImplementedException()
+            Return m_Columns.IndexOf(astrColumn)
         End Function
 
+        ''' <summary>
+        ''' "" for an unknown column.
+        ''' </summary>
         Public Function GetItemString(ByVal anRow As Integer, ByVal astrColumn As String) As String
-            Throw New NotImplementedException()
+            Dim lCol As Integer = GetColIndex(astrColumn)
+            If lCol < 0 Then Return String.Empty
+            Return GetItemString(anRow, lCol)
         End Function
 
         Public Function GetItemString(ByVal anRow As Integer, ByVal anColumn As Integer) As String
-            Throw New NotImplementedException()
+            Return m_Rows(anRow)(anColumn)
         End Function
 
         ''' <summary>
@@ -65,7 +109,15 @@ Namespace MIDETRA.DTM.Model.DataModel
         ''' aValue; False when no row matches.
         ''' </summary>
         Public Function GetRefString(ByVal astrSearchColumn As String, ByVal astrRefColumn As String, ByVal aKey As String, ByRef aValue As String) As Boolean
-            Throw New NotImplementedException()
+            Dim lSearch As Integer = GetColIndex(astrSearchColumn)
+            If lSearch < 0 OrElse GetColIndex(astrRefColumn) < 0 Then Return False
+            For lRow As Integer = 0 To RowCount - 1
+                If GetItemString(lRow, lSearch) = aKey Then
+                    aValue = GetItemString(lRow, astrRefColumn)
+                    Return True
+                End If
+            Next
+            Return False
         End Function
     End Class
 
@@ -76,11 +128,11 @@ Namespace MIDETRA.DTM.Model.DataModel
         Inherits CTrovisTable
 
         Public Function GetID(ByVal anRow As Integer) As String
-            Throw New NotImplementedException()
+            Return GetItemString(anRow, "ID")
         End Function
 
         Public Function GetName(ByVal anRow As Integer) As String
-            Throw New NotImplementedException()
+            Return GetItemString(anRow, "Name")
         End Function
     End Class
 
@@ -91,10 +143,13 @@ Namespace MIDETRA.DTM.Model.DataModel
         Inherits CTrovisTable
 
         ''' <summary>
-        ''' True when aStr is a text reference; aKey then gets the dictionary key.
+        ''' True when aStr is a text reference, "@" followed by the dictionary key (e.g.
+        ''' "@Dtm.Name"); aKey then gets the key.
         ''' </summary>
         Public Shared Function IsTextRef(ByVal aStr As String, ByRef aKey As String) As Boolean
-            Throw New NotImplementedException()
+            If aStr Is Nothing OrElse aStr.Length < 2 OrElse aStr(0) <> "@"c Then Return False
+            aKey = aStr.Substring(1)
+            Return True
         End Function
     End Class
 
@@ -104,8 +159,18 @@ Namespace MIDETRA.DTM.Model.DataModel
     Public Class CTrovisVersionTable
         Inherits CTrovisTable
 
+        ''' <summary>
+        ''' The row of the model base's device version.
+        ''' </summary>
+        Friend m_nVersionRow As Integer
+
+        ''' <summary>
+        ''' The column of the version's row; False for an unknown column.
+        ''' </summary>
         Public Function GetVersionString(ByVal astrColumn As String, ByRef aValue As String) As Boolean
-            Throw New NotImplementedException()
+            If GetColIndex(astrColumn) < 0 OrElse m_nVersionRow >= RowCount Then Return False
+            aValue = GetItemString(m_nVersionRow, astrColumn)
+            Return True
         End Function
     End Class
 
@@ -142,16 +207,49 @@ Namespace MIDETRA.DTM.Model.DataModel
     ''' </summary>
     Public Class CDictionaryDesc
 
+        ''' <summary>
+        ''' The languages (three-letter codes) of the dictionaries in the description file;
+        ''' Nothing when the file cannot be read.
+        ''' </summary>
         Public Shared Function GetAvailableLanguages(ByVal astrDataModelPath As String) As String()
-            Throw New NotImplementedException()
+            Dim lDocument As New System.Xml.XmlDocument
+            Try
+                lDocument.Load(astrDataModelPath)
+            Catch ex As Exception
+                Return Nothing
+            End Try
+            Dim lLanguages As New System.Collections.Generic.List(Of String)
+            For Each lDictionary As System.Xml.XmlElement In lDocument.SelectNodes("/DataModel/Dictionary")
+                lLanguages.Add(lDictionary.GetAttribute("Language"))
+            Next
+            Return lLanguages.ToArray()
         End Function
 
+        ''' <summary>
+        ''' The ISO 639-2 code in capitals of the LCID's language (1033 gives "ENG", 1031
+        ''' "DEU"); an LCID that names no language (e.g. -1 or 0) gives the default "ENG".
+        ''' </summary>
         Public Shared Function LCIDToThreeLetterISO(ByVal anLCID As Integer) As String
-            Throw New NotImplementedException()
+            If anLCID > 0 AndAlso anLCID <> System.Globalization.CultureInfo.InvariantCulture.LCID Then
+                Try
+                    Return System.Globalization.CultureInfo.GetCultureInfo(anLCID).ThreeLetterISOLanguageName.ToUpperInvariant()
+                Catch ex As ArgumentException
+                End Try
+            End If
+            Return "ENG"
         End Function
 
+        ''' <summary>
+        ''' The LCID of the language's main specific culture ("ENG" gives 1033, "DEU" 1031); -1
+        ''' for an unknown code.
+        ''' </summary>
         Public Shared Function ThreeLetterISOToLCID(ByVal astrISO As String) As Integer
-            Throw New NotImplementedException()
+            For Each lCulture As System.Globalization.CultureInfo In System.Globalization.CultureInfo.GetCultures(System.Globalization.CultureTypes.NeutralCultures)
+                If lCulture.Name <> "" AndAlso String.Equals(lCulture.ThreeLetterISOLanguageName, astrISO, StringComparison.OrdinalIgnoreCase) Then
+                    Return System.Globalization.CultureInfo.CreateSpecificCulture(lCulture.Name).LCID
+                End If
+            Next
+            Return -1
         End Function
     End Class
 

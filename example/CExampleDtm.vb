@@ -1,0 +1,22 @@
+' The example's concrete device DTM on the business layer's CDeviceDtm.
+Imports MIDETRA.DTM.DeviceDTM.Business
+
+''' <summary>
+''' The example device DTM. Its XML data (device description, configuration) is in XMLData beside the assembly.
+''' </summary>
+Public Class CExampleDtm
+    Inherits CDeviceDtm
+
+    Public Sub New(ByVal aRtContext As CDtmContext, ByVal aInstallationPath As String)
+        Me.New(aRtContext, aInstallationPath, False)
+    End Sub
+
+    ''' <summary>
+    ''' abSuppressModelVerify True skips the licence check (for tests of the further path).
+    ''' </summary>
+    Public Sub New(ByVal aRtContext As CDtmContext, ByVal aInstallationPath As String, ByVal abSuppressModelVerify As Boolean)
+        MyBase.New(aRtContext, aInstallationPath, abSuppressModelVerify)
+        Create()
+    End Sub
+
+End Class

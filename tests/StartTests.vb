@@ -1,0 +1,57 @@
+Imports ExampleDeviceDtm
+Imports MIDETRA.DTM.DeviceDTM.Business
+Imports Xunit
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' J1: the frame starts and closes the example DTM.
+''' </summary>
+Public Class StartTests
+
+    Friend Shared ReadOnly InstallationPath As String = IO.Path.GetDirectoryName(New Uri(GetType(CExampleDtm).Assembly.CodeBase).LocalPath)
+
+    ''' <summary>
+    ''' The frame's part: a context, the concrete DTM, Environment and InitNew.
+    ''' </summary>
+    Friend Shared Function StartDtm(ByVal aContext As CDtmContext, ByVal aFrame As FrameStandIn.CFrame, ByVal abSuppressModelVerify As Boolean, ByRef aInitialized As Boolean) As CExampleDtm
+        Dim lDtm As New CExampleDtm(aContext, InstallationPath, abSuppressModelVerify)
+        Dim lFdtDtm As Jigfdt.Fdt100.IDtm = lDtm
+        Assert.True(lFdtDtm.Environment("Tag1", aFrame))
+        aInitialized = lFdtDtm.InitNew(String.Empty)
+        Return lDtm
+    End Function
+
+    <Fact>
+    Public Sub Start_BehindTheCheck_FillsMirrorReadsConfigInitsAndClosesTracer()
+        Dim lContext As New CDtmContext()
+        Dim lInitialized As Boolean
+        Dim lDtm As CExampleDtm = StartDtm(lContext, New FrameStandIn.CFrame(), True, lInitialized)
+        Assert.True(lInitialized)
+
+        Dim lServer As CDtmServer = CType(lDtm.DataServer, CDtmServer)
+        Assert.Equal(100.0F, CSng(lServer.GetParameter("_PARAMETER.UPPER_RANGE").Value))
+        Assert.Equal("EXAMPLE", lServer.GetParameter("_MAIN.DEVICE_TAG").Value)
+        Assert.Equal(30 * 1000, lContext.Communicator.WatchDogTimeout)
+        Assert.Equal("Tag1", lServer.DtmMirror.SystemTag)
+        Assert.Equal(lContext.DtmDeviceInfo.DeviceName, lServer.DtmMirror.DeviceName)
+        Assert.False(String.IsNullOrEmpty(lServer.DtmMirror.DeviceName))
+
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).ReleaseEnvironment())
+        Dim lLog As String = IO.Path.Combine(lContext.XmlHelpers.AppDataPath, "ExampleDeviceDtm.log")
+        Dim lLines As String() = IO.File.ReadAllText(lLog).TrimEnd().Split(ControlChars.Lf)
+        Assert.Contains("End Trace", lLines(lLines.Length - 1))
+    End Sub
+
+    <Fact>
+    Public Sub Start_WithTheCheckInForce_IsRefused()
+        Dim lFrame As New FrameStandIn.CFrame()
+        Dim lInitialized As Boolean
+        Dim lDtm As CExampleDtm = StartDtm(New CDtmContext(), lFrame, False, lInitialized)
+
+        Assert.False(lInitialized)
+        Dim lLicenceText As String = CType(lDtm.DataServer, CDtmServer).GetAllDictonaryText("Lic.SignaturInvalidDTMFailed")
+        Assert.Contains(lLicenceText, lFrame.ErrorLog)
+    End Sub
+
+End Class
