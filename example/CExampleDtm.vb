@@ -19,4 +19,11 @@ Public Class CExampleDtm
         Create()
     End Sub
 
+    ''' <summary>
+    ''' The example's data model, with its channel.
+    ''' </summary>
+    Protected Overrides Function CreateDataModel(ByVal aRtContext As MIDETRA.DTM.FDT.Runtime.CRTContext) As CDtmDataModel
+        Return New CExampleDataModel(aRtContext)
+    End Function
+
 End Class

@@ -172,7 +172,7 @@ Public Class CDtmGroup
     Get
       Select Case aNodeChildOption
         Case MIDETRA.DTM.GUI.Interface.NodeChildOption.Self
-          Return Me.HasEditableParameters(aUserLevel,  false)
+          Return MyBase.IsReadable(aUserLevel, False)
 
         ' Each child is asked with SelfAndOneChildLevel, and the first child that reports True
         ' ends the search. With no children, or with no match, control leaves the Select and the
@@ -188,7 +188,7 @@ Public Class CDtmGroup
           Next
 
         Case MIDETRA.DTM.GUI.Interface.NodeChildOption.SelfAndOneChildLevel
-          Return Me.HasEditableParameters(aUserLevel, true)
+          Return MyBase.IsReadable(aUserLevel, True)
       End Select
     End Get
   End Property
@@ -197,7 +197,7 @@ Public Class CDtmGroup
     Get
       Select Case aNodeChildOption
         Case MIDETRA.DTM.GUI.Interface.NodeChildOption.Self
-          Return MyBase.IsReadable(aUserLevel, false)
+          Return MyBase.HasEditableParameters(aUserLevel, False)
 
         ' Same child search as in HasReadParameters; the default False is returned when no child
         ' matches.
@@ -212,7 +212,7 @@ Public Class CDtmGroup
           Next
 
         Case MIDETRA.DTM.GUI.Interface.NodeChildOption.SelfAndOneChildLevel
-          Return MyBase.IsReadable(aUserLevel, true)
+          Return MyBase.HasEditableParameters(aUserLevel, True)
       End Select
     End Get
   End Property

@@ -978,7 +978,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
        ''' request other than None goes ahead.
        ''' </summary>
        Public Function DoSaveRequest(ByVal aRequestedBy As AutoSaveRequestLevels) As Boolean
-           Dim dtmConifg As CDtmConfigFile = CType(DtmMirror.Environment, CDtmConfigFile)
+           Dim dtmConifg As CDtmAppEnvironment = CType(DtmMirror.Environment, CDtmAppEnvironment)
            If dtmConifg IsNot Nothing Then
                Dim eAutoSaveRequest As AutoSaveRequestLevels = AutoSaveRequestLevels.None
                eAutoSaveRequest = CInt(dtmConifg.GetConfigValue("FDT.AutoSaveRequest", AutoSaveRequestLevels.None))

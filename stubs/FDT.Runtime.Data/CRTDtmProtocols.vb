@@ -26,10 +26,11 @@ Namespace MIDETRA.DTM.FDT.Runtime
     Public Class CRTDtmParameters
 
         ''' <summary>
-        ''' True if the semantic domain is one of the FDT application domains.
+        ''' True if the semantic domain is one of the FDT application domains (a name starting
+        ''' with "FDT", e.g. "FDT" or "FDT_HART").
         ''' </summary>
         Public Shared Function IsFDTApplicationDomain(ByVal aDomain As String) As Boolean
-            Throw New NotImplementedException()
+            Return aDomain IsNot Nothing AndAlso aDomain.StartsWith("FDT", StringComparison.Ordinal)
         End Function
 
     End Class

@@ -49,20 +49,55 @@ Namespace MIDETRA.DTM.FDT.Runtime
             End Get
         End Property
 
+        ''' <summary>
+        ''' The channel's settings: the attributes of its FDTChannel element besides id.
+        ''' </summary>
+        Private ReadOnly m_Settings As New System.Collections.Generic.Dictionary(Of String, String)
+
+        ''' <summary>
+        ''' The parameters as &lt;FDTChannel id="..." setting="..."&gt;&lt;FDTChannelType gatewayBusCategory="..."/&gt;&lt;/FDTChannel&gt;.
+        ''' </summary>
         Public Function CreateXML(ByVal aRTContext As CRTContext) As String
-            Throw New NotImplementedException()
+            Dim lDocument As New System.Xml.XmlDocument()
+            Dim lChannel As System.Xml.XmlElement = CType(lDocument.AppendChild(lDocument.CreateElement("FDTChannel")), System.Xml.XmlElement)
+            lChannel.SetAttribute("id", m_ChannelElement.Id)
+            For Each lSetting As System.Collections.Generic.KeyValuePair(Of String, String) In m_Settings
+                lChannel.SetAttribute(lSetting.Key, lSetting.Value)
+            Next
+            CType(lChannel.AppendChild(lDocument.CreateElement("FDTChannelType")), System.Xml.XmlElement).SetAttribute("gatewayBusCategory", m_ChannelTypeElement.GatewayBusCategory)
+            Return lDocument.OuterXml
         End Function
 
+        ''' <summary>
+        ''' Takes the settings from an FDTChannel document of this channel's id; False (nothing
+        ''' taken) for another channel or text that is no such document.
+        ''' </summary>
         Public Function ReadXML(ByVal aXmlDocument As String, ByVal aRTContext As CRTContext) As Boolean
-            Throw New NotImplementedException()
+            Dim lDocument As New System.Xml.XmlDocument()
+            Try
+                lDocument.LoadXml(aXmlDocument)
+            Catch ex As System.Xml.XmlException
+                Return False
+            End Try
+            Dim lChannel As System.Xml.XmlElement = lDocument.DocumentElement
+            If lChannel.LocalName <> "FDTChannel" OrElse lChannel.GetAttribute("id") <> m_ChannelElement.Id Then Return False
+            m_Settings.Clear()
+            For Each lAttribute As System.Xml.XmlAttribute In lChannel.Attributes
+                If lAttribute.Name <> "id" Then m_Settings(lAttribute.Name) = lAttribute.Value
+            Next
+            Return True
         End Function
 
+        ''' <summary>
+        ''' The parameters are kept as their XML under aKey + ".Parameters".
+        ''' </summary>
         Public Sub ReadFromPropBag(ByVal aPropBag As CRTPropertyBag, ByVal aKey As String)
-            Throw New NotImplementedException()
+            Dim lXml As Object = aPropBag.ReadProperty(aKey & ".Parameters", Nothing)
+            If lXml IsNot Nothing Then ReadXML(CStr(lXml), Nothing)
         End Sub
 
         Public Sub WriteToPropBag(ByVal aPropBag As CRTPropertyBag, ByVal aKey As String)
-            Throw New NotImplementedException()
+            aPropBag.WriteProperty(aKey & ".Parameters", CreateXML(Nothing))
         End Sub
 
     End Class

@@ -236,31 +236,89 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Return aPath & System.IO.Path.DirectorySeparatorChar
         End Function
 
+        ''' <summary>
+        ''' The namespace of the FDT data types, bound to the prefix "fdt".
+        ''' </summary>
+        Private Const FdtNamespaceURI As String = "x-schema:FDTDataTypesSchema.xml"
+
+        ''' <summary>
+        ''' The value as XML text (invariant numbers, "true"/"false", ISO dates); "" for Nothing.
+        ''' </summary>
         Public Function ValueToString(ByVal aValue As Object) As String
-            Throw New NotImplementedException()
-        End Function
-
-        Public Function AddElement(ByVal aName As String, ByVal aParent As System.Xml.XmlNode, Optional ByVal aNamespaceURI As String = Nothing) As System.Xml.XmlElement
-            Throw New NotImplementedException()
-        End Function
-
-        Public Function AddAttribute(ByVal aName As String, ByVal aValue As Object, ByVal aElement As System.Xml.XmlElement, Optional ByVal aNamespaceURI As String = Nothing) As System.Xml.XmlAttribute
-            Throw New NotImplementedException()
-        End Function
-
-        Public Function ReadAttribute(ByVal aName As String, ByVal aNode As System.Xml.XmlNode, Optional ByVal aNamespaceURI As String = Nothing) As String
-            Throw New NotImplementedException()
+            If aValue Is Nothing Then Return String.Empty
+            Select Case System.Type.GetTypeCode(aValue.GetType())
+                Case TypeCode.Boolean : Return System.Xml.XmlConvert.ToString(CBool(aValue))
+                Case TypeCode.Single : Return System.Xml.XmlConvert.ToString(CSng(aValue))
+                Case TypeCode.Double : Return System.Xml.XmlConvert.ToString(CDbl(aValue))
+                Case TypeCode.DateTime : Return System.Xml.XmlConvert.ToString(CDate(aValue), System.Xml.XmlDateTimeSerializationMode.RoundtripKind)
+            End Select
+            Return System.Convert.ToString(aValue, System.Globalization.CultureInfo.InvariantCulture)
         End Function
 
         ''' <summary>
-        ''' Callers pass False as aMustExist when they only test whether the node exists.
+        ''' Appends a child element; a name may carry its prefix ("fdt:NumberData"). Without a
+        ''' namespace the element takes its parent's.
         ''' </summary>
-        Public Function SelectSingleNode(ByVal aNode As System.Xml.XmlNode, ByVal aXPath As String, Optional ByVal aNamespaceManager As System.Xml.XmlNamespaceManager = Nothing, Optional ByVal aMustExist As Boolean = True) As System.Xml.XmlNode
-            Throw New NotImplementedException()
+        Public Function AddElement(ByVal aName As String, ByVal aParent As System.Xml.XmlNode, Optional ByVal aNamespaceURI As String = Nothing) As System.Xml.XmlElement
+            If aNamespaceURI Is Nothing Then aNamespaceURI = aParent.NamespaceURI
+            Dim lDocument As System.Xml.XmlDocument = If(aParent.OwnerDocument, CType(aParent, System.Xml.XmlDocument))
+            Dim lstrPrefix As String = String.Empty
+            Dim lnColon As Integer = aName.IndexOf(":"c)
+            If lnColon >= 0 Then
+                lstrPrefix = aName.Substring(0, lnColon)
+                aName = aName.Substring(lnColon + 1)
+            ElseIf aNamespaceURI <> String.Empty Then
+                lstrPrefix = aParent.GetPrefixOfNamespace(aNamespaceURI)
+            End If
+            Return CType(aParent.AppendChild(lDocument.CreateElement(lstrPrefix, aName, aNamespaceURI)), System.Xml.XmlElement)
         End Function
 
+        ''' <summary>
+        ''' Sets the attribute to the value's text (ValueToString), replacing one of the same name
+        ''' and namespace.
+        ''' </summary>
+        Public Function AddAttribute(ByVal aName As String, ByVal aValue As Object, ByVal aElement As System.Xml.XmlElement, Optional ByVal aNamespaceURI As String = Nothing) As System.Xml.XmlAttribute
+            If aNamespaceURI Is Nothing Then aNamespaceURI = String.Empty
+            Dim lAttribute As System.Xml.XmlAttribute = aElement.GetAttributeNode(aName, aNamespaceURI)
+            If lAttribute Is Nothing Then
+                Dim lstrPrefix As String = If(aNamespaceURI = String.Empty, String.Empty, aElement.GetPrefixOfNamespace(aNamespaceURI))
+                lAttribute = aElement.Attributes.Append(aElement.OwnerDocument.CreateAttribute(lstrPrefix, aName, aNamespaceURI))
+            End If
+            lAttribute.Value = ValueToString(aValue)
+            Return lAttribute
+        End Function
+
+        ''' <summary>
+        ''' The attribute's text, "" when the node has none. An attribute asked for in a namespace
+        ''' may also be written without one.
+        ''' </summary>
+        Public Function ReadAttribute(ByVal aName As String, ByVal aNode As System.Xml.XmlNode, Optional ByVal aNamespaceURI As String = Nothing) As String
+            Dim lAttribute As System.Xml.XmlAttribute = Nothing
+            If aNamespaceURI IsNot Nothing Then lAttribute = aNode.Attributes(aName, aNamespaceURI)
+            If lAttribute Is Nothing Then lAttribute = aNode.Attributes(aName, String.Empty)
+            If lAttribute Is Nothing Then Return String.Empty
+            Return lAttribute.Value
+        End Function
+
+        ''' <summary>
+        ''' Callers pass False as aMustExist when they only test whether the node exists. Without a
+        ''' namespace manager the fdt prefix is bound (GetFdtNamespaceManager); a missing node that
+        ''' must exist throws CRTXmlException.
+        ''' </summary>
+        Public Function SelectSingleNode(ByVal aNode As System.Xml.XmlNode, ByVal aXPath As String, Optional ByVal aNamespaceManager As System.Xml.XmlNamespaceManager = Nothing, Optional ByVal aMustExist As Boolean = True) As System.Xml.XmlNode
+            If aNamespaceManager Is Nothing Then aNamespaceManager = GetFdtNamespaceManager(If(aNode.OwnerDocument, CType(aNode, System.Xml.XmlDocument)))
+            Dim lNode As System.Xml.XmlNode = aNode.SelectSingleNode(aXPath, aNamespaceManager)
+            If lNode Is Nothing AndAlso aMustExist Then Throw New CRTXmlException(String.Format("Node '{0}' not found below '{1}'.", aXPath, aNode.Name), Nothing)
+            Return lNode
+        End Function
+
+        ''' <summary>
+        ''' A namespace manager of the document with the prefix fdt bound to the FDT data types.
+        ''' </summary>
         Public Function GetFdtNamespaceManager(ByVal aDocument As System.Xml.XmlDocument) As System.Xml.XmlNamespaceManager
-            Throw New NotImplementedException()
+            Dim lManager As New System.Xml.XmlNamespaceManager(aDocument.NameTable)
+            lManager.AddNamespace("fdt", FdtNamespaceURI)
+            Return lManager
         End Function
 
     End Class
@@ -301,11 +359,19 @@ Namespace MIDETRA.DTM.FDT.Runtime
             End Set
         End Property
 
-        Public ReadOnly Property DeviceDescriptor As String
+        ''' <summary>
+        ''' The device version: "ManufacturerId/DeviceTypeId/DeviceVersion".
+        ''' </summary>
+        Public Property DeviceDescriptor As String
             Get
-                Throw New NotImplementedException()
+                Return m_DeviceDescriptor
             End Get
+            Friend Set(ByVal value As String)
+                m_DeviceDescriptor = value
+            End Set
         End Property
+
+        Private m_DeviceDescriptor As String
 
         Public ReadOnly Property LanguageIds As Integer()
             Get
@@ -372,6 +438,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
             Dim firstVersion As RTDeviceVersionInfo = m_DeviceVersions(0)
             deviceInfo.DeviceName = firstVersion.Name
+            deviceInfo.DeviceDescriptor = firstVersion.ManufacturerId & "/" & firstVersion.DeviceTypeId & "/" & firstVersion.DeviceVersion
             deviceInfo.BusCategories = firstVersion.BusCategories
             If firstVersion.BusCategories Is Nothing Then
                 deviceInfo.BusCategoryObjects = Nothing

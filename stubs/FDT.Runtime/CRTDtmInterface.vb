@@ -91,11 +91,11 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Property
 
         ''' <summary>
-        ''' The FDT version that the frame speaks.
+        ''' The FDT version that the frame speaks: the frame stand-in speaks FDT 1.2.1.
         ''' </summary>
         Public ReadOnly Property DtmFdtVersion As CRTFdtVersionInfo
             Get
-                Throw New NotImplementedException()
+                Return CRTFdtVersionInfo.FdtVersion121
             End Get
         End Property
 
@@ -113,11 +113,14 @@ Namespace MIDETRA.DTM.FDT.Runtime
 #Region "Events and key operations"
 
         ''' <summary>
-        ''' The runtime's own handling after the overrides: StatusChanged and rtLanguageChanged need nothing more here.
+        ''' The runtime's own handling after the overrides: StatusChanged, rtLanguageChanged and ProjectOpen need nothing more here.
         ''' </summary>
         Public Overridable Sub DtmEvent(ByVal aEvent As RTDtmEventType, Optional ByVal aEventParameter As Object = Nothing)
             Select Case aEvent
-                Case RTDtmEventType.StatusChanged, RTDtmEventType.rtLanguageChanged
+                Case RTDtmEventType.StatusChanged, RTDtmEventType.rtLanguageChanged, RTDtmEventType.ProjectOpen, RTDtmEventType.FdtConfigurationLoaded
+                Case RTDtmEventType.FdtStateChanged
+                    ' The frame's new state is the event parameter.
+                    m_FdtState = CType(aEventParameter, RTDtmFdtState)
                 Case Else
                     Throw New NotImplementedException()
             End Select
@@ -159,8 +162,11 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Return True
         End Function
 
+        ''' <summary>
+        ''' The runtime itself has nothing against deleting the DTM.
+        ''' </summary>
         Protected Overridable Function IDtm_PrepareToDelete() As Boolean
-            Throw New NotImplementedException()
+            Return True
         End Function
 
         Protected Overridable Function IDtm_SetCommunication(ByVal communication As Jigfdt.Fdt100.IFdtCommunication) As Boolean
@@ -176,10 +182,16 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Sub
 
         ''' <summary>
-        ''' Called after a data set is loaded whose format id differs from the current one.
+        ''' Format id of the data sets that Save writes (under DATA_SET_FORMAT_KEY); a bag without one is of the older format "".
+        ''' </summary>
+        Private Const DataSetFormatId As String = "1.2"
+        Private Const DATA_SET_FORMAT_KEY As String = "RTDataSetFormatId"
+
+        ''' <summary>
+        ''' Called by Load, before the persist objects read the bag, when the bag's format id differs
+        ''' from the current one. The runtime itself has nothing to convert.
         ''' </summary>
         Protected Overridable Sub UpdateLoadedDataSet(ByVal aPropBag As CRTPropertyBag, ByVal aLoadedFormatId As String, ByVal aCurrentFormatId As String)
-            Throw New NotImplementedException()
         End Sub
 
         ''' <summary>
@@ -193,6 +205,14 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' The object that the DTM's GUIs connect to through remoting.
         ''' </summary>
         Protected MustOverride Function GetRemotingRoot() As MarshalByRefObject
+
+        ''' <summary>
+        ''' What a GUI in another application domain or process connects with: the remoting root
+        ''' (GetRemotingRoot), marshaled.
+        ''' </summary>
+        Public Function MarshalRemotingRoot() As System.Runtime.Remoting.ObjRef
+            Return System.Runtime.Remoting.RemotingServices.Marshal(GetRemotingRoot())
+        End Function
 
 #End Region
 
@@ -219,11 +239,60 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Dim result As Boolean = False
             Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), deviceType)
             Try
-                Dim versions As RTDeviceVersionInfo() = m_RtContext.DtmInformation.DeviceVersions
-                If versions Is Nothing OrElse versions.Length = 0 Then Throw New InvalidOperationException("The DTM information names no device version.")
-                Dim dtmInit As New CRTDtmInit(versions(0))
+                Dim dtmInit As CRTDtmInit = CreateDtmInit()
                 m_RtContext.DtmDataState.InitNew(dtmInit)
                 m_RtContext.DataModel.CreateDataModel(dtmInit)
+                SetFdtState(RTDtmFdtState.FDT_DTM_STATUS_INIT)
+                result = True
+            Catch ex As Exception
+                Tracer.ReportException(ex)
+            Finally
+                Tracer.LeaveMethod(result)
+            End Try
+            Return result
+        End Function
+
+        Private Function CreateDtmInit() As CRTDtmInit
+            Dim versions As RTDeviceVersionInfo() = m_RtContext.DtmInformation.DeviceVersions
+            If versions Is Nothing OrElse versions.Length = 0 Then Throw New InvalidOperationException("The DTM information names no device version.")
+            Return New CRTDtmInit(versions(0))
+        End Function
+
+        ''' <summary>
+        ''' Every persist object writes to the frame's bag, then the format id; the data set is persistent.
+        ''' </summary>
+        Private Function Fdt_Save(ByVal propertyBag As System.Collections.IDictionary) As Boolean Implements Jigfdt.Fdt100.IDtm.Save
+            Dim result As Boolean = False
+            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), propertyBag)
+            Try
+                Dim bag As New CRTPropertyBag(propertyBag)
+                m_RtContext.DtmDataState.WriteToPropBag(bag)
+                bag.WriteProperty(DATA_SET_FORMAT_KEY, DataSetFormatId)
+                m_RtContext.DtmDataState.DataPersistState = IRTPersist.RTDataPersistState.Persistent
+                result = True
+            Catch ex As Exception
+                Tracer.ReportException(ex)
+            Finally
+                Tracer.LeaveMethod(result)
+            End Try
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' Takes the place of InitNew: the data model is created, a bag of another format id goes
+        ''' through UpdateLoadedDataSet, every persist object reads the bag, then the state moves to
+        ''' FDT_DTM_STATUS_INIT.
+        ''' </summary>
+        Private Function Fdt_Load(ByVal propertyBag As System.Collections.IDictionary) As Boolean Implements Jigfdt.Fdt100.IDtm.Load
+            Dim result As Boolean = False
+            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), propertyBag)
+            Try
+                m_RtContext.DataModel.CreateDataModel(CreateDtmInit())
+                Dim bag As New CRTPropertyBag(propertyBag)
+                Dim loadedFormatId As String = CStr(bag.ReadProperty(DATA_SET_FORMAT_KEY, String.Empty))
+                If loadedFormatId <> DataSetFormatId Then UpdateLoadedDataSet(bag, loadedFormatId, DataSetFormatId)
+                m_RtContext.DtmDataState.ReadFromPropBag(bag)
+                m_RtContext.DtmDataState.DataPersistState = IRTPersist.RTDataPersistState.Persistent
                 SetFdtState(RTDtmFdtState.FDT_DTM_STATUS_INIT)
                 result = True
             Catch ex As Exception
@@ -265,6 +334,19 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Return result
         End Function
 
+        Private Function Fdt_PrepareToDelete() As Boolean Implements Jigfdt.Fdt100.IDtm.PrepareToDelete
+            Dim result As Boolean = False
+            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod())
+            Try
+                result = IDtm_PrepareToDelete()
+            Catch ex As Exception
+                Tracer.ReportException(ex)
+            Finally
+                Tracer.LeaveMethod(result)
+            End Try
+            Return result
+        End Function
+
 #End Region
 
     End Class
@@ -289,13 +371,19 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' </summary>
     Public Class CRTFdtVersionInfo
 
-        Public Shared ReadOnly FdtVersion121 As New CRTFdtVersionInfo()
+        Public Shared ReadOnly FdtVersion121 As New CRTFdtVersionInfo(New Version(1, 2, 1))
+
+        Private ReadOnly m_Version As Version
+
+        Private Sub New(ByVal aVersion As Version)
+            m_Version = aVersion
+        End Sub
 
         ''' <summary>
-        ''' True when this version includes the given one.
+        ''' True when this version includes the given one (is the same or later).
         ''' </summary>
         Public Function Includes(ByVal aVersion As CRTFdtVersionInfo) As Boolean
-            Throw New NotImplementedException()
+            Return m_Version >= aVersion.m_Version
         End Function
 
     End Class

@@ -16,8 +16,10 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' Invoke ids of the applications that were closed.
         ''' </summary>
         Public Class CRTTaskList
+            Public ReadOnly Property Tasks As New System.Collections.Generic.List(Of String)()
+
             Public Sub AddTask(ByVal aInvokeId As String)
-                Throw New NotImplementedException()
+                Tasks.Add(aInvokeId)
             End Sub
         End Class
 
@@ -50,14 +52,14 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
         Public Property LogErrorsMode As RTLogErrorsMode
 
-        Public ReadOnly Property AppClosedTasks As CRTTaskList
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        Public ReadOnly Property AppClosedTasks As New CRTTaskList()
 
+        ''' <summary>
+        ''' Asks the frame's container to save the data set; False without a container.
+        ''' </summary>
         Public Function SaveRequest(ByVal aSystemTag As String) As Boolean
-            Throw New NotImplementedException()
+            If m_FdtContainer Is Nothing Then Return False
+            Return m_FdtContainer.SaveRequest(aSystemTag)
         End Function
 
         Public Sub OnPrint(ByVal aSystemTag As String, ByVal aFunctionCall As String)

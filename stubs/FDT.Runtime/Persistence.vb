@@ -29,13 +29,24 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' </summary>
     Public Class CRTPropertyBag
 
-        Private ReadOnly m_Properties As New Hashtable()
+        Private ReadOnly m_Properties As IDictionary
+
+        Public Sub New()
+            Me.New(New Hashtable())
+        End Sub
+
+        ''' <summary>
+        ''' The values are kept in the frame's bag.
+        ''' </summary>
+        Friend Sub New(ByVal aProperties As IDictionary)
+            m_Properties = aProperties
+        End Sub
 
         ''' <summary>
         ''' The stored value, or aDefaultValue when the key is missing.
         ''' </summary>
         Public Function ReadProperty(ByVal aKey As String, ByVal aDefaultValue As Object) As Object
-            If m_Properties.ContainsKey(aKey) Then Return m_Properties(aKey)
+            If m_Properties.Contains(aKey) Then Return m_Properties(aKey)
             Return aDefaultValue
         End Function
 
@@ -44,7 +55,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Sub
 
         Public Function Contains(ByVal aKey As String) As Boolean
-            Return m_Properties.ContainsKey(aKey)
+            Return m_Properties.Contains(aKey)
         End Function
 
     End Class
@@ -112,6 +123,21 @@ Namespace MIDETRA.DTM.FDT.Runtime
         Friend Sub InitNew(ByVal aDtmInit As CRTDtmInit)
             For Each persistObject As IRTPersist In m_PersistObjects.ToArray()
                 persistObject.InitNew(aDtmInit)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Load and Save: every registered object reads or writes the bag, in the order they were registered.
+        ''' </summary>
+        Friend Sub ReadFromPropBag(ByVal aPropBag As CRTPropertyBag)
+            For Each persistObject As IRTPersist In m_PersistObjects.ToArray()
+                persistObject.ReadFromPropBag(aPropBag)
+            Next
+        End Sub
+
+        Friend Sub WriteToPropBag(ByVal aPropBag As CRTPropertyBag)
+            For Each persistObject As IRTPersist In m_PersistObjects.ToArray()
+                persistObject.WriteToPropBag(aPropBag)
             Next
         End Sub
 

@@ -13,6 +13,16 @@ Namespace FrameStandIn
             ErrorLog.Add(errorMessage)
         End Sub
 
+        ''' <summary>
+        ''' The system tags of the DTMs that asked for a save, in order; the frame saves (True).
+        ''' </summary>
+        Public ReadOnly Property SaveRequests As New List(Of String)()
+
+        Private Function SaveRequest(ByVal systemTag As String) As Boolean Implements Jigfdt.Fdt100.IFdtContainer.SaveRequest
+            SaveRequests.Add(systemTag)
+            Return True
+        End Function
+
     End Class
 
 End Namespace

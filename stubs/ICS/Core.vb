@@ -108,8 +108,15 @@ Namespace ICS.Libraries.Core
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' Stores the text converted to the data type (invariant culture). Text that does not
+        ''' convert leaves the variant empty and gives ENUM_NOT_FOUND: it may be the display name
+        ''' of an enumeration entry, which only the parameter knows.
+        ''' </summary>
         Public Function SetConvertValue(ByVal astrValue As String) As eConvertValue
-            Throw New NotImplementedException()
+            SetValue(astrValue)
+            If m_Value Is Nothing Then Return eConvertValue.ENUM_NOT_FOUND
+            Return eConvertValue.Ok
         End Function
 
         Private Shared Function ConvertTo(ByVal aValue As Object, ByVal aDataType As System.TypeCode) As Object

@@ -11,6 +11,10 @@ Namespace ICS.Libraries.ProcessModel
     ''' A condition that selects process objects.
     ''' </summary>
     Public Interface IProcessObjectSelectCondition
+        ''' <summary>
+        ''' True when the condition selects the tag (the mirror's SelectParameters asks it).
+        ''' </summary>
+        Function IsSelected(ByVal aTag As CProcessTag) As Boolean
     End Interface
 
     ''' <summary>
@@ -86,6 +90,10 @@ Namespace ICS.Libraries.ProcessModel
             m_Names = astrNames
         End Sub
 
+        Public Function IsSelected(ByVal aTag As CProcessTag) As Boolean Implements IProcessObjectSelectCondition.IsSelected
+            Throw New NotImplementedException()
+        End Function
+
     End Class
 
     ''' <summary>
@@ -93,6 +101,10 @@ Namespace ICS.Libraries.ProcessModel
     ''' </summary>
     Public Class CSelectConditionSet
         Implements IProcessObjectSelectCondition
+
+        Public Function IsSelected(ByVal aTag As CProcessTag) As Boolean Implements IProcessObjectSelectCondition.IsSelected
+            Throw New NotImplementedException()
+        End Function
     End Class
 
     ''' <summary>
@@ -112,6 +124,15 @@ Namespace ICS.Libraries.ProcessModel
         Public Sub New(ByVal astrClient As String)
             m_Client = astrClient
         End Sub
+
+        ''' <summary>
+        ''' The client's key; histories are matched by it.
+        ''' </summary>
+        Friend ReadOnly Property Client() As String
+            Get
+                Return m_Client
+            End Get
+        End Property
 
         ''' <summary>
         ''' The originator this client's history is linked to.
@@ -149,6 +170,11 @@ Namespace ICS.Libraries.ProcessModel
         ''' </summary>
         Friend m_Value As CProcessValue
 
+        ''' <summary>
+        ''' True once a client changed the value (CParameter.SetValueModified).
+        ''' </summary>
+        Friend m_bModified As Boolean
+
         Public ReadOnly Property Value() As CProcessValue
             Get
                 Return m_Value
@@ -182,6 +208,7 @@ Namespace ICS.Libraries.ProcessModel
     ''' A node of the group tree.
     ''' </summary>
     Public MustInherit Class CProcessGroup
+        Inherits MarshalByRefObject
 
         Friend m_Id As String
         Friend m_Parent As CProcessGroup
@@ -224,9 +251,29 @@ Namespace ICS.Libraries.ProcessModel
     ''' The mirror of the process values held by a server.
     ''' </summary>
     Public MustInherit Class CProcessMirror
+        Implements IProcessHistory
+
+        Private ReadOnly m_Originators As New System.Collections.Generic.List(Of IHistoryOriginator)
+        ''' <summary>
+        ''' Per client key: each tag the client changed, with its value and modified flag from
+        ''' before the client's first change.
+        ''' </summary>
+        Private ReadOnly m_History As New System.Collections.Generic.Dictionary(Of String, System.Collections.Generic.Dictionary(Of CProcessTag, System.Tuple(Of CProcessValue, Boolean)))
 
         Public Sub RegisterOriginator(ByVal aOriginator As IHistoryOriginator)
-            Throw New NotImplementedException()
+            m_Originators.Add(aOriginator)
+        End Sub
+
+        ''' <summary>
+        ''' Called before the client changes the tag; only the state before its first change is kept.
+        ''' </summary>
+        Friend Sub RecordHistory(ByVal astrClient As String, ByVal aTag As CProcessTag)
+            Dim lTags As System.Collections.Generic.Dictionary(Of CProcessTag, System.Tuple(Of CProcessValue, Boolean)) = Nothing
+            If Not m_History.TryGetValue(astrClient, lTags) Then
+                lTags = New System.Collections.Generic.Dictionary(Of CProcessTag, System.Tuple(Of CProcessValue, Boolean))
+                m_History(astrClient) = lTags
+            End If
+            If Not lTags.ContainsKey(aTag) Then lTags(aTag) = System.Tuple.Create(aTag.m_Value, aTag.m_bModified)
         End Sub
 
         ''' <summary>
@@ -234,7 +281,22 @@ Namespace ICS.Libraries.ProcessModel
         ''' all objects).
         ''' </summary>
         Public Sub ClearHistory(ByVal aOriginator As IHistoryLinkOriginator, ByVal aCondition As IProcessObjectSelectCondition)
-            Throw New NotImplementedException()
+            If aCondition IsNot Nothing Then Throw New NotImplementedException()
+            m_History.Remove(CType(aOriginator, CProcessHistoryClient).Client)
+        End Sub
+
+        ''' <summary>
+        ''' Puts back every tag the originator changed as it was before, then drops its history.
+        ''' </summary>
+        Protected Sub RestoreHistory(ByVal aOriginator As IHistoryLinkOriginator)
+            Dim lstrClient As String = CType(aOriginator, CProcessHistoryClient).Client
+            Dim lTags As System.Collections.Generic.Dictionary(Of CProcessTag, System.Tuple(Of CProcessValue, Boolean)) = Nothing
+            If Not m_History.TryGetValue(lstrClient, lTags) Then Return
+            For Each lEntry As System.Collections.Generic.KeyValuePair(Of CProcessTag, System.Tuple(Of CProcessValue, Boolean)) In lTags
+                lEntry.Key.m_Value = lEntry.Value.Item1
+                lEntry.Key.m_bModified = lEntry.Value.Item2
+            Next
+            m_History.Remove(lstrClient)
         End Sub
 
     End Class
@@ -250,8 +312,13 @@ Namespace ICS.Libraries.ProcessModel
         ''' </summary>
         Public Shared ReadOnly MainServerId As System.Guid = System.Guid.Empty
 
+        ''' <summary>
+        ''' The sub servers started from this server.
+        ''' </summary>
+        Friend ReadOnly m_SubServers As New System.Collections.Generic.List(Of CProcessTransServer)
+
         Public Function GetSubServers() As CProcessTransServer()
-            Throw New NotImplementedException()
+            Return m_SubServers.ToArray()
         End Function
 
     End Class
@@ -280,6 +347,19 @@ Namespace ICS.Libraries.ProcessModel
         Protected Sub New(ByVal aTrigger As CProcessTrigger)
             m_Id = aTrigger.m_Id
         End Sub
+
+        Friend ReadOnly Property Id() As String
+            Get
+                Return m_Id
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Processes the trigger with no trigger blocking it.
+        ''' </summary>
+        Friend Function DoProcess() As eResult
+            Return Process(New String() {})
+        End Function
 
         ''' <summary>
         ''' Processes the event; aBlockList names the triggers that block it.

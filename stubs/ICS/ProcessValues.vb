@@ -184,10 +184,14 @@ Namespace ICS.Libraries.ProcessModel
         End Sub
 
         ''' <summary>
-        ''' The key as text (for a block key, the name under which its parameters persist).
+        ''' The key as text: its given parts joined by "." (for a block key, the name under which its parameters persist).
         ''' </summary>
         Public Overrides Function ToString() As String
-            Throw New NotImplementedException()
+            Dim lParts As New System.Collections.Generic.List(Of String)
+            For Each lstrPart As String In New String() {m_Owner, m_Block, m_Tag}
+                If Not String.IsNullOrEmpty(lstrPart) Then lParts.Add(lstrPart)
+            Next
+            Return String.Join(".", lParts.ToArray())
         End Function
 
     End Class

@@ -9,6 +9,10 @@ Namespace Jigfdt.Fdt100
         ''' An error message of the DTM with the given system tag, for the frame's error log.
         ''' </summary>
         Sub OnErrorMessage(ByVal systemTag As String, ByVal errorMessage As String)
+        ''' <summary>
+        ''' The DTM with the given system tag asks the frame to save its data set; True when saved.
+        ''' </summary>
+        Function SaveRequest(ByVal systemTag As String) As Boolean
     End Interface
 
     ''' <summary>
@@ -19,6 +23,13 @@ Namespace Jigfdt.Fdt100
         Function InitNew(ByVal deviceType As String) As Boolean
         Function SetLanguage(ByVal languageId As Integer) As Boolean
         Function ReleaseEnvironment() As Boolean
+        ''' <summary>
+        ''' Save and Load of the instance data set on the frame's property bag (the named values
+        ''' the frame keeps with its project); Load takes the place of InitNew.
+        ''' </summary>
+        Function Save(ByVal propertyBag As System.Collections.IDictionary) As Boolean
+        Function Load(ByVal propertyBag As System.Collections.IDictionary) As Boolean
+        Function PrepareToDelete() As Boolean
     End Interface
 
     ''' <summary>

@@ -16,7 +16,12 @@ Namespace MIDETRA.DTM.Remoting
         ''' Resolves aInterface to the object that implements aType behind it.
         ''' </summary>
         Public Shared Function GetSourceInterface(ByVal aInterface As Object, ByVal aType As System.Type) As Object
-            Throw New NotImplementedException()
+            ' A stub handed back by a GUI arrives here as the server's stub itself.
+            If TypeOf aInterface Is CRemoteStub Then
+                Dim lSource As Object = CType(aInterface, CRemoteStub).DispatchInterface
+                If aType.IsInstanceOfType(lSource) Then Return lSource
+            End If
+            Return aInterface
         End Function
 
     End Class
@@ -42,8 +47,8 @@ Namespace MIDETRA.DTM.Remoting
                 m_Creator = aCreator
             End Sub
 
-            Private m_Type As System.Type
-            Private m_Creator As DCreator
+            Friend ReadOnly m_Type As System.Type
+            Friend ReadOnly m_Creator As DCreator
         End Class
 
         ''' <summary>
@@ -60,9 +65,28 @@ Namespace MIDETRA.DTM.Remoting
         ''' </summary>
         Protected ReadOnly Property ChannelId() As String
             Get
-                Throw New NotImplementedException()
+                ' A stub handed out first is reached under its own object URI.
+                If m_ChannelId Is Nothing Then m_ChannelId = System.Runtime.Remoting.RemotingServices.GetObjectUri(Me)
+                Return m_ChannelId
             End Get
         End Property
+
+        Private m_ChannelId As String
+
+        ''' <summary>
+        ''' The stub that the creator table makes from astrArgs for the sub-object of interface
+        ''' aType, on this stub's channel; Nothing when the table has no entry for aType.
+        ''' </summary>
+        Public Function CreateStub(ByVal aType As System.Type, ByVal ParamArray astrArgs() As String) As CRemoteStub
+            For Each lItem As TItem In CreatorTable
+                If lItem.m_Type Is aType Then
+                    Dim lStub As CRemoteStub = lItem.m_Creator(astrArgs)
+                    If lStub IsNot Nothing Then lStub.m_ChannelId = ChannelId
+                    Return lStub
+                End If
+            Next
+            Return Nothing
+        End Function
 
     End Class
 
@@ -122,8 +146,19 @@ Namespace MIDETRA.DTM.Remoting
         Private Sub New()
         End Sub
 
+        Private Shared s_bStarted As Boolean
+
+        ''' <summary>
+        ''' True once a connection point has started server remoting.
+        ''' </summary>
+        Public Shared ReadOnly Property Started() As Boolean
+            Get
+                Return s_bStarted
+            End Get
+        End Property
+
         Public Shared Sub startServerRemoting()
-            Throw New NotImplementedException()
+            s_bStarted = True
         End Sub
     End Class
 

@@ -13,8 +13,12 @@ Namespace MIDETRA.DTM.Model.DataModel
     ''' </summary>
     Public Class CLabelFormatter
 
+        ''' <summary>
+        ''' The text, followed by the help text in brackets when there is one.
+        ''' </summary>
         Public Function BuildLabel(ByVal astrText As String, ByVal astrHelp As String) As String
-            Throw New NotImplementedException()
+            If String.IsNullOrEmpty(astrHelp) Then Return astrText
+            Return astrText & " [" & astrHelp & "]"
         End Function
     End Class
 
@@ -63,9 +67,12 @@ Namespace MIDETRA.DTM.Model.DataModel
             Next
         End Sub
 
+        ''' <summary>
+        ''' The block's key: its name, without owner and tag.
+        ''' </summary>
         Public ReadOnly Property Key() As Global.ICS.Libraries.ProcessModel.CProcessKey
             Get
-                Throw New NotImplementedException()
+                Return New Global.ICS.Libraries.ProcessModel.CProcessKey(Nothing, m_Name, Nothing)
             End Get
         End Property
 

@@ -31,8 +31,10 @@ Namespace MIDETRA.DTM.Model.DataModel
             If aParent IsNot Nothing Then aParent.m_Children.Add(Me)
             For Each lNode As System.Xml.XmlElement In aDesc.SelectNodes("Parameter|Separator")
                 Dim lItem As CGroupItem = CreateGroupItem()
+                lItem.m_Desc = lNode
                 If lNode.Name = "Separator" Then
                     lItem.m_Separator = CreateSeparator(lNode.GetAttribute("Name"))
+                    lItem.m_Separator.m_strText = lNode.GetAttribute("Text")
                 Else
                     If Not aParameters.TryGetValue(lNode.GetAttribute("Name"), lItem.m_Parameter) Then Continue For
                 End If
@@ -77,12 +79,15 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The item of the parameter (by its Name); Nothing when the group has none.
+        ''' </summary>
         Public Function GetItemOfParameter(ByVal astrParameterName As String) As CGroupItem
-            Throw New NotImplementedException()
+            Return m_Items.Find(Function(aItem As CGroupItem) aItem.IsParameter AndAlso aItem.m_Parameter.Name = astrParameterName)
         End Function
 
         Public Function GetItemOfSeparator(ByVal astrSeparatorName As String) As CGroupItem
-            Throw New NotImplementedException()
+            Return m_Items.Find(Function(aItem As CGroupItem) aItem.IsSeparator AndAlso aItem.m_Separator.Name = astrSeparatorName)
         End Function
 
 #End Region
@@ -97,7 +102,7 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         Public ReadOnly Property Text() As String
             Get
-                Throw New NotImplementedException()
+                Return GetPropertyString("Name")
             End Get
         End Property
 
@@ -113,33 +118,51 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The attribute of the group's description, a text reference translated.
+        ''' </summary>
         Public Function GetPropertyString(ByVal astrProperty As String) As String
-            Throw New NotImplementedException()
+            Return CType(m_GlobalData, Global.MIDETRA.DTM.Model.DataServer.CMirror).Translate(m_Desc.GetAttribute(astrProperty))
         End Function
 
+        ''' <summary>
+        ''' The attribute of the description of the item with that key; "" when there is none.
+        ''' </summary>
         Public Function GetPropertyString(ByVal astrItemKey As String, ByVal astrProperty As String) As String
-            Throw New NotImplementedException()
+            Dim lItem As CGroupItem = m_Items.Find(Function(aItem As CGroupItem) aItem.Key = astrItemKey)
+            If lItem Is Nothing Then Return String.Empty
+            Return CType(m_GlobalData, Global.MIDETRA.DTM.Model.DataServer.CMirror).Translate(lItem.m_Desc.GetAttribute(astrProperty))
         End Function
 
+        ''' <summary>
+        ''' A dependency of the group: the attribute of that name ("" when absent).
+        ''' </summary>
         Public Function GetStringDepend(ByVal astrName As String) As String
-            Throw New NotImplementedException()
+            Return m_Desc.GetAttribute(astrName)
         End Function
 
         Public Function IsControl(ByVal astrName As String) As Boolean
-            Throw New NotImplementedException()
+            Return m_Desc.HasAttribute(astrName)
         End Function
 
+        ''' <summary>
+        ''' The private function that the attribute of that name names; Nothing without it.
+        ''' </summary>
         Public Function GetExternalControlDepend(ByVal astrName As String) As Global.MIDETRA.DTM.Model.PrivateFunctions.CFunctionDepend
-            Throw New NotImplementedException()
+            If Not m_Desc.HasAttribute(astrName) Then Return Nothing
+            Return New Global.MIDETRA.DTM.Model.PrivateFunctions.CFunctionDepend(m_Desc.GetAttribute(astrName))
         End Function
 
         Public Function GetPersistentValue(ByVal astrParameterName As String) As String
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The mirror's application environment.
+        ''' </summary>
         Public ReadOnly Property Environment() As CAppEnvironment
             Get
-                Throw New NotImplementedException()
+                Return CType(CType(m_GlobalData, Global.MIDETRA.DTM.Model.DataServer.CMirror).Environment, CAppEnvironment)
             End Get
         End Property
 
@@ -159,20 +182,33 @@ Namespace MIDETRA.DTM.Model.DataModel
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' True when an item of the group, or with abCheckChildren of a child group, is readable.
+        ''' </summary>
         Public Function IsReadable(ByVal anUserLevel As Integer, ByVal abCheckChildren As Boolean) As Boolean
-            Throw New NotImplementedException()
+            Return AnyItem(abCheckChildren, Function(aItem As CGroupItem) aItem.IsReadable(anUserLevel))
         End Function
 
         Public Function IsWriteable(ByVal anUserLevel As Integer, ByVal abCheckChildren As Boolean) As Boolean
-            Throw New NotImplementedException()
+            Return AnyItem(abCheckChildren, Function(aItem As CGroupItem) aItem.IsParameter AndAlso aItem.m_Parameter.IsWriteable)
         End Function
 
         Public Function IsPrintable(ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
+            Return AnyItem(False, Function(aItem As CGroupItem) aItem.IsPrintable(anUserLevel))
         End Function
 
         Public Function HasEditableParameters(ByVal anUserLevel As Integer, ByVal abCheckChildren As Boolean) As Boolean
-            Throw New NotImplementedException()
+            Return AnyItem(abCheckChildren, Function(aItem As CGroupItem) aItem.IsEditable(anUserLevel))
+        End Function
+
+        Private Function AnyItem(ByVal abCheckChildren As Boolean, ByVal aTest As System.Predicate(Of CGroupItem)) As Boolean
+            If m_Items.Exists(aTest) Then Return True
+            If abCheckChildren Then
+                For Each lChild As CGroup In m_Children
+                    If lChild.AnyItem(False, aTest) Then Return True
+                Next
+            End If
+            Return False
         End Function
 
         Public ReadOnly Property IsInvalid() As Boolean
@@ -215,6 +251,7 @@ Namespace MIDETRA.DTM.Model.DataModel
         Private m_Accessor As IGroupItemAccessor
         Friend m_Parameter As CParameter
         Friend m_Separator As CSeparator
+        Friend m_Desc As System.Xml.XmlElement
 
         Public Sub New(ByVal aAccessor As IGroupItemAccessor)
             MyBase.New()
@@ -240,9 +277,12 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The name the group's description gives the item ("Block.Name" or the separator's).
+        ''' </summary>
         Public ReadOnly Property Key() As String
             Get
-                Throw New NotImplementedException()
+                Return m_Desc.GetAttribute("Name")
             End Get
         End Property
 
@@ -291,16 +331,19 @@ Namespace MIDETRA.DTM.Model.DataModel
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' A writeable parameter is editable, a parameter readable and printable; a separator none.
+        ''' </summary>
         Public Function IsEditable(ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
+            Return IsParameter AndAlso m_Parameter.IsWriteable
         End Function
 
         Public Function IsReadable(ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
+            Return IsParameter AndAlso m_Parameter.IsReadable
         End Function
 
         Public Function IsPrintable(ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
+            Return IsParameter
         End Function
     End Class
 
@@ -310,6 +353,7 @@ Namespace MIDETRA.DTM.Model.DataModel
     Public Class CSeparator
 
         Private m_Name As String
+        Friend m_strText As String
         Protected m_GlobalData As IMirrorGlobalData
 
         Public Sub New(ByVal astrName As String, ByVal aGlobalData As IMirrorGlobalData)
@@ -321,6 +365,7 @@ Namespace MIDETRA.DTM.Model.DataModel
         Protected Sub New(ByVal aSeparator As CSeparator, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider)
             MyBase.New()
             m_Name = aSeparator.m_Name
+            m_strText = aSeparator.m_strText
             m_GlobalData = aSeparator.m_GlobalData
         End Sub
 
@@ -334,18 +379,22 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The separator's Text from the group's description, a text reference translated.
+        ''' </summary>
         Public ReadOnly Property Label() As String
             Get
-                Throw New NotImplementedException()
+                Return CType(m_GlobalData, Global.MIDETRA.DTM.Model.DataServer.CMirror).Translate(m_strText)
             End Get
         End Property
 
         ''' <summary>
-        ''' Text of the separator for the given navigation node.
+        ''' Text of the separator for the given navigation node: its tooltip there.
         ''' </summary>
         Public ReadOnly Property Item(ByVal aNode As Global.MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode) As String
             Get
-                Throw New NotImplementedException()
+                If aNode Is Nothing Then Return String.Empty
+                Return aNode.SeparatorToolTipText(m_Name)
             End Get
         End Property
     End Class

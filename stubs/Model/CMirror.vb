@@ -85,6 +85,7 @@ Namespace MIDETRA.DTM.Model.DataServer
         ''' command's Request or Response through CreateIComParameter.
         ''' </summary>
         Friend Sub Load(ByVal aDatabase As CTrovisModelDatabase)
+            m_Database = aDatabase
             For Each lDesc As System.Xml.XmlElement In aDatabase.Document.SelectNodes("/DataModel/Blocks/Block")
                 Dim lBlock As Global.MIDETRA.DTM.Model.DataModel.CBlock = CType(CreateBlock(), Global.MIDETRA.DTM.Model.DataModel.CBlock)
                 lBlock.Load(lDesc)
@@ -130,16 +131,28 @@ Namespace MIDETRA.DTM.Model.DataServer
 
         Public ReadOnly Property LabelFormatter() As Global.MIDETRA.DTM.Model.DataModel.CLabelFormatter Implements Global.MIDETRA.DTM.Model.DataModel.IMirrorGlobalData.LabelFormatter
             Get
-                Throw New NotImplementedException()
+                Return m_LabelFormatter
             End Get
         End Property
+
+        Private ReadOnly m_LabelFormatter As New Global.MIDETRA.DTM.Model.DataModel.CLabelFormatter
+        Private m_Database As CTrovisModelDatabase
+
+        ''' <summary>
+        ''' The dictionary text of a text reference ("@Key"); any other text as it is.
+        ''' </summary>
+        Friend Function Translate(ByVal astrText As String) As String
+            Dim lstrKey As String = Nothing
+            If Global.MIDETRA.DTM.Model.DataModel.CTrovisLanguageTable.IsTextRef(astrText, lstrKey) Then Return GetDictonaryText(lstrKey)
+            Return astrText
+        End Function
 
         ''' <summary>
         ''' The application environment of the mirror (a CAppEnvironment of the host).
         ''' </summary>
         Public ReadOnly Property Environment() As Object
             Get
-                Throw New NotImplementedException()
+                Return m_Server.Environment
             End Get
         End Property
 
@@ -149,15 +162,14 @@ Namespace MIDETRA.DTM.Model.DataServer
             End Get
         End Property
 
-        Public ReadOnly Property CallContext() As Global.MIDETRA.DTM.Model.DataModel.CCallContext
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        Public ReadOnly Property CallContext() As Global.MIDETRA.DTM.Model.DataModel.CCallContext = New Global.MIDETRA.DTM.Model.DataModel.CCallContext()
 
+        ''' <summary>
+        ''' The mirror keeps the parameter history itself.
+        ''' </summary>
         Public ReadOnly Property ParamHistory() As Global.ICS.Libraries.ProcessModel.IProcessHistory
             Get
-                Throw New NotImplementedException()
+                Return Me
             End Get
         End Property
 
@@ -167,18 +179,14 @@ Namespace MIDETRA.DTM.Model.DataServer
             End Get
         End Property
 
+        ''' <summary>
+        ''' The roles rank from User (level 0) up to Administrator.
+        ''' </summary>
         Public Sub SetUserLevelFromUserRole(ByVal aUserRole As Global.MIDETRA.DTM.GUI.Interface.UserRoleStates)
-            Throw New NotImplementedException()
+            m_nUserLevel = CInt(aUserRole)
         End Sub
 
         Public Property SuppressValidation() As Boolean
-            Get
-                Throw New NotImplementedException()
-            End Get
-            Set(ByVal Value As Boolean)
-                Throw New NotImplementedException()
-            End Set
-        End Property
 
         ''' <summary>
         ''' The instance's system tag and device name, as SetInstanceInfo keeps them.
@@ -219,13 +227,13 @@ Namespace MIDETRA.DTM.Model.DataServer
         End Function
 
         ''' <summary>
-        ''' The texts of a multi-text key from the given dictionary, one per line; the key itself
-        ''' when the dictionary does not hold it.
+        ''' The texts of a multi-text key from the given dictionary, one per line; empty when the
+        ''' dictionary does not hold it.
         ''' </summary>
         Public Shared Function GetAllDictonaryText(ByVal aDictionary As Global.ICS.Libraries.Core.CLanguageTable, ByVal astrKey As String) As String
             Dim lTexts As System.Collections.Generic.List(Of String) = Nothing
             If aDictionary IsNot Nothing Then lTexts = aDictionary.GetTexts(astrKey)
-            If lTexts Is Nothing Then Return astrKey
+            If lTexts Is Nothing Then Return String.Empty
             Return String.Join(System.Environment.NewLine, lTexts.ToArray())
         End Function
 
@@ -256,16 +264,45 @@ Namespace MIDETRA.DTM.Model.DataServer
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The block parameters that the condition selects, in the description's order.
+        ''' </summary>
         Public Function SelectParameters(ByVal aCondition As Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition) As Global.ICS.Libraries.ProcessModel.CProcessTagList
-            Throw New NotImplementedException()
+            Return SelectTags(aCondition, Nothing)
         End Function
 
+        ''' <summary>
+        ''' Like SelectParameters, narrowed to the parameters that a Read command of the
+        ''' description receives, i.e. that can be read from the device.
+        ''' </summary>
         Public Function SelectReadableParameters(ByVal aCondition As Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition) As Global.ICS.Libraries.ProcessModel.CProcessTagList
-            Throw New NotImplementedException()
+            Dim lReadable As New System.Collections.Generic.HashSet(Of String)
+            For Each lParameter As System.Xml.XmlElement In m_Database.Document.SelectNodes("/DataModel/Commands/Command[@Access='Read']/Response/Parameter")
+                lReadable.Add(lParameter.GetAttribute("Name"))
+            Next
+            Return SelectTags(aCondition, lReadable)
         End Function
 
+        ''' <summary>
+        ''' aNames (when given) holds the "Block.Name" of the parameters that may be selected.
+        ''' </summary>
+        Private Function SelectTags(ByVal aCondition As Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition, ByVal aNames As System.Collections.Generic.HashSet(Of String)) As Global.ICS.Libraries.ProcessModel.CProcessTagList
+            Dim lTags As New Global.ICS.Libraries.ProcessModel.CProcessTagList
+            For Each lBlock As Global.MIDETRA.DTM.Model.DataModel.CBlock In m_Blocks
+                For lIndex As Integer = 0 To lBlock.Tags.Count - 1
+                    Dim lParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter = CType(lBlock.Tags(lIndex), Global.MIDETRA.DTM.Model.DataModel.CParameter)
+                    If aCondition.IsSelected(lParameter) AndAlso (aNames Is Nothing OrElse aNames.Contains(lBlock.Name & "." & lParameter.Name)) Then lTags.Add(lParameter)
+                Next
+            Next
+            Return lTags
+        End Function
+
+        ''' <summary>
+        ''' Both comparisons, with the offline data and with the device, take the parameters saved
+        ''' with the data set (not NonPersistent).
+        ''' </summary>
         Public Function GetCompareCondition(ByVal aCompare As Global.MIDETRA.DTM.Model.DataModel.CParameter.eCompare) As Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition
-            Throw New NotImplementedException()
+            Return New Global.MIDETRA.DTM.Model.DataModel.CParameterCondition(Function(aParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter) Not aParameter.IsNonPersistent)
         End Function
 
         ''' <summary>
@@ -281,9 +318,18 @@ Namespace MIDETRA.DTM.Model.DataServer
             Return m_RootGroup
         End Function
 
+        ''' <summary>
+        ''' The main table that the version's _MAIN column names; Nothing when there is none.
+        ''' </summary>
         Public ReadOnly Property MainDependTable() As Global.MIDETRA.DTM.Model.DataModel.CMainDependTable
             Get
-                Throw New NotImplementedException()
+                If m_Database Is Nothing Then Return Nothing
+                Dim lVersion As Global.MIDETRA.DTM.Model.DataModel.CTrovisVersionTable = m_Database.Database.GetThisVersionTable()
+                Dim lstrName As String = Nothing
+                If lVersion Is Nothing OrElse Not lVersion.GetVersionString("_MAIN", lstrName) Then Return Nothing
+                Dim lTable As New Global.MIDETRA.DTM.Model.DataModel.CMainDependTable(Me)
+                If Not lTable.TryOpen(m_Database, lstrName) Then Return Nothing
+                Return lTable
             End Get
         End Property
 
@@ -293,17 +339,45 @@ Namespace MIDETRA.DTM.Model.DataServer
             End Get
         End Property
 
+        ''' <summary>
+        ''' Brings the mirrors of the sub-servers in line after a wholesale change (a load); no
+        ''' sub-server is started from this mirror, so there is nothing to bring in line.
+        ''' </summary>
         Public Sub Synchronize(ByVal abForce As Boolean, ByVal abNotify As Boolean)
-            Throw New NotImplementedException()
         End Sub
 
+        ''' <summary>
+        ''' Waits until the tags' references are resolved; Load resolves them (parameters by
+        ''' "Block.Name"), so nothing is pending.
+        ''' </summary>
         Public Sub ResolveTagsWait()
-            Throw New NotImplementedException()
         End Sub
 
+        ''' <summary>
+        ''' True when a parameter holds a modified value that the last validation found invalid.
+        ''' </summary>
         Public Function IsInvalidModified(ByVal abCheckAll As Boolean) As Boolean
-            Throw New NotImplementedException()
+            For Each lParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter In m_Parameters.Values
+                If lParameter.IsInvalidModified Then Return True
+            Next
+            Return False
         End Function
+
+        ''' <summary>
+        ''' Validates every parameter (CTransServer.DoGlobalValidate).
+        ''' </summary>
+        Friend Sub ValidateAll()
+            For Each lParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter In m_Parameters.Values
+                lParameter.Validate()
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' A parameter's value changed: the server processes its update triggers.
+        ''' </summary>
+        Friend Sub OnParameterChanged()
+            m_Server.ProcessGlobalUpdates()
+        End Sub
 
         Public Function GetDeviceDiagnosisState() As Integer
             Throw New NotImplementedException()
@@ -314,7 +388,7 @@ Namespace MIDETRA.DTM.Model.DataServer
 #Region " History "
 
         Public Sub RestoreFromHistory(ByVal aOriginator As Global.ICS.Libraries.ProcessModel.IHistoryLinkOriginator)
-            Throw New NotImplementedException()
+            RestoreHistory(aOriginator)
         End Sub
 
 #End Region

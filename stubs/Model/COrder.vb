@@ -83,8 +83,13 @@ Namespace MIDETRA.DTM.Model.DataModel
             OnLineFunctionStart
         End Enum
 
+        Private m_Action As eAction
+
+        ''' <summary>
+        ''' Keeps the action the mirror is now busy with (e.g. loading the data set).
+        ''' </summary>
         Public Sub EnterGlobalAction(ByVal anAction As eAction)
-            Throw New NotImplementedException()
+            m_Action = anAction
         End Sub
     End Class
 

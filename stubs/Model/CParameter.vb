@@ -19,31 +19,48 @@ Namespace MIDETRA.DTM.Model.DataModel
 
     ''' <summary>
     ''' Semantic information of a parameter: FDT data type, item kind and semantic ids per
-    ''' application domain.
+    ''' application domain, from the description's FdtType, ItemKind and Semantic
+    ''' ("domain=id;...") attributes.
     ''' </summary>
     Public Class CParameterSemantic
 
+        Private ReadOnly m_Desc As System.Xml.XmlElement
+        Private ReadOnly m_DomainValues As New System.Collections.Generic.Dictionary(Of String, String)
+
+        Friend Sub New(ByVal aDesc As System.Xml.XmlElement)
+            m_Desc = aDesc
+            For Each lstrEntry As String In aDesc.GetAttribute("Semantic").Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+                Dim lParts As String() = lstrEntry.Split("="c)
+                m_DomainValues(lParts(0).Trim()) = If(lParts.Length > 1, lParts(1).Trim(), String.Empty)
+            Next
+        End Sub
+
         Public ReadOnly Property Type() As String
             Get
-                Throw New NotImplementedException()
+                Return m_Desc.GetAttribute("FdtType")
             End Get
         End Property
 
         Public ReadOnly Property Kind() As String
             Get
-                Throw New NotImplementedException()
+                Return m_Desc.GetAttribute("ItemKind")
             End Get
         End Property
 
         Public ReadOnly Property Domains() As String()
             Get
-                Throw New NotImplementedException()
+                Return New System.Collections.Generic.List(Of String)(m_DomainValues.Keys).ToArray()
             End Get
         End Property
 
+        ''' <summary>
+        ''' The semantic id in the domain; "" for a domain the parameter has none in.
+        ''' </summary>
         Public ReadOnly Property DomainValue(ByVal astrDomain As String) As String
             Get
-                Throw New NotImplementedException()
+                Dim lstrValue As String = String.Empty
+                m_DomainValues.TryGetValue(astrDomain, lstrValue)
+                Return lstrValue
             End Get
         End Property
     End Class
@@ -76,9 +93,26 @@ Namespace MIDETRA.DTM.Model.DataModel
         ''' </summary>
         Public Shared ReadOnly Property All() As Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition
             Get
-                Throw New NotImplementedException()
+                Return New CParameterCondition(Function(aParameter As CParameter) True)
             End Get
         End Property
+    End Class
+
+    ''' <summary>
+    ''' A condition that selects the parameters a test on the parameter accepts.
+    ''' </summary>
+    Friend Class CParameterCondition
+        Implements Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition
+
+        Private ReadOnly m_Test As Func(Of CParameter, Boolean)
+
+        Friend Sub New(ByVal aTest As Func(Of CParameter, Boolean))
+            m_Test = aTest
+        End Sub
+
+        Public Function IsSelected(ByVal aTag As Global.ICS.Libraries.ProcessModel.CProcessTag) As Boolean Implements Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition.IsSelected
+            Return TypeOf aTag Is CParameter AndAlso m_Test(CType(aTag, CParameter))
+        End Function
     End Class
 
     ''' <summary>
@@ -104,6 +138,7 @@ Namespace MIDETRA.DTM.Model.DataModel
         Private m_GlobalData As IMirrorGlobalData
         Private m_Desc As System.Xml.XmlElement
         Private m_strDefault As String = String.Empty
+        Private m_bInvalid As Boolean
 
         ''' <summary>
         ''' Parameter created for a communication transaction id.
@@ -139,12 +174,20 @@ Namespace MIDETRA.DTM.Model.DataModel
 
 #Region " Selection conditions "
 
+        ''' <summary>
+        ''' Selects the parameters whose description's State attribute ("key[=value],...", e.g.
+        ''' "D" for a part of the device status) holds the state with that value ("" for none).
+        ''' </summary>
         Public Shared Function GetStateCondition(ByVal astrState As String, ByVal astrValue As String) As Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition
-            Throw New NotImplementedException()
+            Return New CParameterCondition(Function(aParameter As CParameter) Array.IndexOf(aParameter.m_Desc.GetAttribute("State").Split(","c), If(astrValue = String.Empty, astrState, astrState & "=" & astrValue)) >= 0)
         End Function
 
+        ''' <summary>
+        ''' Selects the parameters that have a semantic id in some application domain.
+        ''' </summary>
         Public Shared Function GetSemanticCondition() As Global.ICS.Libraries.ProcessModel.IProcessObjectSelectCondition
-            Throw New NotImplementedException()
+            Return New CParameterCondition(Function(aParameter As CParameter) aParameter.Semantic IsNot Nothing AndAlso _
+                Array.Exists(aParameter.Semantic.Domains, Function(aDomain As String) aParameter.Semantic.DomainValue(aDomain) <> String.Empty))
         End Function
 
 #End Region
@@ -165,19 +208,28 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         Public Overridable ReadOnly Property Label() As String
             Get
-                Throw New NotImplementedException()
+                Return Translate(m_Desc.GetAttribute("Label"))
             End Get
         End Property
 
+        ''' <summary>
+        ''' A description text; "@Key" is looked up in the mirror's dictionary.
+        ''' </summary>
+        Private Function Translate(ByVal astrText As String) As String
+            Dim lMirror As Global.MIDETRA.DTM.Model.DataServer.CMirror = TryCast(m_GlobalData, Global.MIDETRA.DTM.Model.DataServer.CMirror)
+            If lMirror Is Nothing Then Return astrText
+            Return lMirror.Translate(astrText)
+        End Function
+
         Public ReadOnly Property Help() As String
             Get
-                Throw New NotImplementedException()
+                Return Translate(m_Desc.GetAttribute("Help"))
             End Get
         End Property
 
         Public ReadOnly Property Unit() As String
             Get
-                Throw New NotImplementedException()
+                Return Translate(m_Desc.GetAttribute("Unit"))
             End Get
         End Property
 
@@ -187,23 +239,31 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' Nothing when the description gives the parameter no FDT data type (FdtType).
+        ''' </summary>
         Public ReadOnly Property Semantic() As CParameterSemantic
             Get
-                Throw New NotImplementedException()
+                If m_Desc.GetAttribute("FdtType") = String.Empty Then Return Nothing
+                Return New CParameterSemantic(m_Desc)
             End Get
         End Property
 
         ''' <summary>
-        ''' Value text of the parameter for the given navigation node.
+        ''' Help text of the parameter in the given navigation node (its tooltip there).
         ''' </summary>
         Default Public ReadOnly Property Item(ByVal aNode As Global.MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode) As String
             Get
-                Throw New NotImplementedException()
+                If aNode Is Nothing Then Return String.Empty
+                Return aNode.ToolTipText(m_Name)
             End Get
         End Property
 
+        ''' <summary>
+        ''' The GUI label: the label with the given help text (CLabelFormatter).
+        ''' </summary>
         Public Function GetUiLabel(ByVal astrValue As String) As String
-            Throw New NotImplementedException()
+            Return m_GlobalData.LabelFormatter.BuildLabel(Label, astrValue)
         End Function
 
 #End Region
@@ -216,15 +276,20 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' Enumeration with Enum entries in the description, Bitfield with Bit entries.
+        ''' </summary>
         Public ReadOnly Property Style() As Global.MIDETRA.DTM.Model.DataBinding.ParameterStyle
             Get
-                Throw New NotImplementedException()
+                If m_Desc.SelectSingleNode("Enum") IsNot Nothing Then Return Global.MIDETRA.DTM.Model.DataBinding.ParameterStyle.Enumeration
+                If m_Desc.SelectSingleNode("Bit") IsNot Nothing Then Return Global.MIDETRA.DTM.Model.DataBinding.ParameterStyle.Bitfield
+                Return Global.MIDETRA.DTM.Model.DataBinding.ParameterStyle.SingleValue
             End Get
         End Property
 
         Public ReadOnly Property IsNumeric() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_DataType >= TypeCode.SByte AndAlso m_DataType <= TypeCode.Decimal
             End Get
         End Property
 
@@ -259,13 +324,6 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Property
 
         Public Property ParameterSource() As Global.MIDETRA.DTM.Model.DataBinding.ParameterSource
-            Get
-                Throw New NotImplementedException()
-            End Get
-            Set(ByVal Value As Global.MIDETRA.DTM.Model.DataBinding.ParameterSource)
-                Throw New NotImplementedException()
-            End Set
-        End Property
 
         ''' <summary>
         ''' False, aValue unchanged, while the value is empty.
@@ -275,8 +333,13 @@ Namespace MIDETRA.DTM.Model.DataModel
             Return m_Value.GetValue(aValue)
         End Function
 
+        ''' <summary>
+        ''' The value as the originator sees it: AnyClient sees the current value (empty while none is set).
+        ''' </summary>
         Public Function GetValue(ByVal aOriginator As Global.ICS.Libraries.ProcessModel.IHistoryOriginator, ByVal aHistory As Global.ICS.Libraries.ProcessModel.IProcessHistory) As Global.ICS.Libraries.ProcessModel.CProcessValue
-            Throw New NotImplementedException()
+            If aOriginator IsNot Global.ICS.Libraries.ProcessModel.CProcessHistoryClient.AnyClient Then Throw New NotImplementedException()
+            If m_Value Is Nothing Then Return Global.ICS.Libraries.ProcessModel.CProcessValue.Empty
+            Return m_Value
         End Function
 
         ''' <summary>
@@ -290,59 +353,109 @@ Namespace MIDETRA.DTM.Model.DataModel
             If lValue.IsEmpty Then Return False
             lValue.TimeStamp = aValue.TimeStamp
             m_Value = lValue
+            Dim lMirror As Global.MIDETRA.DTM.Model.DataServer.CMirror = TryCast(m_GlobalData, Global.MIDETRA.DTM.Model.DataServer.CMirror)
+            If lMirror IsNot Nothing Then lMirror.OnParameterChanged()
             Return True
         End Function
 
+        ''' <summary>
+        ''' A client's change: the mirror keeps the value before it in the client's history, then
+        ''' the value is set and the parameter is modified.
+        ''' </summary>
         Public Function SetValueModified(ByVal astrClient As String, ByVal aValue As Global.ICS.Libraries.ProcessModel.CProcessValue) As Boolean
-            Throw New NotImplementedException()
+            Dim lMirror As Global.ICS.Libraries.ProcessModel.CProcessMirror = TryCast(m_GlobalData, Global.ICS.Libraries.ProcessModel.CProcessMirror)
+            If lMirror IsNot Nothing Then lMirror.RecordHistory(astrClient, Me)
+            If Not SetValue(aValue) Then Return False
+            m_bModified = True
+            Return True
         End Function
 
+        ''' <summary>
+        ''' The raw value of the enumeration entry with that display name; CProcessValue.Empty when none has it.
+        ''' </summary>
         Public Function GetClassRawValue(ByVal astrDisplayValue As String) As Global.ICS.Libraries.ProcessModel.CProcessValue
-            Throw New NotImplementedException()
+            Dim lRawValues() As Global.ICS.Libraries.ProcessModel.CProcessValue = Nothing
+            Dim lnIndex As Integer = Array.IndexOf(If(GetRawDispValues(lRawValues), New String() {}), astrDisplayValue)
+            If lnIndex < 0 Then Return Global.ICS.Libraries.ProcessModel.CProcessValue.Empty
+            Return lRawValues(lnIndex)
         End Function
 
         Public Function GetClassDisplayValue() As String
-            Throw New NotImplementedException()
+            Return GetClassDisplayValue(m_Value)
         End Function
 
+        ''' <summary>
+        ''' The text of the value's Enum entry (translated), else the value in invariant notation.
+        ''' </summary>
         Public Function GetClassDisplayValue(ByVal aValue As Global.ICS.Libraries.ProcessModel.CProcessValue) As String
-            Throw New NotImplementedException()
+            Dim lObject As Object = Nothing
+            If aValue Is Nothing OrElse Not aValue.GetValue(lObject) Then Return String.Empty
+            Dim lstrValue As String = System.Convert.ToString(lObject, System.Globalization.CultureInfo.InvariantCulture)
+            For Each lEnum As System.Xml.XmlElement In m_Desc.SelectNodes("Enum")
+                If lEnum.GetAttribute("Value") = lstrValue Then Return Translate(lEnum.GetAttribute("Text"))
+            Next
+            Return lstrValue
         End Function
 
         ''' <summary>
         ''' Display names of the enumeration entries; aRawValues gets the raw value of each entry.
         ''' </summary>
         Public Function GetRawDispValues(ByRef aRawValues() As Global.ICS.Libraries.ProcessModel.CProcessValue) As String()
-            Throw New NotImplementedException()
+            Dim lEntries As System.Xml.XmlNodeList = m_Desc.SelectNodes("Enum|Bit")
+            If lEntries.Count = 0 Then Return Nothing
+            Dim lNames(lEntries.Count - 1) As String
+            ReDim aRawValues(lEntries.Count - 1)
+            For lIndex As Integer = 0 To lEntries.Count - 1
+                Dim lEntry As System.Xml.XmlElement = CType(lEntries(lIndex), System.Xml.XmlElement)
+                lNames(lIndex) = Translate(lEntry.GetAttribute("Text"))
+                aRawValues(lIndex) = New Global.ICS.Libraries.ProcessModel.CProcessValue(lEntry.GetAttribute("Value"), m_DataType)
+            Next
+            Return lNames
         End Function
 
 #End Region
 
 #Region " Ranges "
 
+        ''' <summary>
+        ''' The description's Range ("min..max"); without one a range without limits.
+        ''' </summary>
         Public ReadOnly Property Range() As Global.ICS.Libraries.ProcessModel.CProcessRange
             Get
-                Throw New NotImplementedException()
+                Return Global.ICS.Libraries.ProcessModel.CProcessRange.Parse(m_Desc.GetAttribute("Range"), m_DataType)
             End Get
         End Property
 
         Public ReadOnly Property RangeCount() As Integer
             Get
-                Throw New NotImplementedException()
+                Return Range.Count
             End Get
         End Property
 
+        ''' <summary>
+        ''' The lower bounds as display texts (current culture).
+        ''' </summary>
         Public ReadOnly Property RangeMinValues() As String()
             Get
-                Throw New NotImplementedException()
+                Return BoundTexts(False)
             End Get
         End Property
 
         Public ReadOnly Property RangeMaxValues() As String()
             Get
-                Throw New NotImplementedException()
+                Return BoundTexts(True)
             End Get
         End Property
+
+        Private Function BoundTexts(ByVal abMax As Boolean) As String()
+            Dim lRange As Global.ICS.Libraries.ProcessModel.CProcessRange = Range
+            Dim lTexts(lRange.Count - 1) As String
+            For lIndex As Integer = 0 To lRange.Count - 1
+                Dim lValue As Object = Nothing
+                If If(abMax, lRange.GetMax(lIndex), lRange.GetMin(lIndex)).GetValue(lValue) Then lTexts(lIndex) = System.Convert.ToString(lValue, System.Globalization.CultureInfo.CurrentCulture)
+            Next
+            Return lTexts
+        End Function
 
         Public Function IsValueOutOfRange(ByVal astrValue As String) As Boolean
             Throw New NotImplementedException()
@@ -352,7 +465,8 @@ Namespace MIDETRA.DTM.Model.DataModel
         ''' True when the text is a number in XML notation.
         ''' </summary>
         Protected Shared Function IsXmlNumeric(ByVal astrValue As String) As Boolean
-            Throw New NotImplementedException()
+            Dim lValue As Double
+            Return Double.TryParse(astrValue, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, lValue)
         End Function
 
 #End Region
@@ -365,31 +479,45 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The error the last transaction left on the parameter; Nothing when there is none.
+        ''' </summary>
+        Friend m_ErrorCode As Global.ICS.Libraries.ProcessModel.CProcessTagErrorCode
+
         Public ReadOnly Property ErrorCode() As Global.ICS.Libraries.ProcessModel.CProcessTagErrorCode
             Get
-                Throw New NotImplementedException()
+                Return m_ErrorCode
             End Get
         End Property
 
         Public Sub ClearError()
-            Throw New NotImplementedException()
+            m_ErrorCode = Nothing
         End Sub
 
+        ''' <summary>
+        ''' The description marks the parameter NonPersistent="True" (not saved with the data set).
+        ''' </summary>
         Public ReadOnly Property IsNonPersistent() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Desc IsNot Nothing AndAlso m_Desc.GetAttribute("NonPersistent") = "True"
             End Get
         End Property
 
+        ''' <summary>
+        ''' The description's Access holds R.
+        ''' </summary>
         Public ReadOnly Property IsReadable() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Desc.GetAttribute("Access").Contains("R")
             End Get
         End Property
 
+        ''' <summary>
+        ''' The description's Access holds W and no state key is switched on (SetEnabled).
+        ''' </summary>
         Public ReadOnly Property IsWriteable() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Desc.GetAttribute("Access").Contains("W") AndAlso m_EnabledKeys.Count = 0
             End Get
         End Property
 
@@ -405,23 +533,34 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' As the last validation (Validate) found it.
+        ''' </summary>
         Public ReadOnly Property IsInvalid() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_bInvalid
             End Get
         End Property
 
         Public ReadOnly Property IsModified() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_bModified
             End Get
         End Property
 
         Public ReadOnly Property IsInvalidModified() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return IsModified AndAlso IsInvalid
             End Get
         End Property
+
+        ''' <summary>
+        ''' Invalid when the description gives a Range and the value lies outside it.
+        ''' </summary>
+        Friend Sub Validate()
+            Dim lRange As Global.ICS.Libraries.ProcessModel.CProcessRange = Global.ICS.Libraries.ProcessModel.CProcessRange.Parse(m_Desc.GetAttribute("Range"), m_DataType)
+            m_bInvalid = (lRange.Count > 0) AndAlso Not lRange.IsBetween(m_Value)
+        End Sub
 
         Public Property ProtectedByEdit() As Boolean
             Get
@@ -432,8 +571,13 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Set
         End Property
 
+        Private ReadOnly m_EnabledKeys As New System.Collections.Generic.HashSet(Of String)
+
+        ''' <summary>
+        ''' Switches the state key (e.g. "LOCKED") on or off; while one is on, the parameter is not writeable.
+        ''' </summary>
         Public Sub SetEnabled(ByVal astrKey As String, ByVal abEnabled As Boolean)
-            Throw New NotImplementedException()
+            If abEnabled Then m_EnabledKeys.Add(astrKey) Else m_EnabledKeys.Remove(astrKey)
         End Sub
 
         Public Function DoPreEdit(ByVal astrClient As String) As Boolean
@@ -448,8 +592,12 @@ Namespace MIDETRA.DTM.Model.DataModel
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The private function that the description's View attribute names; Nothing without it.
+        ''' </summary>
         Public Function GetExternalControlDepend() As Global.MIDETRA.DTM.Model.PrivateFunctions.CFunctionDepend
-            Throw New NotImplementedException()
+            If Not m_Desc.HasAttribute("View") Then Return Nothing
+            Return New Global.MIDETRA.DTM.Model.PrivateFunctions.CFunctionDepend(m_Desc.GetAttribute("View"))
         End Function
 
 #End Region
@@ -468,9 +616,14 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The event log of the parameter's mirror; Nothing without one.
+        ''' </summary>
         Public ReadOnly Property EventLog() As Global.ICS.Libraries.EventLog.IEventLog
             Get
-                Throw New NotImplementedException()
+                Dim lMirror As Global.MIDETRA.DTM.Model.DataServer.CMirror = TryCast(m_GlobalData, Global.MIDETRA.DTM.Model.DataServer.CMirror)
+                If lMirror Is Nothing Then Return Nothing
+                Return lMirror.EventLog
             End Get
         End Property
 

@@ -16,6 +16,7 @@ Namespace MIDETRA.DTM.Model.DataServer
         Private m_EventLog As Global.ICS.Libraries.EventLog.IEventLog
         Private m_bEventLogCreated As Boolean
         Private m_bIsSubServer As Boolean
+        Private ReadOnly m_GlobalUpdates As New System.Collections.Generic.List(Of Global.ICS.Libraries.ProcessModel.CProcessTrigger)
 
         ''' <summary>
         ''' Communication module of the server, set by CreateCommunicationModule.
@@ -130,6 +131,12 @@ Namespace MIDETRA.DTM.Model.DataServer
             End Get
         End Property
 
+        Friend ReadOnly Property Environment() As Global.MIDETRA.DTM.Model.DataModel.CAppEnvironment
+            Get
+                Return m_Environment
+            End Get
+        End Property
+
         Public ReadOnly Property IsSubServer() As Boolean
             Get
                 Return m_bIsSubServer
@@ -229,17 +236,34 @@ Namespace MIDETRA.DTM.Model.DataServer
         End Function
 
         ''' <summary>
-        ''' All texts of a multi-text key in the current language, one per line; the key itself
-        ''' when unknown. Read through the model base cache, so it works before the mirror exists.
+        ''' All texts of a multi-text key in the current language, one per line; empty when
+        ''' unknown. Read through the model base cache, so it works before the mirror exists.
         ''' </summary>
         Public Function GetAllDictonaryText(ByVal astrKey As String) As String
             Dim lTexts As System.Collections.Generic.List(Of String) = GetTexts(astrKey)
-            If lTexts Is Nothing Then Return astrKey
+            If lTexts Is Nothing Then Return String.Empty
             Return String.Join(System.Environment.NewLine, lTexts.ToArray())
         End Function
 
+        ''' <summary>
+        ''' The (first) text of each key in the dictionary of the named language (three-letter
+        ''' code, e.g. "DEU"), or of the current language when no name is given; the key itself
+        ''' when the dictionary does not hold it.
+        ''' </summary>
         Public Function GetDictionaryTexts(ByVal astrDictionary As String, ByVal astrKeys() As String) As String()
-            Throw New NotImplementedException()
+            Dim lModelBase As CModelBase = GetCachedModelBase()
+            Dim lDictionary As Global.ICS.Libraries.Core.CLanguageTable = Nothing
+            If lModelBase IsNot Nothing AndAlso lModelBase.IsOpen Then
+                lDictionary = lModelBase.m_Dictionary
+                If Not String.IsNullOrEmpty(astrDictionary) Then lDictionary = lModelBase.ModelDatabase.CreateSpecificDictionary(astrDictionary)
+            End If
+            Dim lResult(astrKeys.Length - 1) As String
+            For lIndex As Integer = 0 To astrKeys.Length - 1
+                Dim lTexts As System.Collections.Generic.List(Of String) = Nothing
+                If lDictionary IsNot Nothing Then lTexts = lDictionary.GetTexts(astrKeys(lIndex))
+                lResult(lIndex) = If(lTexts Is Nothing, astrKeys(lIndex), lTexts(0))
+            Next
+            Return lResult
         End Function
 
 #End Region
@@ -259,17 +283,36 @@ Namespace MIDETRA.DTM.Model.DataServer
             Return Nothing
         End Function
 
+        ''' <summary>
+        ''' Validates every parameter of the mirror against its range.
+        ''' </summary>
         Public Sub DoGlobalValidate(ByVal anAction As Global.MIDETRA.DTM.Model.DataModel.CCallContext.eAction)
-            Throw New NotImplementedException()
+            CType(m_Mirror, CMirror).ValidateAll()
         End Sub
 
+        ''' <summary>
+        ''' Keeps the trigger; every parameter change of the mirror processes it.
+        ''' </summary>
         Public Function RegisterGlobalUpdate(ByVal anContext As Global.MIDETRA.DTM.Model.DataModel.CParameter.eControlingContext, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger) As Boolean
-            Throw New NotImplementedException()
+            m_GlobalUpdates.Add(aTrigger)
+            Return True
         End Function
 
+        ''' <summary>
+        ''' Drops the trigger with the same id; False when there is none.
+        ''' </summary>
         Public Function DeregisterGlobalUpdate(ByVal anContext As Global.MIDETRA.DTM.Model.DataModel.CParameter.eControlingContext, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger) As Boolean
-            Throw New NotImplementedException()
+            Dim lnIndex As Integer = m_GlobalUpdates.FindIndex(Function(aRegistered) aRegistered.Id = aTrigger.Id)
+            If lnIndex < 0 Then Return False
+            m_GlobalUpdates.RemoveAt(lnIndex)
+            Return True
         End Function
+
+        Friend Sub ProcessGlobalUpdates()
+            For Each lTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger In m_GlobalUpdates.ToArray()
+                lTrigger.DoProcess()
+            Next
+        End Sub
 
         Protected Sub OnTerminateGUI()
             Throw New NotImplementedException()

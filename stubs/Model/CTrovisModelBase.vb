@@ -81,6 +81,7 @@ Namespace MIDETRA.DTM.Model.DataServer
                 Return
             End Try
             m_Database = New CTrovisModelDatabase(lDocument, aVersion, aEventLog)
+            Global.MIDETRA.DTM.Model.DataModel.CMainBlockDesc.s_Block = CType(lDocument.SelectSingleNode("/DataModel/Blocks/Block[@Name='_MAINPARAMETER']"), System.Xml.XmlElement)
             m_Dictionary = m_Database.CreateSpecificDictionary(Global.MIDETRA.DTM.Model.DataModel.CDictionaryDesc.LCIDToThreeLetterISO(anLCID))
             If m_Dictionary Is Nothing Then
                 m_Dictionary = m_Database.CreateSpecificDictionary(Global.MIDETRA.DTM.Model.DataModel.CDictionaryDesc.LCIDToThreeLetterISO(-1))

@@ -178,13 +178,34 @@ Namespace MIDETRA.DTM.Model.DataModel
     ''' The main dependency table (_MAIN): key and value per row.
     ''' </summary>
     Public Class CMainDependTable
+        Inherits CTrovisTable
 
+        Private ReadOnly m_Mirror As Global.MIDETRA.DTM.Model.DataServer.CMirror
+
+        Friend Sub New(ByVal aMirror As Global.MIDETRA.DTM.Model.DataServer.CMirror)
+            m_Mirror = aMirror
+        End Sub
+
+        ''' <summary>
+        ''' The Name of the row whose Type is the key, a text reference translated; "" when none.
+        ''' </summary>
         Public Function GetItem(ByVal astrKey As String) As String
-            Throw New NotImplementedException()
+            Dim lstrValue As String = String.Empty
+            GetRefString("Type", "Name", astrKey, lstrValue)
+            Return m_Mirror.Translate(lstrValue)
         End Function
 
+        ''' <summary>
+        ''' Type to Name of every row, text references translated when abTranslate is set.
+        ''' </summary>
         Public Function GetAllItems(ByVal abTranslate As Boolean) As System.Collections.Hashtable
-            Throw New NotImplementedException()
+            Dim lItems As New System.Collections.Hashtable
+            For lRow As Integer = 0 To RowCount - 1
+                Dim lstrValue As String = GetItemString(lRow, "Name")
+                If abTranslate Then lstrValue = m_Mirror.Translate(lstrValue)
+                lItems(GetItemString(lRow, "Type")) = lstrValue
+            Next
+            Return lItems
         End Function
     End Class
 
@@ -254,41 +275,60 @@ Namespace MIDETRA.DTM.Model.DataModel
     End Class
 
     ''' <summary>
-    ''' Description of the _MAINPARAMETER block: its parameters by index.
+    ''' Description of the _MAINPARAMETER block: its parameters by index (named "0", "1", ... in
+    ''' that order). The model library describes the block once for all DTMs; the stand-in reads
+    ''' it from the _MAINPARAMETER block of the device description opened last (CTrovisModelBase).
     ''' </summary>
     Public Class CMainBlockDesc
 
+        Friend Shared s_Block As System.Xml.XmlElement
+        Private ReadOnly m_Params As New System.Collections.Generic.List(Of CMainParameterDesc)
+
         Public Sub New()
             MyBase.New()
+            If s_Block Is Nothing Then Return
+            For Each lDesc As System.Xml.XmlElement In s_Block.SelectNodes("Parameter")
+                m_Params.Add(New CMainParameterDesc(lDesc))
+            Next
         End Sub
 
         Public ReadOnly Property ParamCount() As Integer
             Get
-                Throw New NotImplementedException()
+                Return m_Params.Count
             End Get
         End Property
 
         Public ReadOnly Property ParamDesc(ByVal anIndex As Integer) As CMainParameterDesc
             Get
-                Throw New NotImplementedException()
+                Return m_Params(anIndex)
             End Get
         End Property
     End Class
 
     ''' <summary>
-    ''' Description of one _MAINPARAMETER parameter.
+    ''' Description of one _MAINPARAMETER parameter: IDName is its name in the DTM 1.1 table
+    ''' _MAINPARAMTABLE; the default is converted to its Type.
     ''' </summary>
     Public Class CMainParameterDesc
 
+        Private ReadOnly m_Desc As System.Xml.XmlElement
+
+        Friend Sub New(ByVal aDesc As System.Xml.XmlElement)
+            m_Desc = aDesc
+        End Sub
+
         Public ReadOnly Property IDName() As String
             Get
-                Throw New NotImplementedException()
+                Return m_Desc.GetAttribute("IDName")
             End Get
         End Property
 
         Public ReadOnly Property DefaultValue() As Object
             Get
-                Throw New NotImplementedException()
+                Dim lValue As Object = Nothing
+                Dim lType As System.TypeCode = CType([Enum].Parse(GetType(System.TypeCode), m_Desc.GetAttribute("Type")), System.TypeCode)
+                Global.ICS.Libraries.Core.CVariantValue.Parse(m_Desc.GetAttribute("Default"), lType).GetValue(lValue)
+                Return lValue
             End Get
         End Property
     End Class

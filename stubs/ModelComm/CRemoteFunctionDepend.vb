@@ -17,6 +17,12 @@ Namespace MIDETRA.DTM.Model.PrivateFunctions.Remoting.Business
             End Get
         End Property
 
+        Public ReadOnly Property FunctionName() As String Implements MIDETRA.DTM.Model.PrivateFunctions.IFunctionDepend.FunctionName
+            Get
+                Return m_FunctionDepend.FunctionName
+            End Get
+        End Property
+
     End Class
 
 End Namespace

@@ -1,0 +1,30 @@
+' The example's data model: the business layer's CDtmDataModel with the example device's channel.
+Imports MIDETRA.DTM.DeviceDTM.Business
+Imports MIDETRA.DTM.FDT.Runtime
+
+''' <summary>
+''' The data model of the example device: one channel, the primary value's 4-20 mA output.
+''' </summary>
+Public Class CExampleDataModel
+    Inherits CDtmDataModel
+
+    ''' <summary>
+    ''' The id of the example's channel.
+    ''' </summary>
+    Public Const PvChannelId As String = "PV"
+
+    Public Sub New(ByVal aRtContext As CRTContext)
+        MyBase.New(aRtContext)
+    End Sub
+
+    ''' <summary>
+    ''' The device specific part that CDtmDataModel asks for: the channels, by id.
+    ''' </summary>
+    Protected Overrides Sub CreateChannels()
+        Dim lParameter As New CRTChannelParameter()
+        lParameter.FDTChannelElement.Id = PvChannelId
+        lParameter.FDTChannelTypeElement.GatewayBusCategory = String.Empty
+        Channels.Add(PvChannelId, New CDtmChannel(RTContext, lParameter))
+    End Sub
+
+End Class

@@ -1,0 +1,166 @@
+Imports ExampleDeviceDtm
+Imports MIDETRA.DTM.DeviceDTM.Business
+Imports MIDETRA.DTM.GUI.Interface.Remoting
+Imports Xunit
+
+''' <summary>
+''' J14, J15, J20: a GUI in another application domain connects to the example DTM through its
+''' remoting root and browses the tree through the stubs.
+''' </summary>
+Public Class RemotingTests
+
+    ''' <summary>
+    ''' The example DTM, counting its starts of server remoting.
+    ''' </summary>
+    Private Class CCountingDtm
+        Inherits CExampleDtm
+        Public Starts As Integer
+
+        Public Sub New(ByVal aContext As CDtmContext)
+            MyBase.New(aContext, StartTests.InstallationPath, True)
+        End Sub
+
+        Public Overrides Sub StartServerRemoting()
+            Starts += 1
+            MyBase.StartServerRemoting()
+        End Sub
+    End Class
+
+    Private ReadOnly m_Frame As New FrameStandIn.CFrame()
+    Private ReadOnly m_Gui As GuiStandIn.CGui
+
+    ''' <summary>
+    ''' The example DTM started behind the check, and a GUI in its own domain connected to it.
+    ''' </summary>
+    Public Sub New()
+        Dim lInitialized As Boolean
+        Dim lDtm As CExampleDtm = StartTests.StartDtm(New CDtmContext(), m_Frame, True, lInitialized)
+        Assert.True(lInitialized)
+        m_Gui = GuiStandIn.CGui.CreateInNewDomain()
+        m_Gui.Connect(lDtm.MarshalRemotingRoot())
+    End Sub
+
+    <Fact>
+    Public Sub Connect_FirstMarshalStartsServerRemotingOnce_RootLivesForever()
+        Dim lDtm As New CCountingDtm(New CDtmContext())
+        Dim lFdtDtm As Jigfdt.Fdt100.IDtm = lDtm
+        Assert.True(lFdtDtm.Environment("Tag2", m_Frame))
+        Assert.True(lFdtDtm.InitNew(String.Empty))
+
+        Dim lGui As GuiStandIn.CGui = GuiStandIn.CGui.CreateInNewDomain()
+        Assert.True(System.Runtime.Remoting.RemotingServices.IsTransparentProxy(lGui))
+        lGui.Connect(lDtm.MarshalRemotingRoot())
+        lGui.Connect(lDtm.MarshalRemotingRoot())
+        Assert.Equal(1, lDtm.Starts)
+        Assert.Equal(New String() {"1", "4"}, lGui.NodeKeys("4"))
+
+        Dim lRoot As Remoting.CDtmRemotingRoot = CType(System.Runtime.Remoting.RemotingServices.Unmarshal(lDtm.MarshalRemotingRoot()), Remoting.CDtmRemotingRoot)
+        Assert.Null(lRoot.GetLifetimeService())
+        Assert.Same(lDtm.DataServer, lRoot.OriginalDataServer)
+    End Sub
+
+    ''' <summary>
+    ''' The stub type that the GUI reaches through requests (interface type, arguments, ...).
+    ''' </summary>
+    Private Function Reach(ByVal ParamArray aSteps() As Object) As String
+        Dim lTypes(aSteps.Length \ 2 - 1) As Type
+        Dim lArgs(aSteps.Length \ 2 - 1)() As String
+        For lIndex As Integer = 0 To lTypes.Length - 1
+            lTypes(lIndex) = CType(aSteps(2 * lIndex), Type)
+            lArgs(lIndex) = CType(aSteps(2 * lIndex + 1), String())
+        Next
+        Return m_Gui.StubTypeName(lTypes, lArgs)
+    End Function
+
+    <Fact>
+    Public Sub CreatorTables_HandOutTheStubOfEachEntry_NothingForOthers()
+        Dim lNone As String() = {}
+        Assert.Equal("CRemoteDataServer", Reach(GetType(IGUIDataServer), New String() {""}))
+        Assert.Equal("CRemoteFunctionCall", Reach(GetType(IGUIFunctionCall), New String() {"2"}))
+        Assert.Equal("CRemoteCommunicator", Reach(GetType(IGUICommunicator), lNone))
+        Assert.Equal("CRemoteDataState", Reach(GetType(IGUIDataState), lNone))
+        Assert.Equal("CRemoteAppEnvironment", Reach(GetType(IGUIMirror), lNone, GetType(IGUIAppEnvironment), lNone))
+        Assert.Equal("CRemoteParameter", Reach(GetType(IGUIMirror), lNone, GetType(IGUIParameter), New String() {"_PARAMETER.PV"}))
+        Assert.Equal("CRemoteAppEnvironment", Reach(GetType(IGUIMirror), lNone, GetType(IGUINavigationNode), New String() {"GetGroup", "2"}, GetType(IGUIAppEnvironment), lNone))
+        Assert.Null(Reach(GetType(IGUIMirror), lNone, GetType(IGUIParameter), New String() {"_PARAMETER.PV", "x"}))
+        Assert.Null(Reach(GetType(IGUINodeItem), lNone))
+    End Sub
+
+    <Fact>
+    Public Sub Browse_RootChildrenAndParameterLabelValueAsTheExampleDescribes()
+        Dim lRoot As Hashtable = m_Gui.ShowNode("GetRootGroupOfFunction", String.Empty)
+        Assert.Equal("Example Device [Root]", lRoot("UiLabel"))
+        Assert.Equal(New String() {"Parameterize", "Diagnosis"}, lRoot("Children"))
+
+        Dim lItems As Hashtable() = CType(m_Gui.ShowNode("GetGroup", "2")("Items"), Hashtable())
+        Assert.Equal(7, lItems.Length)
+        Assert.Equal("Device tag", lItems(0)("Label"))
+        Assert.Equal("EXAMPLE", lItems(0)("Value"))
+        Dim lRange As Hashtable = lItems(2)
+        Assert.Equal("100", lRange("Value"))
+        Assert.Equal("Pressure at 20 mA output.", lRange("Help"))
+        Assert.Equal("UpperRange", lRange("ToolTipText"))
+        Assert.Equal("Upper range value [UpperRange]", lRange("UiLabel"))
+    End Sub
+
+    <Fact>
+    Public Sub Browse_SeparatorItem_HasItsLabelAndNoValue()
+        Dim lSeparator As Hashtable = CType(m_Gui.ShowNode("GetGroup", "2")("Items"), Hashtable())(1)
+        Assert.True(CBool(lSeparator("IsSeparator")))
+        Assert.Equal("SEP_RANGE", lSeparator("Name"))
+        Assert.Equal("Measuring range", lSeparator("Label"))
+        Assert.Equal("Measuring range", lSeparator("UiLabel"))
+        Assert.False(lSeparator.ContainsKey("Value"))
+    End Sub
+
+    <Fact>
+    Public Sub Browse_ReadOnlyGroup_IsReadableButNotEditable()
+        Dim lObserve As Hashtable = m_Gui.ShowNode("GetGroup", "4")
+        Assert.True(CBool(lObserve("IsReadable")))
+        Assert.True(CBool(lObserve("IsPrintable")))
+        Assert.False(CBool(lObserve("IsWriteable")))
+        Assert.False(CBool(lObserve("HasEditableParameters")))
+        Assert.Equal("Chart", lObserve("ViewOption"))
+        Assert.True(CBool(m_Gui.ShowNode("GetGroup", "2")("HasEditableParameters")))
+    End Sub
+
+    <Fact>
+    Public Sub Browse_UnknownIds_RootForAFunctionNothingForAGroup()
+        Assert.Equal("1", m_Gui.ShowNode("GetRootGroupOfFunction", "99")("Key"))
+        Assert.Null(m_Gui.ShowNode("GetGroup", "99"))
+    End Sub
+
+    <Fact>
+    Public Sub IdentificationData_ExistingImageGivesItsPath_MissingOneIsEmptyAndLogged()
+        Dim lData As Hashtable = m_Gui.ShowData(GetType(IGUIIdentificationData))
+        Assert.Equal("Example Device", lData("Line1Text"))
+        Assert.Equal("250/200/1", lData("Line2Text"))
+        Assert.Equal("Example pressure transmitter", lData("Line3Text"))
+        Assert.True(IO.File.Exists(CStr(lData("CompanyImagePath"))))
+        Assert.EndsWith("Company.png", CStr(lData("CompanyImagePath")))
+        Assert.Equal(String.Empty, lData("DeviceImagePath"))
+        Assert.Contains("Image 'DEVICE_IMAGE' of table Maintable not found.", m_Frame.ErrorLog)
+        Assert.Equal("http://www.example.com/", lData("CompanyImageUrlPath"))
+    End Sub
+
+    <Fact>
+    Public Sub ApplicationDataAndTables_ExistingIconsOnly_TranslatedMainTable_CommonTable()
+        Dim lData As Hashtable = m_Gui.ShowData(GetType(IGUIApplicationArea))
+        Dim lIcons As Hashtable = CType(lData("ParameterImageList"), Hashtable)
+        Assert.Equal(New Object() {"1"}, lIcons.Keys.Cast(Of Object).ToArray())
+        Assert.EndsWith("Parameter.ico", CStr(lIcons("1")))
+        Assert.False(CBool(lData("ShowInvisibleParameter")))
+
+        Assert.Equal("Example pressure transmitter", m_Gui.TableEntries()("ADDITIONAL_INFO_LINE"))
+        Assert.Equal("http://www.example.com/manual", m_Gui.TableEntries("SUPPORT")("Manual"))
+        Assert.Empty(m_Gui.TableEntries("NO_TABLE"))
+    End Sub
+
+    <Fact>
+    Public Sub ExternalControl_OfGroupAndParameter_ReachesTheirFunctionDependency()
+        Dim lType As Type = GetType(Remoting.IDtmExternalControl)
+        Assert.Equal(New String() {"TrendView", "TrendView"}, m_Gui.ExternalControlFunction(lType, "4", -1))
+        Assert.Equal(New String() {"RangeWizard", "RangeWizard"}, m_Gui.ExternalControlFunction(lType, "2", 2))
+    End Sub
+
+End Class
