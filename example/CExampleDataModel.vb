@@ -27,4 +27,12 @@ Public Class CExampleDataModel
         Channels.Add(PvChannelId, New CDtmChannel(RTContext, lParameter))
     End Sub
 
+    ''' <summary>
+    ''' The device's polling address is the example's communication parameter: communication is
+    ''' not set while a client has modified it.
+    ''' </summary>
+    Public Overrides Function IsCommunicationParameterModified() As Boolean
+        Return GetDataServer(ICS.Libraries.ProcessModel.CProcessTransServer.MainServerId).GetParameter("_MAIN.DEVICE_ADDRESS").IsModified
+    End Function
+
 End Class

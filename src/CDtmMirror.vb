@@ -631,6 +631,7 @@ Public Class CDtmMirror
         ' The container receives the unmodified function call XML. The group id and child flag
         ' are only in the stored entry, which is fetched later through GetGUIPrintRequest.
         RTContext.FDTContainer.OnPrint(RTContext.SystemTag, astrFunctionCall)
+        Return True
     End Function
 
     Private Function GUIMirrorIsDataSetModifiedGui(ByVal astrGuiId As String, ByVal astrFuncId As String) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIMirror.IsDatasetModifiedByGui

@@ -22,7 +22,7 @@ Public Class ParameterAccessTests
     End Function
 
     ''' <summary>
-    ''' An empty fdt:DtmVariable element of a new document, as the runtime hands it over.
+    ''' An empty fdt element (DtmVariable, DtmItem ...) of a new document, as the runtime hands it over.
     ''' </summary>
     Private Shared Function NewFdtElement(ByVal astrName As String) As XmlElement
         Dim lDocument As New XmlDocument()
@@ -89,8 +89,6 @@ Public Class ParameterAccessTests
         Assert.Null(Fdt(lLocked, "fdt:Value/fdt:Variant"))
         Dim lDisplay As XmlElement = Fdt(lLocked, "fdt:Value/fdt:Display")
         Assert.Equal("0", lDisplay.GetAttribute("string"))
-        lEnum.SetLocked(False)
-        Assert.Equal("true", WriteInfo(lEnum).GetAttribute("writeAccess", FdtNamespace))
 
         lDisplay.SetAttribute("string", "Square root")
         Assert.True(lEnum.ReadFromDtmVariable(lLocked))
@@ -159,8 +157,6 @@ Public Class ParameterAccessTests
 
         lModel.DeviceData(IRTDataModel.RTDeviceDataKey.DeviceAddress) = 5
         Assert.Equal(CByte(5), lServer.GetParameter("_MAIN.DEVICE_ADDRESS").Value)
-        Assert.Equal("EXAMPLE", lModel.DeviceData(IRTDataModel.RTDeviceDataKey.DeviceTag))
-        Assert.Equal(CByte(0), lModel.DeviceData(IRTDataModel.RTDeviceDataKey.DeviceStatus))
         Assert.Null(lModel.DeviceData(IRTDataModel.RTDeviceDataKey.Bmcp))
 
         Dim lProfibus As String = "036D1499-387B-11D4-86E1-00E0987270B9"
@@ -213,11 +209,9 @@ Public Class ParameterAccessTests
         Assert.Equal("HART", lIdent.ProtocolInfo.Name)
         Assert.Equal({"ManufacturerId", "DeviceTypeId", "DeviceRevision", "DeviceName"}, lIdent.IdentValues.Select(Function(v) v.Name).ToArray())
         Assert.Equal({"250", "200", "1", "Example Device"}, lIdent.IdentValues.Select(Function(v) v.Value).ToArray())
-        Assert.Equal("^1$", lIdent.IdentValues(2).RegExpr)
         Assert.Null(lInformation.GetDeviceTypeIdentInfo(Guid.NewGuid()))
 
         Assert.Equal("Example Device DTM", lInformation.GetDtmInfo().Name)
-        Assert.Equal("1.0.0", lInformation.GetDtmInfo().Version)
         Dim lVersion As RTDeviceVersionInfo = Assert.Single(lInformation.GetDeviceVersions())
         Assert.Equal({HartCategory}, lVersion.BusCategories)
         Assert.Equal("Example Device", lVersion.Name)

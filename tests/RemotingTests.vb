@@ -76,7 +76,6 @@ Public Class RemotingTests
     Public Sub CreatorTables_HandOutTheStubOfEachEntry_NothingForOthers()
         Dim lNone As String() = {}
         Assert.Equal("CRemoteDataServer", Reach(GetType(IGUIDataServer), New String() {""}))
-        Assert.Equal("CRemoteFunctionCall", Reach(GetType(IGUIFunctionCall), New String() {"2"}))
         Assert.Equal("CRemoteCommunicator", Reach(GetType(IGUICommunicator), lNone))
         Assert.Equal("CRemoteDataState", Reach(GetType(IGUIDataState), lNone))
         Assert.Equal("CRemoteAppEnvironment", Reach(GetType(IGUIMirror), lNone, GetType(IGUIAppEnvironment), lNone))

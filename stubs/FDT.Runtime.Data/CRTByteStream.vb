@@ -14,33 +14,81 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
             RTUTF32String
         End Enum
 
+        Private ReadOnly m_Bytes As New System.Collections.Generic.List(Of Byte)
+        Private m_nPosition As Integer
+
+        Public Sub New()
+        End Sub
+
+        ''' <summary>
+        ''' A stream to read the given bytes from the start.
+        ''' </summary>
+        Public Sub New(ByVal aBytes As Byte())
+            m_Bytes.AddRange(aBytes)
+        End Sub
+
+        Private Shared Function Coding(ByVal aCoding As RTByteStreamStringCoding) As System.Text.Encoding
+            Select Case aCoding
+                Case RTByteStreamStringCoding.RTUnicodeString : Return System.Text.Encoding.BigEndianUnicode
+                Case RTByteStreamStringCoding.RTUTF8String : Return System.Text.Encoding.UTF8
+                Case RTByteStreamStringCoding.RTUTF32String : Return System.Text.Encoding.UTF32
+            End Select
+            Return System.Text.Encoding.ASCII
+        End Function
+
+        ''' <summary>
+        ''' Writes the bytes of a number, given least significant first.
+        ''' </summary>
+        Private Sub WriteNumber(ByVal aBytes As Byte(), ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
+            If Not abLittleEndian Then System.Array.Reverse(aBytes)
+            If abBitOrderMSB0 Then LSBToMSB(aBytes)
+            m_Bytes.AddRange(aBytes)
+        End Sub
+
+        ''' <summary>
+        ''' Reads anSize bytes of a number and gives them least significant first.
+        ''' </summary>
+        Private Function ReadNumber(ByVal anSize As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Byte()
+            Dim lBytes As Byte() = ReadBytes(anSize)
+            If abBitOrderMSB0 Then LSBToMSB(lBytes)
+            If Not abLittleEndian Then System.Array.Reverse(lBytes)
+            Return lBytes
+        End Function
+
         ''' <summary>
         ''' Reverses the bit order of every byte in place.
         ''' </summary>
         Public Shared Sub LSBToMSB(ByVal aBytes As Byte())
-            Throw New NotImplementedException()
+            For lIndex As Integer = 0 To aBytes.Length - 1
+                Dim lnIn As Integer = aBytes(lIndex)
+                Dim lnOut As Integer = 0
+                For lBit As Integer = 0 To 7
+                    If (lnIn And (1 << lBit)) <> 0 Then lnOut = lnOut Or (&H80 >> lBit)
+                Next
+                aBytes(lIndex) = CByte(lnOut)
+            Next
         End Sub
 
         Public ReadOnly Property Bytes() As Byte()
             Get
-                Throw New NotImplementedException()
+                Return m_Bytes.ToArray()
             End Get
         End Property
 
         Public ReadOnly Property Size() As Integer
             Get
-                Throw New NotImplementedException()
+                Return m_Bytes.Count
             End Get
         End Property
 
         Public ReadOnly Property Position() As Integer
             Get
-                Throw New NotImplementedException()
+                Return m_nPosition
             End Get
         End Property
 
         Public Sub WriteUI1(ByVal aValue As Byte, ByVal abBitOrderMSB0 As Boolean)
-            Throw New NotImplementedException()
+            WriteNumber(New Byte() {aValue}, True, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteI1(ByVal aValue As Short, ByVal abBitOrderMSB0 As Boolean)
@@ -72,7 +120,7 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         End Sub
 
         Public Sub WriteSingle(ByVal aValue As Single, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            Throw New NotImplementedException()
+            WriteNumber(System.BitConverter.GetBytes(aValue), abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteDouble(ByVal aValue As Double, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
@@ -86,15 +134,30 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         Public Function WriteString(ByVal aValue As String, ByVal aCoding As RTByteStreamStringCoding, ByVal anSize As Integer, _
                                     ByVal abPad As Boolean, ByVal abTruncate As Boolean, ByVal aFillChar As Char, _
                                     ByVal abCheckSize As Boolean) As Boolean
-            Throw New NotImplementedException()
+            Dim lBytes As New System.Collections.Generic.List(Of Byte)(Coding(aCoding).GetBytes(aValue))
+            If lBytes.Count > anSize Then
+                If abTruncate Then
+                    lBytes.RemoveRange(anSize, lBytes.Count - anSize)
+                ElseIf abCheckSize Then
+                    Return False
+                End If
+            End If
+            Dim lFill As Byte() = Coding(aCoding).GetBytes(New Char() {aFillChar})
+            While abPad AndAlso lBytes.Count < anSize
+                lBytes.AddRange(lFill)
+            End While
+            m_Bytes.AddRange(lBytes)
+            Return True
         End Function
 
         Public Sub WriteBytes(ByVal aBytes As Byte(), ByVal anSize As Integer)
-            Throw New NotImplementedException()
+            Dim lBytes(anSize - 1) As Byte
+            System.Array.Copy(aBytes, lBytes, System.Math.Min(anSize, aBytes.Length))
+            m_Bytes.AddRange(lBytes)
         End Sub
 
         Public Function ReadUI1(ByVal abBitOrderMSB0 As Boolean) As Byte
-            Throw New NotImplementedException()
+            Return ReadNumber(1, True, abBitOrderMSB0)(0)
         End Function
 
         Public Function ReadI1(ByVal abBitOrderMSB0 As Boolean) As Short
@@ -126,7 +189,7 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         End Function
 
         Public Function ReadSingle(ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Single
-            Throw New NotImplementedException()
+            Return System.BitConverter.ToSingle(ReadNumber(4, abLittleEndian, abBitOrderMSB0), 0)
         End Function
 
         Public Function ReadDouble(ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Double
@@ -139,11 +202,18 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         ''' </summary>
         Public Function ReadString(ByVal aCoding As RTByteStreamStringCoding, ByVal anSize As Integer, ByVal abTrim As Boolean, _
                                    ByVal aFillChar As Char, ByVal abStopAtZero As Boolean, ByVal abCheckSize As Boolean) As String
-            Throw New NotImplementedException()
+            If anSize <= 0 OrElse (Not abCheckSize AndAlso anSize > Size - Position) Then anSize = Size - Position
+            Dim lstrValue As String = Coding(aCoding).GetString(ReadBytes(anSize))
+            If abStopAtZero AndAlso lstrValue.IndexOf(vbNullChar) >= 0 Then lstrValue = lstrValue.Substring(0, lstrValue.IndexOf(vbNullChar))
+            If abTrim Then lstrValue = lstrValue.TrimEnd(aFillChar)
+            Return lstrValue
         End Function
 
         Public Function ReadBytes(ByVal anSize As Integer) As Byte()
-            Throw New NotImplementedException()
+            If anSize > Size - Position Then Throw New System.IO.EndOfStreamException()
+            Dim lBytes As Byte() = m_Bytes.GetRange(m_nPosition, anSize).ToArray()
+            m_nPosition += anSize
+            Return lBytes
         End Function
 
     End Class

@@ -6,6 +6,18 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
     ''' </summary>
     Public Class CRTCommPacket
 
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal aData As Byte())
+            Data = aData
+        End Sub
+
+        ''' <summary>
+        ''' The frame's bytes, as the protocol object builds or reads them.
+        ''' </summary>
+        Public Property Data() As Byte()
+
         ''' <summary>
         ''' Communication error codes. 0 means no error. Codes named "cec..." are the FDT
         ''' communication errors.
@@ -56,8 +68,11 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
     ''' </summary>
     Public Class CRTConvStr
 
+        ''' <summary>
+        ''' Two upper-case hex digits per byte, e.g. {1, 171} gives "01AB".
+        ''' </summary>
         Public Shared Function ByteArrayToHexStr(ByVal aBytes As Byte()) As String
-            Throw New NotImplementedException()
+            Return System.BitConverter.ToString(aBytes).Replace("-", "")
         End Function
 
         Public Shared Function HexStrToByteArray(ByVal aHexStr As String, ByVal abPadOdd As Boolean) As Byte()

@@ -32,23 +32,42 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' </summary>
         Public Property WatchDogTimeout() As Integer
 
+        Private m_FdtCommunication As Global.Jigfdt.Fdt100.IFdtCommunication
+        Private m_State As RTCommunicatorCommState = RTCommunicatorCommState.CommOff
+        Private m_Running As CRTTransactionGroup
+        Private m_nInvoke As Integer
+        Private m_nRepeatDelay As Integer = -1
+        Private ReadOnly m_Requests As New System.Collections.Generic.Dictionary(Of String, CRTTransaction())
+
+        ''' <summary>
+        ''' CommOff without a channel, CommOn with one, CommTxWaiting while a request waits for
+        ''' its answer, CommError after the channel aborted.
+        ''' </summary>
         Public ReadOnly Property CommState() As RTCommunicatorCommState
             Get
-                Throw New NotImplementedException()
+                Return m_State
             End Get
         End Property
 
+        ''' <summary>
+        ''' True while a transaction group runs.
+        ''' </summary>
         Public ReadOnly Property CommunicationIsBusy() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Running IsNot Nothing
             End Get
         End Property
 
         Public ReadOnly Property FdtCommunication() As Global.Jigfdt.Fdt100.IFdtCommunication
             Get
-                Throw New NotImplementedException()
+                Return m_FdtCommunication
             End Get
         End Property
+
+        Friend Sub SetFdtCommunication(ByVal aCommunication As Global.Jigfdt.Fdt100.IFdtCommunication)
+            m_FdtCommunication = aCommunication
+            m_State = If(aCommunication Is Nothing, RTCommunicatorCommState.CommOff, RTCommunicatorCommState.CommOn)
+        End Sub
 
         Public Function OpenConnection() As Boolean
             Throw New NotImplementedException()
@@ -58,15 +77,73 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Throw New NotImplementedException()
         End Sub
 
+        ''' <summary>
+        ''' The transactions of the group's last run (none before).
+        ''' </summary>
         Public Function GetDataExchangeRequests(ByVal aGroupId As String) As CRTTransaction()
-            Throw New NotImplementedException()
+            Dim lRequests As CRTTransaction() = Nothing
+            If m_Requests.TryGetValue(aGroupId, lRequests) Then Return lRequests
+            Return New CRTTransaction() {}
         End Function
 
         ''' <summary>
         ''' Sends the current transaction again after the given delay in milliseconds.
         ''' </summary>
         Public Sub RepeatCurrentTransaction(ByVal anDelay As Integer)
-            Throw New NotImplementedException()
+            m_nRepeatDelay = anDelay
+        End Sub
+
+        ''' <summary>
+        ''' Starts the group's transactions; False without a protocol object or while another
+        ''' group runs.
+        ''' </summary>
+        Friend Function Start(ByVal aGroup As CRTTransactionGroup, ByVal aTransactions As CRTTransaction()) As Boolean
+            If CommProtocolObject Is Nothing OrElse m_FdtCommunication Is Nothing OrElse m_Running IsNot Nothing Then Return False
+            m_Requests(aGroup.GroupId) = aTransactions
+            m_Running = aGroup
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Builds the transaction's request frame and hands it to the channel; False when the
+        ''' command builds none or the channel refuses it.
+        ''' </summary>
+        Friend Function Send(ByVal aTransaction As CRTTransaction, ByVal aRTContext As CRTContext) As Boolean
+            Dim lRequest As New Comm.CRTCommPacket()
+            If Not aTransaction.Command.BuildTransactionRequest(aRTContext, lRequest, aTransaction.Download) Then Return False
+            m_nInvoke += 1
+            aTransaction.InvokeId = m_nInvoke.ToString()
+            m_State = RTCommunicatorCommState.CommTxWaiting
+            Return m_FdtCommunication.TransactionRequest(CommunicationSink, aTransaction.InvokeId, lRequest.Data)
+        End Function
+
+        ''' <summary>
+        ''' Takes a repeat that the evaluated answer asked for: its delay, -1 when none.
+        ''' </summary>
+        Friend Function TakeRepeat() As Integer
+            TakeRepeat = m_nRepeatDelay
+            m_nRepeatDelay = -1
+        End Function
+
+        Friend Sub Finished()
+            m_Running = Nothing
+            If m_State = RTCommunicatorCommState.CommTxWaiting Then m_State = RTCommunicatorCommState.CommOn
+        End Sub
+
+        ''' <summary>
+        ''' The channel's answer goes to the running group; answers of other requests are dropped.
+        ''' </summary>
+        Friend Sub OnTransactionResponse(ByVal aInvokeId As String, ByVal aData As Byte())
+            If m_Running Is Nothing Then Return
+            m_Running.OnResponse(aInvokeId, aData)
+        End Sub
+
+        ''' <summary>
+        ''' The running group ends aborted; the connection counts as failed.
+        ''' </summary>
+        Friend Sub OnAbort()
+            If m_Running IsNot Nothing Then m_Running.OnAbort()
+            m_State = RTCommunicatorCommState.CommError
         End Sub
 
     End Class

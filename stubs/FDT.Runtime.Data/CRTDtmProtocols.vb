@@ -8,8 +8,24 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
         Private m_BusCategories() As String
 
+        ''' <summary>
+        ''' Takes the protocolId attribute of every SupportedProtocol element (any namespace);
+        ''' False when the text is no XML or names no protocol.
+        ''' </summary>
         Public Function ReadXML(ByVal aXmlDocument As String, ByVal aRTContext As CRTContext) As Boolean
-            Throw New NotImplementedException()
+            Dim lDocument As New System.Xml.XmlDocument
+            Try
+                lDocument.LoadXml(aXmlDocument)
+            Catch ex As System.Xml.XmlException
+                aRTContext.Tracer.ReportException(ex)
+                Return False
+            End Try
+            Dim lIds As New System.Collections.Generic.List(Of String)
+            For Each lId As System.Xml.XmlAttribute In lDocument.SelectNodes("//*[local-name()='SupportedProtocol']/@*[local-name()='protocolId']")
+                lIds.Add(lId.Value)
+            Next
+            m_BusCategories = lIds.ToArray()
+            Return lIds.Count > 0
         End Function
 
         ''' <summary>

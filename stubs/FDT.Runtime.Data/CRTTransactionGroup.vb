@@ -8,10 +8,17 @@ Namespace MIDETRA.DTM.FDT.Runtime
             ComSucceed
             ComRetriesExceeded
             ComRejected
+            ComAborted
         End Enum
 
-        Private ReadOnly m_RTContext As CRTContext
+        Protected ReadOnly m_RTContext As CRTContext
         Private m_GroupId As String = String.Empty
+        Private m_Transactions As CRTTransaction() = New CRTTransaction() {}
+        Private m_nCurrent As Integer
+        Private m_nRetries As Integer
+        Private m_Listener As IRTProgress
+        Private m_ExtraData As Object
+        Private m_LastResultStatus As RTTransactionGroupStatus = RTTransactionGroupStatus.RTGroupOk
 
         Public Sub New(ByVal aRTContext As CRTContext)
             m_RTContext = aRTContext
@@ -27,11 +34,108 @@ Namespace MIDETRA.DTM.FDT.Runtime
             m_GroupId = aGroupId
         End Sub
 
+        ''' <summary>
+        ''' ComSucceed when every transaction went through; else the last failure: ComRejected
+        ''' (the command refused the answer), ComRetriesExceeded (no answer after the retries),
+        ''' ComAborted (the channel aborted or the run was canceled).
+        ''' </summary>
         Public ReadOnly Property LastResultStatus() As RTTransactionGroupStatus
             Get
-                Throw New NotImplementedException()
+                Return m_LastResultStatus
             End Get
         End Property
+
+        ''' <summary>
+        ''' Takes the list's commands as transactions, in list order, and starts sending them;
+        ''' the listener gets progress after each and the finish with aExtraData. False when the
+        ''' communicator refuses or the first request cannot be sent.
+        ''' </summary>
+        Protected Function Run(ByVal aCommandList As Comm.IRTCommandList, ByVal aListener As IRTProgress, ByVal aExtraData As Object) As Boolean
+            Dim lTransactions As New System.Collections.Generic.List(Of CRTTransaction)
+            Dim lCommand As Comm.IRTCommand = Nothing
+            Dim lbDownload As Boolean
+            aCommandList.First(lCommand, lbDownload)
+            While lCommand IsNot Nothing
+                lTransactions.Add(New CRTTransaction(lCommand, lbDownload))
+                aCommandList.NextElement(lCommand, lbDownload)
+            End While
+            m_Transactions = lTransactions.ToArray()
+            If Not m_RTContext.Communicator.Start(Me, m_Transactions) Then Return False
+            m_Listener = aListener
+            m_ExtraData = aExtraData
+            m_nCurrent = 0
+            m_nRetries = 0
+            m_LastResultStatus = RTTransactionGroupStatus.ComSucceed
+            If m_Transactions.Length > 0 AndAlso Not m_RTContext.Communicator.Send(m_Transactions(0), m_RTContext) Then
+                m_RTContext.Communicator.Finished()
+                Return False
+            End If
+            If m_Transactions.Length = 0 Then Finish()
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' The answer to the current transaction: no answer is sent again up to the
+        ''' communicator's CommunicationErrorRetries; an answer goes to the command, which may ask
+        ''' for it to be repeated (busy). A failure ends the run unless the communicator's
+        ''' ErrorBehavior is ProceedOnError.
+        ''' </summary>
+        Friend Sub OnResponse(ByVal aInvokeId As String, ByVal aData As Byte())
+            Dim lTransaction As CRTTransaction = m_Transactions(m_nCurrent)
+            If aInvokeId <> lTransaction.InvokeId Then Return
+            Dim lbOk As Boolean
+            If aData Is Nothing Then
+                m_nRetries += 1
+                If m_nRetries <= m_RTContext.Communicator.CommunicationErrorRetries Then
+                    SendCurrent()
+                    Return
+                End If
+                lTransaction.StatusCode = CRTTransaction.RTTransactionStatusCode.RTStatusMessageResponseTimeOutError
+                lTransaction.Command.CommError = Comm.CRTCommPacket.RTCommErrorCode.cecTimeout
+                m_LastResultStatus = RTTransactionGroupStatus.ComRetriesExceeded
+            Else
+                lbOk = lTransaction.Command.EvaluateTransactionResponse(m_RTContext, New Comm.CRTCommPacket(aData), lTransaction.Download)
+                Dim lnDelay As Integer = m_RTContext.Communicator.TakeRepeat()
+                If lnDelay >= 0 Then
+                    System.Threading.Thread.Sleep(lnDelay)
+                    SendCurrent()
+                    Return
+                End If
+                If Not lbOk Then m_LastResultStatus = RTTransactionGroupStatus.ComRejected
+            End If
+            m_nCurrent += 1
+            m_nRetries = 0
+            If m_Listener IsNot Nothing Then m_Listener.OnProcessProgress(m_GroupId, CShort(100 * m_nCurrent \ m_Transactions.Length), m_ExtraData)
+            If m_nCurrent >= m_Transactions.Length OrElse (Not lbOk AndAlso m_RTContext.Communicator.ErrorBehavior <> CRTCommunicator.RTCommunicationErrorBehavior.ProceedOnError) Then
+                Finish()
+            Else
+                SendCurrent()
+            End If
+        End Sub
+
+        Private Sub SendCurrent()
+            If Not m_RTContext.Communicator.Send(m_Transactions(m_nCurrent), m_RTContext) Then
+                m_Transactions(m_nCurrent).StatusCode = CRTTransaction.RTTransactionStatusCode.RTStatusMessageSendingError
+                m_LastResultStatus = RTTransactionGroupStatus.ComRejected
+                Finish()
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Ends the run: the transaction not answered yet and the ones not sent count as aborted.
+        ''' </summary>
+        Friend Sub OnAbort()
+            For lIndex As Integer = m_nCurrent To m_Transactions.Length - 1
+                m_Transactions(lIndex).StatusCode = CRTTransaction.RTTransactionStatusCode.RTStatusOperationAbortedError
+            Next
+            m_LastResultStatus = RTTransactionGroupStatus.ComAborted
+            Finish()
+        End Sub
+
+        Protected Overridable Sub Finish()
+            m_RTContext.Communicator.Finished()
+            If m_Listener IsNot Nothing Then m_Listener.OnProcessFinished(m_GroupId, m_ExtraData)
+        End Sub
 
         Public Function OpenConnection() As RTTransactionGroupStatus
             Throw New NotImplementedException()
@@ -79,37 +183,82 @@ Namespace MIDETRA.DTM.FDT.Runtime
             RTStateError
         End Enum
 
+        Private m_State As RTOnlineTransactionState
+        Private m_bInProcess As Boolean
+
         Public Sub New(ByVal aRTContext As CRTContext)
             MyBase.New(aRTContext)
         End Sub
 
+        ''' <summary>
+        ''' The phase of the last request; RTStateError once a run ended with a failure.
+        ''' </summary>
         Public ReadOnly Property OnlineTransactionState() As RTOnlineTransactionState
             Get
-                Throw New NotImplementedException()
+                Return m_State
             End Get
         End Property
 
         Public Function UploadRequest(ByVal aInvokeId As String, ByVal aCommandList As Comm.IRTCommandList, _
                                       ByVal abWithValidate As Boolean, ByVal abShowProgress As Boolean, _
                                       ByVal aListener As IRTProgress, ByVal aExtraData As Object) As Boolean
-            Throw New NotImplementedException()
+            Return Request(aInvokeId, aCommandList, If(abWithValidate, RTOnlineTransactionState.RTStateValidateUpload, RTOnlineTransactionState.RTStateUploadParameters), aListener, aExtraData)
         End Function
 
         Public Function DownloadRequest(ByVal aInvokeId As String, ByVal aCommandList As Comm.IRTCommandList, _
                                         ByVal abWithValidate As Boolean, ByVal abShowProgress As Boolean, _
                                         ByVal aListener As IRTProgress, ByVal aExtraData As Object) As Boolean
-            Throw New NotImplementedException()
+            Return Request(aInvokeId, aCommandList, If(abWithValidate, RTOnlineTransactionState.RTStateValidateDownload, RTOnlineTransactionState.RTStateDownloadParameters), aListener, aExtraData)
         End Function
 
-        Public Function CancelUpDownload(ByVal aInvokeId As String) As Boolean
-            Throw New NotImplementedException()
+        Private ReadOnly Property IsDownload() As Boolean
+            Get
+                Return m_State = RTOnlineTransactionState.RTStateDownloadParameters OrElse m_State = RTOnlineTransactionState.RTStateValidateDownload
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' A process runs from the request until EndProcess, or until it ends with a failure;
+        ''' meanwhile another request is refused. The DTM hears of its start and, after the
+        ''' listener, of its end (DtmEvent ComPlugIn..., True when it succeeded).
+        ''' </summary>
+        Private Function Request(ByVal aInvokeId As String, ByVal aCommandList As Comm.IRTCommandList, ByVal aState As RTOnlineTransactionState, ByVal aListener As IRTProgress, ByVal aExtraData As Object) As Boolean
+            If m_bInProcess Then Return False
+            AssignGroupId(aInvokeId)
+            m_State = aState
+            m_bInProcess = True
+            m_RTContext.DtmInterface.DtmEvent(If(IsDownload, CRTDtmInterface.RTDtmEventType.ComPlugInDownloadNotify, CRTDtmInterface.RTDtmEventType.ComPlugInUploadNotify))
+            If Run(aCommandList, aListener, aExtraData) Then Return True
+            m_bInProcess = False
+            m_RTContext.DtmInterface.DtmEvent(If(IsDownload, CRTDtmInterface.RTDtmEventType.ComPlugInDownloadFinishedNotify, CRTDtmInterface.RTDtmEventType.ComPlugInUploadFinishedNotify), False)
+            Return False
         End Function
+
+        ''' <summary>
+        ''' Ends the running process of that invoke id as aborted; False when none runs.
+        ''' </summary>
+        Public Function CancelUpDownload(ByVal aInvokeId As String) As Boolean
+            If Not m_bInProcess OrElse Not CRTContext.GuidStringsMatch(aInvokeId, GroupId) OrElse Not m_RTContext.Communicator.CommunicationIsBusy Then Return False
+            OnAbort()
+            Return True
+        End Function
+
+        Protected Overrides Sub Finish()
+            Dim lEvent As CRTDtmInterface.RTDtmEventType = If(IsDownload, CRTDtmInterface.RTDtmEventType.ComPlugInDownloadFinishedNotify, CRTDtmInterface.RTDtmEventType.ComPlugInUploadFinishedNotify)
+            Dim lbSucceeded As Boolean = (LastResultStatus = RTTransactionGroupStatus.ComSucceed)
+            If Not lbSucceeded Then
+                m_State = RTOnlineTransactionState.RTStateError
+                m_bInProcess = False
+            End If
+            MyBase.Finish()
+            m_RTContext.DtmInterface.DtmEvent(lEvent, lbSucceeded)
+        End Sub
 
         ''' <summary>
         ''' Ends the up/download process; called by name through the DTM interface's queue.
         ''' </summary>
         Public Sub EndProcess(ByVal abAborted As Boolean)
-            Throw New NotImplementedException()
+            m_bInProcess = False
         End Sub
 
     End Class
@@ -118,6 +267,14 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' One transaction of a group: the command it carries and its status.
     ''' </summary>
     Public Class CRTTransaction
+
+        Friend Sub New(ByVal aCommand As Comm.IRTCommand, ByVal abDownload As Boolean)
+            Command = aCommand
+            Download = abDownload
+        End Sub
+
+        Friend ReadOnly Download As Boolean
+        Friend InvokeId As String
 
         Public Enum RTTransactionStatusCode
             RTStatusOk
@@ -131,16 +288,8 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Enum
 
         Public ReadOnly Property Command() As Comm.IRTCommand
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
 
-        Public ReadOnly Property StatusCode() As RTTransactionStatusCode
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        Public Property StatusCode() As RTTransactionStatusCode
 
     End Class
 

@@ -140,8 +140,22 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The runtime's own message texts (English).
+        ''' </summary>
+        Private Shared ReadOnly s_RuntimeMessages As New System.Collections.Generic.Dictionary(Of String, String) From {
+            {"comm_err_at_param_upload", "Communication error while uploading the parameters."},
+            {"comm_err_at_param_download", "Communication error while downloading the parameters."},
+            {"comm_err_at_device_validation", "Communication error while validating the device."},
+            {"comm_recover_hint", "Check the connection to the device and try again."}}
+
+        ''' <summary>
+        ''' The runtime's text of the key; the key itself when the runtime has none.
+        ''' </summary>
         Public Function GetRuntimeDictionaryMessage(ByVal aKey As String) As String
-            Throw New NotImplementedException()
+            Dim lText As String = Nothing
+            If s_RuntimeMessages.TryGetValue(aKey, lText) Then Return lText
+            Return aKey
         End Function
 
         ''' <summary>
@@ -158,7 +172,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
                                        Optional ByVal aDefButton As System.Windows.Forms.MessageBoxDefaultButton = System.Windows.Forms.MessageBoxDefaultButton.Button1, _
                                        Optional ByVal aHelpFile As String = Nothing, _
                                        Optional ByVal aHelpContext As String = Nothing) As System.Windows.Forms.DialogResult
-            Throw New NotImplementedException()
+            Return FDTContainer.FdtContainer.DisplayMessage(SystemTag, aMsgText, aButtons)
         End Function
 
         ''' <summary>
@@ -511,8 +525,13 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Throw New NotImplementedException()
         End Sub
 
+        ''' <summary>
+        ''' The events the trail took, in order.
+        ''' </summary>
+        Public ReadOnly Property Events As New System.Collections.Generic.List(Of CRTAuditTrailEvent)()
+
         Public Sub OnEvents(ByVal aEvents() As CRTAuditTrailEvent)
-            Throw New NotImplementedException()
+            Events.AddRange(aEvents)
         End Sub
 
         Public Sub OnEvents(ByVal aSequence As String, ByVal aEvents() As CRTAuditTrailEvent)
@@ -541,16 +560,23 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' </summary>
     Public Class CRTParameterPath
 
+        Public Const Separator As Char = "/"c
+
+        ''' <summary>
+        ''' The two paths joined by one separator.
+        ''' </summary>
         Public Shared Function CombinePaths(ByVal aPath1 As String, ByVal aPath2 As String) As String
-            Throw New NotImplementedException()
+            If String.IsNullOrEmpty(aPath1) Then Return aPath2
+            If String.IsNullOrEmpty(aPath2) Then Return aPath1
+            Return aPath1.TrimEnd(Separator) & Separator & aPath2.TrimStart(Separator)
         End Function
 
         Public Shared Sub SupplyLeadingSeparator(ByRef aPath As String)
-            Throw New NotImplementedException()
+            If Not aPath.StartsWith(Separator) Then aPath = Separator & aPath
         End Sub
 
         Public Shared Sub SupplyTrailingSeparator(ByRef aPath As String)
-            Throw New NotImplementedException()
+            If Not aPath.EndsWith(Separator) Then aPath &= Separator
         End Sub
 
     End Class

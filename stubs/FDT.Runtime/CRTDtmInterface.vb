@@ -57,6 +57,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Enum
 
         Private ReadOnly m_RtContext As CRTContext
+        Private ReadOnly m_InQueue As New CRTInQueue()
         ' Nothing until InitNew or ReleaseEnvironment moves the state.
         Private m_FdtState As RTDtmFdtState?
 
@@ -104,7 +105,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' </summary>
         Public ReadOnly Property InQueue As CRTInQueue
             Get
-                Throw New NotImplementedException()
+                Return m_InQueue
             End Get
         End Property
 
@@ -169,16 +170,31 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Return True
         End Function
 
+        ''' <summary>
+        ''' The communicator takes the channel (Nothing: none).
+        ''' </summary>
         Protected Overridable Function IDtm_SetCommunication(ByVal communication As Jigfdt.Fdt100.IFdtCommunication) As Boolean
-            Throw New NotImplementedException()
+            m_RtContext.Communicator.SetFdtCommunication(communication)
+            Return True
         End Function
 
         Protected Overridable Function IDtm_ReleaseCommunication() As Boolean
-            Throw New NotImplementedException()
+            m_RtContext.Communicator.SetFdtCommunication(Nothing)
+            Return True
         End Function
 
+        ''' <summary>
+        ''' The communicator ends what runs and marks the connection failed.
+        ''' </summary>
         Protected Overridable Sub IFdtCommunicationEvents_OnAbort(ByVal CommunicationReference As String)
-            Throw New NotImplementedException()
+            m_RtContext.Communicator.OnAbort()
+        End Sub
+
+        ''' <summary>
+        ''' The communication sink passes the channel's abort here.
+        ''' </summary>
+        Friend Sub OnAbort(ByVal aCommunicationReference As String)
+            IFdtCommunicationEvents_OnAbort(aCommunicationReference)
         End Sub
 
         ''' <summary>
@@ -347,21 +363,59 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Return result
         End Function
 
+        Private Function Fdt_SetCommunication(ByVal communication As Jigfdt.Fdt100.IFdtCommunication) As Boolean Implements Jigfdt.Fdt100.IDtm.SetCommunication
+            Dim result As Boolean = False
+            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), communication)
+            Try
+                result = IDtm_SetCommunication(communication)
+            Catch ex As Exception
+                Tracer.ReportException(ex)
+            Finally
+                Tracer.LeaveMethod(result)
+            End Try
+            Return result
+        End Function
+
+        Private Function Fdt_ReleaseCommunication() As Boolean Implements Jigfdt.Fdt100.IDtm.ReleaseCommunication
+            Dim result As Boolean = False
+            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod())
+            Try
+                result = IDtm_ReleaseCommunication()
+            Catch ex As Exception
+                Tracer.ReportException(ex)
+            Finally
+                Tracer.LeaveMethod(result)
+            End Try
+            Return result
+        End Function
+
 #End Region
 
     End Class
 
     ''' <summary>
-    ''' Queue of calls that run later on the DTM's thread.
+    ''' Queue of calls that run later on the DTM's thread: the runtime runs them (Run) when an
+    ''' event of the frame's channel has been handled.
     ''' </summary>
     Public Class CRTInQueue
 
+        Private ReadOnly m_Calls As New System.Collections.Generic.Queue(Of System.Action)
+
         Public Sub AsyncInvoke(ByVal aTarget As Object, ByVal aMethodName As String, ByVal ParamArray aArguments() As Object)
-            Throw New NotImplementedException()
+            AsyncInvoke(aTarget, aTarget.GetType().GetMethod(aMethodName), aArguments)
         End Sub
 
         Public Sub AsyncInvoke(ByVal aTarget As Object, ByVal aMethod As System.Reflection.MethodBase, ByVal ParamArray aArguments() As Object)
-            Throw New NotImplementedException()
+            m_Calls.Enqueue(Sub() aMethod.Invoke(aTarget, aArguments))
+        End Sub
+
+        ''' <summary>
+        ''' Runs the queued calls in order, also those queued meanwhile.
+        ''' </summary>
+        Friend Sub Run()
+            While m_Calls.Count > 0
+                m_Calls.Dequeue()()
+            End While
         End Sub
 
     End Class

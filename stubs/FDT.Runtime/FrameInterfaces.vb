@@ -63,15 +63,15 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Function
 
         Public Sub OnPrint(ByVal aSystemTag As String, ByVal aFunctionCall As String)
-            Throw New NotImplementedException()
+            m_FdtContainer.OnPrint(aSystemTag, aFunctionCall)
         End Sub
 
         Public Function OpenActiveXControlRequest(ByVal aSystemTag As String, ByVal aFunctionCall As String) As Boolean
-            Throw New NotImplementedException()
+            Return m_FdtContainer.OpenActiveXControlRequest(aSystemTag, aFunctionCall)
         End Function
 
         Public Function CloseActiveXControlRequest(ByVal aInvokeId As String) As Boolean
-            Throw New NotImplementedException()
+            Return m_FdtContainer.CloseActiveXControlRequest(aInvokeId)
         End Function
 
         Public Sub OnApplicationClosed(ByVal aInvokeId As String)
@@ -84,11 +84,25 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' Receives the answers of the parent communication channel (the communicator's CommunicationSink).
     ''' </summary>
     Public Class CRTFdtCommunicationInterface
+        Implements Jigfdt.Fdt100.IFdtCommunicationEvents
 
         Private ReadOnly m_RtContext As CRTContext
 
         Public Sub New(ByVal aRTContext As CRTContext)
             m_RtContext = aRTContext
+        End Sub
+
+        ''' <summary>
+        ''' The answer goes to the communicator; then the DTM's queued calls run.
+        ''' </summary>
+        Private Sub OnTransactionResponse(ByVal invokeId As String, ByVal data As Byte()) Implements Jigfdt.Fdt100.IFdtCommunicationEvents.OnTransactionResponse
+            m_RtContext.Communicator.OnTransactionResponse(invokeId, data)
+            m_RtContext.DtmInterface.InQueue.Run()
+        End Sub
+
+        Private Sub OnAbort(ByVal communicationReference As String) Implements Jigfdt.Fdt100.IFdtCommunicationEvents.OnAbort
+            m_RtContext.DtmInterface.OnAbort(communicationReference)
+            m_RtContext.DtmInterface.InQueue.Run()
         End Sub
 
     End Class

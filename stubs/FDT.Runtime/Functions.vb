@@ -8,6 +8,10 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
         Public Enum RTFdtApplicationId
             FdtNoApplication
+            fdtOnlineParameterize
+            fdtOfflineParameterize
+            fdtDiagnosis
+            fdtObserve
         End Enum
 
         Public Sub New()
@@ -17,42 +21,80 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' Copies the given call.
         ''' </summary>
         Public Sub New(ByVal aFunctionCall As CRTFunctionCall)
-            Throw New NotImplementedException()
+            FunctionId = aFunctionCall.FunctionId
+            ApplicationID = aFunctionCall.ApplicationID
+            OperationPhase = aFunctionCall.OperationPhase
         End Sub
 
         Public Property FunctionId As Integer
         Public Property ApplicationID As RTFdtApplicationId
         Public Property OperationPhase As String
 
+        ''' <summary>
+        ''' Reads &lt;FunctionCall functionId applicationId operationPhase/&gt;; False when the text is no such call.
+        ''' </summary>
         Public Function ReadXML(ByVal aFunctionCall As String, ByVal aRtContext As CRTContext) As Boolean
-            Throw New NotImplementedException()
+            Dim lDoc As New System.Xml.XmlDocument()
+            Try
+                lDoc.LoadXml(aFunctionCall)
+            Catch ex As System.Xml.XmlException
+                Return False
+            End Try
+            Dim lCall As System.Xml.XmlElement = TryCast(lDoc.SelectSingleNode("//FunctionCall"), System.Xml.XmlElement)
+            Dim lId As Integer
+            If lCall Is Nothing OrElse Not Integer.TryParse(lCall.GetAttribute("functionId"), lId) Then Return False
+            FunctionId = lId
+            ApplicationID = DecodeApplicationID(lCall.GetAttribute("applicationId"))
+            OperationPhase = lCall.GetAttribute("operationPhase")
+            Return True
         End Function
 
         Public Function CreateXML(ByVal aRtContext As CRTContext) As String
-            Throw New NotImplementedException()
+            Dim lDoc As New System.Xml.XmlDocument()
+            Dim lCall As System.Xml.XmlElement = lDoc.CreateElement("FunctionCall")
+            lDoc.AppendChild(lDoc.CreateElement("FDT")).AppendChild(lCall)
+            lCall.SetAttribute("functionId", FunctionId.ToString())
+            If ApplicationID <> RTFdtApplicationId.FdtNoApplication Then lCall.SetAttribute("applicationId", ApplicationID.ToString())
+            If Not String.IsNullOrEmpty(OperationPhase) Then lCall.SetAttribute("operationPhase", OperationPhase)
+            Return lDoc.OuterXml
         End Function
 
         ''' <summary>
-        ''' Attaches information to this call at the function manager; Nothing removes it.
+        ''' Attaches information to this call's function at the function manager; Nothing removes it.
         ''' </summary>
         Public Sub AssociateInformation(ByVal aFunctionMan As CRTFunctionMan, ByVal aInformation As Object)
-            Throw New NotImplementedException()
+            If aInformation Is Nothing Then
+                aFunctionMan.m_AssociatedInformation.Remove(FunctionId)
+            Else
+                If Not aFunctionMan.m_AssociatedInformation.ContainsKey(FunctionId) Then aFunctionMan.m_AssociatedInformation(FunctionId) = New List(Of Object)()
+                aFunctionMan.m_AssociatedInformation(FunctionId).Add(aInformation)
+            End If
         End Sub
 
+        ''' <summary>
+        ''' The last (or first) information attached to this call's function; Nothing when none.
+        ''' </summary>
         Public Function GetAssociatedInformation(ByVal aFunctionMan As CRTFunctionMan, ByVal aLast As Boolean) As Object
-            Throw New NotImplementedException()
+            Dim lInformation As List(Of Object) = Nothing
+            If Not aFunctionMan.m_AssociatedInformation.TryGetValue(FunctionId, lInformation) Then Return Nothing
+            Return If(aLast, lInformation(lInformation.Count - 1), lInformation(0))
         End Function
 
         Public Shared Function IsOnlineApplicationId(ByVal aApplicationId As RTFdtApplicationId) As Boolean
-            Throw New NotImplementedException()
+            Return aApplicationId = RTFdtApplicationId.fdtOnlineParameterize OrElse aApplicationId = RTFdtApplicationId.fdtDiagnosis OrElse aApplicationId = RTFdtApplicationId.fdtObserve
         End Function
 
         Public Shared Function IsObserverApplicationId(ByVal aApplicationId As RTFdtApplicationId) As Boolean
-            Throw New NotImplementedException()
+            Return aApplicationId = RTFdtApplicationId.fdtObserve
         End Function
 
+        ''' <summary>
+        ''' The application id of that name (case ignored); FdtNoApplication for any other text.
+        ''' </summary>
         Public Shared Function DecodeApplicationID(ByVal aApplicationId As String) As RTFdtApplicationId
-            Throw New NotImplementedException()
+            Dim lId As RTFdtApplicationId
+            If [Enum].TryParse(aApplicationId, True, lId) AndAlso [Enum].IsDefined(GetType(RTFdtApplicationId), lId) Then Return lId
+            Return RTFdtApplicationId.FdtNoApplication
         End Function
 
     End Class
@@ -66,30 +108,70 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' What the runtime keeps about one function.
         ''' </summary>
         Public Class CRTFunctionInfo
+            Friend Sub New(ByVal aItem As CRTDtmFunctionInfo.CInvokeFunctionItem)
+                FunctionId = aItem.TreeId
+                ApplicationId = aItem.ApplicationId
+                HasGui = TypeOf aItem Is CRTDtmFunctionInfo.CUIFunctionItem
+                Printable = HasGui AndAlso CType(aItem, CRTDtmFunctionInfo.CUIFunctionItem).Printable
+            End Sub
             Public ReadOnly Property FunctionId As Integer
             Public ReadOnly Property ApplicationId As CRTFunctionCall.RTFdtApplicationId
             Public ReadOnly Property HasGui As Boolean
             Public ReadOnly Property Printable As Boolean
         End Class
 
-        Public ReadOnly Property DefaultFunctionID As String
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        Private ReadOnly m_Infos As New Dictionary(Of Integer, CRTFunctionInfo)()
 
-        Public ReadOnly Property ActiveOperationPhase As String
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        ''' <summary>
+        ''' Caches the functions of the menu (Nothing: none) by function id.
+        ''' </summary>
+        Friend Sub New(ByVal aInfo As CRTDtmFunctionInfo)
+            If aInfo Is Nothing Then Return
+            DefaultFunctionID = aInfo.DefaultFunctionTreeId.ToString()
+            CacheItems(aInfo.Items)
+        End Sub
+
+        Private Sub CacheItems(ByVal aItems As CRTDtmFunctionInfo.CFunctionItem())
+            For Each lItem As CRTDtmFunctionInfo.CFunctionItem In aItems
+                If TypeOf lItem Is CRTDtmFunctionInfo.CFunctionGroup Then
+                    CacheItems(CType(lItem, CRTDtmFunctionInfo.CFunctionGroup).Items)
+                ElseIf TypeOf lItem Is CRTDtmFunctionInfo.CInvokeFunctionItem Then
+                    Dim lInfo As New CRTFunctionInfo(CType(lItem, CRTDtmFunctionInfo.CInvokeFunctionItem))
+                    m_Infos(lInfo.FunctionId) = lInfo
+                End If
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The menu's default function tree id as text; empty without a menu.
+        ''' </summary>
+        Public ReadOnly Property DefaultFunctionID As String = String.Empty
+
+        ''' <summary>
+        ''' The operation phase the frame set; the frame stand-in sets none.
+        ''' </summary>
+        Public ReadOnly Property ActiveOperationPhase As String = String.Empty
 
         Public Function GetCachedFunctionInfo(ByVal aFunctionId As Integer) As CRTFunctionInfo
-            Throw New NotImplementedException()
+            Dim lInfo As CRTFunctionInfo = Nothing
+            m_Infos.TryGetValue(aFunctionId, lInfo)
+            Return lInfo
         End Function
 
+        ''' <summary>
+        ''' The documents of the current language: texts Fdt.Document.1, .2 ... (label) with their
+        ''' ".file" texts (file or URL), up to the first number without a label.
+        ''' </summary>
         Public Shared Function GetActiveFunctionDocuments(ByVal aRtContext As CRTContext) As CRTDtmFunctionInfo.CDocumentItem()
-            Throw New NotImplementedException()
+            Dim lDocuments As New List(Of CRTDtmFunctionInfo.CDocumentItem)()
+            Dim lLabel As String = Nothing
+            While aRtContext.Translator.GetTextEntry("Document", (lDocuments.Count + 1).ToString(), "text", lLabel)
+                Dim lFile As String = String.Empty
+                aRtContext.Translator.GetTextEntry("Document", (lDocuments.Count + 1).ToString(), "file", lFile)
+                lDocuments.Add(New CRTDtmFunctionInfo.CDocumentItem(lLabel, lFile))
+                lLabel = Nothing
+            End While
+            Return lDocuments.ToArray()
         End Function
 
     End Class
@@ -134,6 +216,10 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' A document of the help menu.
         ''' </summary>
         Public Class CDocumentItem
+            Friend Sub New(ByVal aLabel As String, ByVal aFileOrUrl As String)
+                Label = aLabel
+                FileOrUrl = aFileOrUrl
+            End Sub
             Public ReadOnly Property Label As String
             Public ReadOnly Property FileOrUrl As String
         End Class
@@ -161,6 +247,11 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
         Private ReadOnly m_RtContext As CRTContext
         Private ReadOnly m_InvokeFunctions As New Hashtable()
+        Private m_DtmFunctions As CRTDtmFunctions
+        ''' <summary>
+        ''' Information attached to function calls (CRTFunctionCall.AssociateInformation), by function id.
+        ''' </summary>
+        Friend ReadOnly m_AssociatedInformation As New Dictionary(Of Integer, List(Of Object))()
 
         Public Sub New(ByVal aRTContext As CRTContext)
             m_RtContext = aRTContext
@@ -172,9 +263,13 @@ Namespace MIDETRA.DTM.FDT.Runtime
             End Get
         End Property
 
+        ''' <summary>
+        ''' The data model's functions (IRTDataModel.GetDtmFunctions), read at the first request.
+        ''' </summary>
         Public ReadOnly Property DtmFunctions As CRTDtmFunctions
             Get
-                Throw New NotImplementedException()
+                If m_DtmFunctions Is Nothing Then OnFunctionChanged()
+                Return m_DtmFunctions
             End Get
         End Property
 
@@ -183,14 +278,24 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Sub
 
         ''' <summary>
-        ''' Tells the frame that the functions changed.
+        ''' The functions changed: they are read again from the data model.
         ''' </summary>
         Public Sub OnFunctionChanged()
-            Throw New NotImplementedException()
+            m_DtmFunctions = New CRTDtmFunctions(m_RtContext.DataModel.GetDtmFunctions())
         End Sub
 
+        ''' <summary>
+        ''' Runs the invoke function registered under the name for the function of that id;
+        ''' FinishWithError when no function has that name.
+        ''' </summary>
+        Public Function InvokeFunction(ByVal aInvokeID As String, ByVal aName As String, ByVal aFunctionId As Integer) As InvokeFunctionResult
+            Dim lFunction As DInvokeFunction = CType(m_InvokeFunctions(aName), DInvokeFunction)
+            If lFunction Is Nothing Then Return InvokeFunctionResult.FinishWithError
+            Return lFunction(aInvokeID, DtmFunctions.GetCachedFunctionInfo(aFunctionId))
+        End Function
+
         Protected Function GetFunctionInfo(ByVal aFuncCall As CRTFunctionCall) As CRTDtmFunctions.CRTFunctionInfo
-            Throw New NotImplementedException()
+            Return DtmFunctions.GetCachedFunctionInfo(aFuncCall.FunctionId)
         End Function
 
         ''' <summary>
@@ -211,9 +316,34 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' </summary>
     Public Class CRTDtmDocumentation
 
+        ''' <summary>
+        ''' The root element (the FDT data types bound to the prefix "fdt") holds a Heading (label)
+        ''' per directory of the list, with what lies under it, and a Variable per parameter as the
+        ''' parameter writes it (WriteToDocVariable).
+        ''' </summary>
         Public Function CreateXML(ByVal aRtContext As CRTContext, ByVal aRootName As String, ByVal aParameterList As IRTParameterList, ByVal aVolatileParameterList As IRTParameterList) As String
-            Throw New NotImplementedException()
+            Dim lDoc As New System.Xml.XmlDocument()
+            Dim lRoot As System.Xml.XmlElement = lDoc.CreateElement(aRootName)
+            lRoot.SetAttribute("xmlns:fdt", "x-schema:FDTDataTypesSchema.xml")
+            lDoc.AppendChild(lRoot)
+            WriteLevel(aRtContext, aParameterList, aParameterList.First(), lRoot)
+            Return lDoc.OuterXml
         End Function
+
+        Private Sub WriteLevel(ByVal aRtContext As CRTContext, ByVal aList As IRTParameterList, ByVal aFirst As IRTParameter, ByVal aParent As System.Xml.XmlElement)
+            Dim lCurrent As IRTParameter = aFirst
+            While lCurrent IsNot Nothing
+                If lCurrent.IsDirectory Then
+                    Dim lHeading As System.Xml.XmlElement = aRtContext.XmlHelpers.AddElement("Heading", aParent)
+                    aRtContext.XmlHelpers.AddAttribute("label", lCurrent.Label, lHeading)
+                    WriteLevel(aRtContext, aList, aList.FirstChildOf(lCurrent), lHeading)
+                Else
+                    Dim lVariable As System.Xml.XmlElement = aRtContext.XmlHelpers.AddElement("Variable", aParent)
+                    If Not lCurrent.WriteToDocVariable(lVariable) Then aParent.RemoveChild(lVariable)
+                End If
+                lCurrent = aList.NextOf(lCurrent)
+            End While
+        End Sub
 
     End Class
 

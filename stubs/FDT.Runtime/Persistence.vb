@@ -148,12 +148,36 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' </summary>
     Public Class CRTDtmParamPersist
 
+        ''' <summary>
+        ''' Reads the data set from the file into every persist object; False when there is no such file.
+        ''' </summary>
         Public Shared Function LoadDataFromFile(ByVal aRtContext As CRTContext, ByVal aFileName As String, ByVal aAskUser As Boolean) As Boolean
-            Throw New NotImplementedException()
+            Dim lstrFile As String = DataFile(aRtContext, aFileName)
+            If Not System.IO.File.Exists(lstrFile) Then Return False
+            Using lStream As System.IO.Stream = System.IO.File.OpenRead(lstrFile)
+                aRtContext.DtmDataState.ReadFromPropBag(New CRTPropertyBag(CType(New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter().Deserialize(lStream), IDictionary)))
+            End Using
+            Return True
         End Function
 
+        ''' <summary>
+        ''' Writes the data set of every persist object to the file.
+        ''' </summary>
         Public Shared Function SaveDataToFile(ByVal aRtContext As CRTContext, ByVal aFileName As String, ByVal aAskUser As Boolean) As Boolean
-            Throw New NotImplementedException()
+            Dim lProperties As New Hashtable()
+            aRtContext.DtmDataState.WriteToPropBag(New CRTPropertyBag(lProperties))
+            Using lStream As System.IO.Stream = System.IO.File.Create(DataFile(aRtContext, aFileName))
+                Call New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(lStream, lProperties)
+            End Using
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' The file named, or (the user naming none) the system tag's file in the user data folder.
+        ''' </summary>
+        Private Shared Function DataFile(ByVal aRtContext As CRTContext, ByVal aFileName As String) As String
+            If aFileName <> String.Empty Then Return aFileName
+            Return System.IO.Path.Combine(aRtContext.XmlHelpers.AppDataPath, aRtContext.SystemTag & ".dtmdata")
         End Function
 
     End Class

@@ -23,6 +23,39 @@ Namespace FrameStandIn
             Return True
         End Function
 
+        ''' <summary>
+        ''' The frame's user answers every dialog with Cancel when set, else with OK (Yes); DialogTexts keeps the questions.
+        ''' </summary>
+        Public Property AnswersCancel As Boolean
+        Public ReadOnly Property DialogTexts As New List(Of String)()
+        ''' <summary>
+        ''' The function calls of the print requests, of the user interfaces opened and the invoke ids of those closed.
+        ''' </summary>
+        Public ReadOnly Property PrintedCalls As New List(Of String)()
+        Public ReadOnly Property OpenedControls As New List(Of String)()
+        Public ReadOnly Property ClosedControls As New List(Of String)()
+
+        Private Function DisplayMessage(ByVal systemTag As String, ByVal text As String, ByVal buttons As System.Windows.Forms.MessageBoxButtons) As System.Windows.Forms.DialogResult Implements Jigfdt.Fdt100.IFdtContainer.DisplayMessage
+            DialogTexts.Add(text)
+            If AnswersCancel Then Return System.Windows.Forms.DialogResult.Cancel
+            If buttons = System.Windows.Forms.MessageBoxButtons.YesNo OrElse buttons = System.Windows.Forms.MessageBoxButtons.YesNoCancel Then Return System.Windows.Forms.DialogResult.Yes
+            Return System.Windows.Forms.DialogResult.OK
+        End Function
+
+        Private Sub OnPrint(ByVal systemTag As String, ByVal functionCall As String) Implements Jigfdt.Fdt100.IFdtContainer.OnPrint
+            PrintedCalls.Add(functionCall)
+        End Sub
+
+        Private Function OpenActiveXControlRequest(ByVal systemTag As String, ByVal functionCall As String) As Boolean Implements Jigfdt.Fdt100.IFdtContainer.OpenActiveXControlRequest
+            OpenedControls.Add(functionCall)
+            Return True
+        End Function
+
+        Private Function CloseActiveXControlRequest(ByVal invokeId As String) As Boolean Implements Jigfdt.Fdt100.IFdtContainer.CloseActiveXControlRequest
+            ClosedControls.Add(invokeId)
+            Return True
+        End Function
+
     End Class
 
 End Namespace

@@ -104,8 +104,14 @@ Namespace ICS.Libraries.Core
             m_Value = ConvertTo(aValue, m_DataType)
         End Sub
 
+        ''' <summary>
+        ''' The value as an Integer; RAW_CHANGED (anValue kept) when it is empty or does not convert.
+        ''' </summary>
         Public Function GetConvertValue(ByRef anValue As Integer) As eConvertValue
-            Throw New NotImplementedException()
+            Dim lValue As Object = ConvertTo(m_Value, System.TypeCode.Int32)
+            If lValue Is Nothing Then Return eConvertValue.RAW_CHANGED
+            anValue = CInt(lValue)
+            Return eConvertValue.Ok
         End Function
 
         ''' <summary>

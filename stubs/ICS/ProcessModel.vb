@@ -51,6 +51,12 @@ Namespace ICS.Libraries.ProcessModel
     ''' A list of transaction ids.
     ''' </summary>
     Public Class CProcessTransIdList
+
+        ''' <summary>
+        ''' The full names ("Block.Name") of the parameters the list holds.
+        ''' </summary>
+        Friend ReadOnly Names As New System.Collections.Generic.HashSet(Of String)
+
     End Class
 
     ''' <summary>
@@ -275,6 +281,16 @@ Namespace ICS.Libraries.ProcessModel
             End If
             If Not lTags.ContainsKey(aTag) Then lTags(aTag) = System.Tuple.Create(aTag.m_Value, aTag.m_bModified)
         End Sub
+
+        ''' <summary>
+        ''' True when the client changed the tag: aValue is the tag's value before its first change.
+        ''' </summary>
+        Friend Function TryGetRecorded(ByVal aClient As CProcessHistoryClient, ByVal aTag As CProcessTag, ByRef aValue As CProcessValue) As Boolean
+            Dim lTags As System.Collections.Generic.Dictionary(Of CProcessTag, System.Tuple(Of CProcessValue, Boolean)) = Nothing
+            If aClient Is Nothing OrElse aClient.Client Is Nothing OrElse Not m_History.TryGetValue(aClient.Client, lTags) OrElse Not lTags.ContainsKey(aTag) Then Return False
+            aValue = lTags(aTag).Item1
+            Return True
+        End Function
 
         ''' <summary>
         ''' Clears the history of the originator for the objects the condition selects (Nothing:

@@ -203,17 +203,33 @@ Namespace ICS.Libraries.ProcessModel
 
         Public Enum eClass
             eBusy
+            eSucceeded
+            eDeviceError
         End Enum
+
+        Private ReadOnly m_Class As eClass
+
+        ''' <summary>
+        ''' The code as the protocol classed it, with its text.
+        ''' </summary>
+        Public Sub New(ByVal anCode As Integer, ByVal aClass As eClass, ByVal astrText As String)
+            Code = anCode
+            m_Class = aClass
+            Text = astrText
+        End Sub
+
+        Public ReadOnly Property Code() As Integer
+        Public ReadOnly Property Text() As String
 
         Public ReadOnly Property [Class]() As eClass
             Get
-                Throw New NotImplementedException()
+                Return m_Class
             End Get
         End Property
 
         Public ReadOnly Property IsSucceeded() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Class = eClass.eSucceeded
             End Get
         End Property
 
@@ -225,7 +241,7 @@ Namespace ICS.Libraries.ProcessModel
 
         Public ReadOnly Property IsDeviceError() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Class = eClass.eDeviceError
             End Get
         End Property
 

@@ -13,6 +13,13 @@ Namespace Jigfdt.Fdt100
         ''' The DTM with the given system tag asks the frame to save its data set; True when saved.
         ''' </summary>
         Function SaveRequest(ByVal systemTag As String) As Boolean
+        ''' <summary>
+        ''' A question or message of the DTM for the user; the answer.
+        ''' </summary>
+        Function DisplayMessage(ByVal systemTag As String, ByVal text As String, ByVal buttons As System.Windows.Forms.MessageBoxButtons) As System.Windows.Forms.DialogResult
+        Sub OnPrint(ByVal systemTag As String, ByVal functionCall As String)
+        Function OpenActiveXControlRequest(ByVal systemTag As String, ByVal functionCall As String) As Boolean
+        Function CloseActiveXControlRequest(ByVal invokeId As String) As Boolean
     End Interface
 
     ''' <summary>
@@ -30,6 +37,11 @@ Namespace Jigfdt.Fdt100
         Function Save(ByVal propertyBag As System.Collections.IDictionary) As Boolean
         Function Load(ByVal propertyBag As System.Collections.IDictionary) As Boolean
         Function PrepareToDelete() As Boolean
+        ''' <summary>
+        ''' Hands the parent's communication channel to the DTM (Nothing: no channel); released again by ReleaseCommunication.
+        ''' </summary>
+        Function SetCommunication(ByVal communication As IFdtCommunication) As Boolean
+        Function ReleaseCommunication() As Boolean
     End Interface
 
     ''' <summary>
@@ -40,6 +52,24 @@ Namespace Jigfdt.Fdt100
         ''' The protocols the channel supports, as XML.
         ''' </summary>
         Function GetSupportedProtocols() As String
+        ''' <summary>
+        ''' Takes a request frame for the device; the answer comes later through callback.OnTransactionResponse.
+        ''' </summary>
+        Function TransactionRequest(ByVal callback As IFdtCommunicationEvents, ByVal invokeId As String, ByVal data As Byte()) As Boolean
+    End Interface
+
+    ''' <summary>
+    ''' The events through which the parent's channel reports back to the DTM.
+    ''' </summary>
+    Public Interface IFdtCommunicationEvents
+        ''' <summary>
+        ''' The device's answer to the request invokeId; Nothing when the device did not answer.
+        ''' </summary>
+        Sub OnTransactionResponse(ByVal invokeId As String, ByVal data As Byte())
+        ''' <summary>
+        ''' The channel's connection to the device was lost.
+        ''' </summary>
+        Sub OnAbort(ByVal communicationReference As String)
     End Interface
 
     ''' <summary>

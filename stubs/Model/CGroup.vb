@@ -106,15 +106,18 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The group's label: its Name translated (Text).
+        ''' </summary>
         Public ReadOnly Property UiLabel() As String
             Get
-                Throw New NotImplementedException()
+                Return Text
             End Get
         End Property
 
         Public ReadOnly Property HelpID() As String
             Get
-                Throw New NotImplementedException()
+                Return m_Desc.GetAttribute("HelpID")
             End Get
         End Property
 
@@ -170,8 +173,12 @@ Namespace MIDETRA.DTM.Model.DataModel
 
 #Region " State and access "
 
+        ''' <summary>
+        ''' Visible from the user level in the description's UserLevel attribute on (without it: always).
+        ''' </summary>
         Public Function IsVisible(ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
+            Dim lnLevel As Integer
+            Return Not Integer.TryParse(m_Desc.GetAttribute("UserLevel"), lnLevel) OrElse anUserLevel >= lnLevel
         End Function
 
         Public Function IsExpanded(ByVal anUserLevel As Integer) As Boolean
@@ -332,7 +339,7 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Function
 
         ''' <summary>
-        ''' A writeable parameter is editable, a parameter readable and printable; a separator none.
+        ''' A writeable parameter is editable, a parameter readable; every item (parameter or separator) is printed.
         ''' </summary>
         Public Function IsEditable(ByVal anUserLevel As Integer) As Boolean
             Return IsParameter AndAlso m_Parameter.IsWriteable
@@ -343,7 +350,7 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Function
 
         Public Function IsPrintable(ByVal anUserLevel As Integer) As Boolean
-            Return IsParameter
+            Return True
         End Function
     End Class
 

@@ -57,7 +57,7 @@ Namespace MIDETRA.DTM.Model.DataServer
         Private ReadOnly m_Blocks As New System.Collections.Generic.List(Of Global.ICS.Libraries.ProcessModel.CProcessBlock)
         Private ReadOnly m_Parameters As New System.Collections.Generic.Dictionary(Of String, Global.MIDETRA.DTM.Model.DataModel.CParameter)
         Private ReadOnly m_Groups As New System.Collections.Generic.Dictionary(Of String, Global.MIDETRA.DTM.Model.DataModel.CGroup)
-        Private ReadOnly m_ComParameters As New System.Collections.Generic.List(Of Global.MIDETRA.DTM.Model.DataModel.CParameter)
+        Private ReadOnly m_ComParameters As New System.Collections.Generic.Dictionary(Of String, Global.MIDETRA.DTM.Model.DataModel.CParameter)
         Private m_RootGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup
         Private m_strSystemTag As String
         Private m_strDeviceName As String
@@ -100,7 +100,7 @@ Namespace MIDETRA.DTM.Model.DataServer
             For Each lCommand As System.Xml.XmlElement In aDatabase.Document.SelectNodes("/DataModel/Commands/Command")
                 For Each lCom As System.Xml.XmlElement In lCommand.SelectNodes("Request/Com|Response/Com")
                     Dim lTransId As New Global.MIDETRA.DTM.Model.DataModel.CComTransId(lCommand.GetAttribute("Name"), lCom)
-                    m_ComParameters.Add(CType(CreateIComParameter(lTransId), Global.MIDETRA.DTM.Model.DataModel.CParameter))
+                    m_ComParameters(lTransId.Command & "." & lCom.GetAttribute("Name")) = CType(CreateIComParameter(lTransId), Global.MIDETRA.DTM.Model.DataModel.CParameter)
                 Next
             Next
         End Sub
@@ -333,9 +333,41 @@ Namespace MIDETRA.DTM.Model.DataServer
             End Get
         End Property
 
+        ''' <summary>
+        ''' The description's _SDC table; Nothing when it has none.
+        ''' </summary>
         Public ReadOnly Property SDCDependTable() As Global.MIDETRA.DTM.Model.DataModel.CSDCDependTable
             Get
-                Throw New NotImplementedException()
+                Dim lTable As New Global.MIDETRA.DTM.Model.DataModel.CSDCDependTable
+                If m_Database Is Nothing OrElse Not lTable.TryOpen(m_Database, "_SDC") Then Return Nothing
+                Return lTable
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The parameter that only a command carries, by "Command.Name"; Nothing when there is none.
+        ''' </summary>
+        Friend Function GetComParameter(ByVal astrName As String) As Global.MIDETRA.DTM.Model.DataModel.CParameter
+            Dim lParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter = Nothing
+            m_ComParameters.TryGetValue(astrName, lParameter)
+            Return lParameter
+        End Function
+
+        ''' <summary>
+        ''' The full names ("Block.Name") of all parameters.
+        ''' </summary>
+        Friend ReadOnly Property ParameterNames() As System.Collections.Generic.IEnumerable(Of String)
+            Get
+                Return m_Parameters.Keys
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The description's commands.
+        ''' </summary>
+        Friend ReadOnly Property Commands() As System.Xml.XmlNodeList
+            Get
+                Return m_Database.Document.SelectNodes("/DataModel/Commands/Command")
             End Get
         End Property
 

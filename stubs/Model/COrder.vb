@@ -15,6 +15,10 @@ Namespace MIDETRA.DTM.Model.DataModel
         Implements IWorkProgress
 
         Public Enum eState
+            Created
+            Submitted
+            WaitProcessed
+            Finished
             Canceled
             FinishedWithError
         End Enum
@@ -25,9 +29,13 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         Private m_InvokeId As String
         Private m_IsCyclic As Boolean
-        Private m_Progress As Integer
-        Private m_State As eState
+        Friend m_Progress As Integer
+        Friend m_State As eState
         Private m_Phase As ePhase
+
+        Friend Sub New(ByVal astrInvokeId As String)
+            m_InvokeId = astrInvokeId
+        End Sub
 
         ''' <summary>
         ''' Returns the progress as CCommunicationProgress, or Nothing when it is another kind.
@@ -66,8 +74,14 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The last message, e.g. why the order failed.
+        ''' </summary>
+        Public ReadOnly Property Message() As String
+
         Public Sub SetMessage(ByVal anPercent As Integer, ByVal astrMessage As String) Implements IWorkProgress.SetMessage
-            Throw New NotImplementedException()
+            m_Progress = anPercent
+            _Message = astrMessage
         End Sub
     End Class
 
@@ -104,39 +118,58 @@ Namespace MIDETRA.DTM.Model.DataModel
             DownloadOfParameters
         End Enum
 
+        Private ReadOnly m_bWrite As Boolean
+        Private ReadOnly m_bComplete As Boolean
+        Private ReadOnly m_Progress As CCommunicationProgress
+        Private m_ErrorCode As Global.MIDETRA.DTM.Model.CommunicationModel.CCommandStatus
+        Private m_bSucceeded As Boolean
+
+        ''' <summary>
+        ''' A read or write order of the invoke id, on the whole data set (abComplete) or a part;
+        ''' without validation.
+        ''' </summary>
+        Friend Sub New(ByVal abWrite As Boolean, ByVal abComplete As Boolean, ByVal astrInvokeId As String)
+            m_bWrite = abWrite
+            m_bComplete = abComplete
+            m_Progress = New CCommunicationProgress(astrInvokeId)
+        End Sub
+
         Public ReadOnly Property ValidateType() As eValidateType
             Get
-                Throw New NotImplementedException()
+                Return eValidateType.None
             End Get
         End Property
 
         Public ReadOnly Property IsRead() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return Not m_bWrite
             End Get
         End Property
 
         Public ReadOnly Property IsWrite() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_bWrite
             End Get
         End Property
 
         Public ReadOnly Property IsComplete() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_bComplete
             End Get
         End Property
 
+        ''' <summary>
+        ''' Orders of private functions are not made here.
+        ''' </summary>
         Public ReadOnly Property IsPrivateFunc() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return False
             End Get
         End Property
 
         Public ReadOnly Property IsAnyCanceled() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Progress.State = CCommunicationProgress.eState.Canceled
             End Get
         End Property
 
@@ -148,26 +181,35 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         Public ReadOnly Property Progress() As IWorkProgress
             Get
-                Throw New NotImplementedException()
+                Return m_Progress
             End Get
         End Property
 
+        ''' <summary>
+        ''' The status of the first command that failed, else status 0; Nothing before the order ended.
+        ''' </summary>
         Public ReadOnly Property ErrorCode() As Global.MIDETRA.DTM.Model.CommunicationModel.CCommandStatus
             Get
-                Throw New NotImplementedException()
+                Return m_ErrorCode
             End Get
         End Property
 
         Public Function IsSucceeded() As Boolean
-            Throw New NotImplementedException()
+            Return m_bSucceeded
         End Function
 
         Public Sub SetSubmitted()
-            Throw New NotImplementedException()
+            m_Progress.m_State = CCommunicationProgress.eState.Submitted
         End Sub
 
         Public Sub SetWaitProcessed()
-            Throw New NotImplementedException()
+            m_Progress.m_State = CCommunicationProgress.eState.WaitProcessed
+        End Sub
+
+        Friend Sub Finish(ByVal abSucceeded As Boolean, ByVal aErrorCode As Global.MIDETRA.DTM.Model.CommunicationModel.CCommandStatus)
+            m_bSucceeded = abSucceeded
+            m_ErrorCode = aErrorCode
+            m_Progress.m_State = If(abSucceeded, CCommunicationProgress.eState.Finished, CCommunicationProgress.eState.FinishedWithError)
         End Sub
     End Class
 

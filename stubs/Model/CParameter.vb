@@ -70,15 +70,27 @@ Namespace MIDETRA.DTM.Model.DataModel
     ''' </summary>
     Public Class CParameterState
 
+        Private ReadOnly m_Parameter As CParameter
+
+        Friend Sub New(ByVal aParameter As CParameter)
+            m_Parameter = aParameter
+        End Sub
+
+        ''' <summary>
+        ''' A client changed the value (it is modified).
+        ''' </summary>
         Public ReadOnly Property IsChanged() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Parameter.IsModified
             End Get
         End Property
 
+        ''' <summary>
+        ''' The parameter has a range and its value lies outside it.
+        ''' </summary>
         Public ReadOnly Property IsOutOfRange() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Parameter.Range.Count > 0 AndAlso Not m_Parameter.Range.IsBetween(m_Parameter.Value)
             End Get
         End Property
     End Class
@@ -233,9 +245,13 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The text of the error the last transaction left (ErrorCode); "" when there is none.
+        ''' </summary>
         Public ReadOnly Property ErrorText() As String
             Get
-                Throw New NotImplementedException()
+                If m_ErrorCode Is Nothing Then Return If(m_strEditError, String.Empty)
+                Return m_ErrorCode.Text
             End Get
         End Property
 
@@ -305,15 +321,34 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The description's Length of a text; 0 when it gives none.
+        ''' </summary>
         Public ReadOnly Property TextLength() As Integer
             Get
-                Throw New NotImplementedException()
+                Dim lnLength As Integer
+                Integer.TryParse(m_Desc.GetAttribute("Length"), lnLength)
+                Return lnLength
             End Get
         End Property
 
+        ''' <summary>
+        ''' The texts (translated) of the Enum entries in order, of the Bit entries by bit number ("" for a bit without one).
+        ''' </summary>
         Public ReadOnly Property ValueList() As String()
             Get
-                Throw New NotImplementedException()
+                Dim lTexts As New System.Collections.Generic.List(Of String)
+                For Each lEnum As System.Xml.XmlElement In m_Desc.SelectNodes("Enum")
+                    lTexts.Add(Translate(lEnum.GetAttribute("Text")))
+                Next
+                For Each lBit As System.Xml.XmlElement In m_Desc.SelectNodes("Bit")
+                    Dim lnBit As Integer = CInt(Math.Log(CDbl(lBit.GetAttribute("Value")), 2))
+                    While lTexts.Count <= lnBit
+                        lTexts.Add(String.Empty)
+                    End While
+                    lTexts(lnBit) = Translate(lBit.GetAttribute("Text"))
+                Next
+                Return lTexts.ToArray()
             End Get
         End Property
 
@@ -334,10 +369,13 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Function
 
         ''' <summary>
-        ''' The value as the originator sees it: AnyClient sees the current value (empty while none is set).
+        ''' The value as the originator sees it: AnyClient sees the current value (empty while none is set);
+        ''' a history client that changed it sees it as it was before its first change.
         ''' </summary>
         Public Function GetValue(ByVal aOriginator As Global.ICS.Libraries.ProcessModel.IHistoryOriginator, ByVal aHistory As Global.ICS.Libraries.ProcessModel.IProcessHistory) As Global.ICS.Libraries.ProcessModel.CProcessValue
-            If aOriginator IsNot Global.ICS.Libraries.ProcessModel.CProcessHistoryClient.AnyClient Then Throw New NotImplementedException()
+            Dim lMirror As Global.ICS.Libraries.ProcessModel.CProcessMirror = TryCast(aHistory, Global.ICS.Libraries.ProcessModel.CProcessMirror)
+            Dim lRecorded As Global.ICS.Libraries.ProcessModel.CProcessValue = Nothing
+            If lMirror IsNot Nothing AndAlso lMirror.TryGetRecorded(CType(aOriginator, Global.ICS.Libraries.ProcessModel.CProcessHistoryClient), Me, lRecorded) Then Return If(lRecorded, Global.ICS.Libraries.ProcessModel.CProcessValue.Empty)
             If m_Value Is Nothing Then Return Global.ICS.Libraries.ProcessModel.CProcessValue.Empty
             Return m_Value
         End Function
@@ -457,8 +495,20 @@ Namespace MIDETRA.DTM.Model.DataModel
             Return lTexts
         End Function
 
+        ''' <summary>
+        ''' True when the parameter has a range and the text's value lies outside it.
+        ''' </summary>
         Public Function IsValueOutOfRange(ByVal astrValue As String) As Boolean
-            Throw New NotImplementedException()
+            Return Range.Count > 0 AndAlso Not Range.IsBetween(ParseEdit(astrValue))
+        End Function
+
+        ''' <summary>
+        ''' The value of an edited text: in invariant notation, or the display name of an enumeration entry.
+        ''' </summary>
+        Private Function ParseEdit(ByVal astrValue As String) As Global.ICS.Libraries.ProcessModel.CProcessValue
+            Dim lValue As New Global.ICS.Libraries.ProcessModel.CProcessValue(m_DataType)
+            If lValue.SetConvertValue(astrValue) = Global.ICS.Libraries.Core.CVariantValue.eConvertValue.ENUM_NOT_FOUND Then Return GetClassRawValue(astrValue)
+            Return lValue
         End Function
 
         ''' <summary>
@@ -475,7 +525,7 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         Public ReadOnly Property State() As CParameterState
             Get
-                Throw New NotImplementedException()
+                Return New CParameterState(Me)
             End Get
         End Property
 
@@ -562,14 +612,10 @@ Namespace MIDETRA.DTM.Model.DataModel
             m_bInvalid = (lRange.Count > 0) AndAlso Not lRange.IsBetween(m_Value)
         End Sub
 
+        ''' <summary>
+        ''' Set while a GUI edits the parameter (DoPreEdit until DoPostEdit).
+        ''' </summary>
         Public Property ProtectedByEdit() As Boolean
-            Get
-                Throw New NotImplementedException()
-            End Get
-            Set(ByVal Value As Boolean)
-                Throw New NotImplementedException()
-            End Set
-        End Property
 
         Private ReadOnly m_EnabledKeys As New System.Collections.Generic.HashSet(Of String)
 
@@ -581,15 +627,44 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Sub
 
         Public Function DoPreEdit(ByVal astrClient As String) As Boolean
-            Throw New NotImplementedException()
+            ProtectedByEdit = True
+            Return True
         End Function
 
         Public Function DoPostEdit(ByVal astrClient As String) As Boolean
-            Throw New NotImplementedException()
+            ProtectedByEdit = False
+            Return True
         End Function
 
+        ''' <summary>
+        ''' A GUI's edit: a text that gives no value, a value outside the range or not in the
+        ''' enumeration is refused (the parameter is invalid, ErrorText the reason); any other
+        ''' becomes the client's modified value.
+        ''' </summary>
         Public Function EditValue(ByVal astrInvokeId As String, ByVal astrValue As String, ByVal aMirror As Global.MIDETRA.DTM.Model.DataServer.CMirror) As Boolean
-            Throw New NotImplementedException()
+            Dim lValue As Global.ICS.Libraries.ProcessModel.CProcessValue = ParseEdit(astrValue)
+            Dim lRawValues() As Global.ICS.Libraries.ProcessModel.CProcessValue = Nothing
+            m_strEditError = Nothing
+            If lValue.IsEmpty Then
+                m_strEditError = String.Format("'{0}' is no valid value.", astrValue)
+            ElseIf Style = Global.MIDETRA.DTM.Model.DataBinding.ParameterStyle.Enumeration AndAlso Not Array.Exists(GetRawDispValuesOf(lRawValues), Function(aRaw) aRaw = lValue) Then
+                m_strEditError = String.Format("'{0}' is not in the value list.", astrValue)
+            ElseIf IsValueOutOfRange(astrValue) Then
+                m_strEditError = String.Format("'{0}' is out of range {1}..{2}.", astrValue, RangeMinValues(0), RangeMaxValues(0))
+            End If
+            m_bInvalid = m_strEditError IsNot Nothing
+            If m_bInvalid Then Return False
+            Return SetValueModified(astrInvokeId, lValue)
+        End Function
+
+        ''' <summary>
+        ''' Why the last edit was refused (ErrorText while no transaction error is left); Nothing after an accepted one.
+        ''' </summary>
+        Private m_strEditError As String
+
+        Private Function GetRawDispValuesOf(ByRef aRawValues() As Global.ICS.Libraries.ProcessModel.CProcessValue) As Global.ICS.Libraries.ProcessModel.CProcessValue()
+            GetRawDispValues(aRawValues)
+            Return aRawValues
         End Function
 
         ''' <summary>

@@ -167,16 +167,38 @@ Namespace MIDETRA.DTM.Model.DataServer
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The executed list goes into the mirror: each command's parameters take its status as
+        ''' their error, and after a Succeeded transaction the values read go into the parameters
+        ''' (Changed counts them). The order ends, succeeded when the transaction Succeeded and no
+        ''' command failed; then IDeviceProvider_OnOrderDone. Returns whether it succeeded.
+        ''' </summary>
         Protected Overridable Function ExecuteCompleted(ByVal aAsyncCommandList As Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList, ByVal aResult As Global.MIDETRA.DTM.Model.CommunicationModel.CCommandList.eTransResult) As Boolean
-            Throw New NotImplementedException()
+            Dim lbCommit As Boolean = (aResult = Global.MIDETRA.DTM.Model.CommunicationModel.CCommandList.eTransResult.Succeeded)
+            Dim lError As Global.MIDETRA.DTM.Model.CommunicationModel.CCommandStatus = Nothing
+            For lIndex As Integer = 0 To aAsyncCommandList.Count - 1
+                Dim lCommand As Global.MIDETRA.DTM.Model.CommunicationModel.CCommand = aAsyncCommandList.Me(lIndex)
+                If lError Is Nothing AndAlso (lCommand.Status Is Nothing OrElse lCommand.Status.CommunicationStatus <> 0) Then lError = lCommand.Status
+                aAsyncCommandList.m_nChanged += lCommand.Complete(lbCommit)
+            Next
+            aAsyncCommandList.Order.Finish(lbCommit AndAlso lError Is Nothing, If(lError, New Global.MIDETRA.DTM.Model.CommunicationModel.CCommandStatus(0, String.Empty)))
+            IDeviceProvider_OnOrderDone(aAsyncCommandList.Order)
+            Return aAsyncCommandList.Order.IsSucceeded()
         End Function
 
+        ''' <summary>
+        ''' Makes the communication module of the description's commands; False before Startup
+        ''' filled the mirror.
+        ''' </summary>
         Public Function CreateCommunicationModule() As Boolean
-            Throw New NotImplementedException()
+            If m_Mirror Is Nothing Then Return False
+            m_ComModule = New Global.MIDETRA.DTM.Model.CommunicationModel.CCommunicationModule(CType(m_Mirror, CMirror))
+            Return True
         End Function
 
         Public Function StopCommunicationModule() As Boolean
-            Throw New NotImplementedException()
+            m_ComModule = Nothing
+            Return True
         End Function
 
         ''' <summary>
@@ -188,12 +210,25 @@ Namespace MIDETRA.DTM.Model.DataServer
             Return lModelBase IsNot Nothing AndAlso lModelBase.IsOpen
         End Function
 
+        ''' <summary>
+        ''' The command list of a read order of the whole data set (abComplete, empty path);
+        ''' Nothing without a communication module.
+        ''' </summary>
         Protected Function GetReadValidatedCommandList(ByVal astrInvokeId As String, ByVal astrParameterPath As String, ByVal abComplete As Boolean) As Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList
-            Throw New NotImplementedException()
+            If Not abComplete OrElse astrParameterPath <> String.Empty Then Throw New NotImplementedException()
+            If m_ComModule Is Nothing Then Return Nothing
+            Return m_ComModule.CreateCommandList(New Global.MIDETRA.DTM.Model.DataModel.COrder(False, True, astrInvokeId))
         End Function
 
+        ''' <summary>
+        ''' As for a read; the parameters are validated first, and a modified value found
+        ''' invalid refuses the list (Nothing).
+        ''' </summary>
         Protected Function GetWriteValidatedCommandList(ByVal astrInvokeId As String, ByVal astrParameterPath As String, ByVal abComplete As Boolean) As Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList
-            Throw New NotImplementedException()
+            If Not abComplete OrElse astrParameterPath <> String.Empty Then Throw New NotImplementedException()
+            CType(m_Mirror, CMirror).ValidateAll()
+            If m_ComModule Is Nothing OrElse CType(m_Mirror, CMirror).IsInvalidModified(True) Then Return Nothing
+            Return m_ComModule.CreateCommandList(New Global.MIDETRA.DTM.Model.DataModel.COrder(True, True, astrInvokeId))
         End Function
 
 #End Region
@@ -322,7 +357,11 @@ Namespace MIDETRA.DTM.Model.DataServer
         ''' Sends a GUI event with its parameters to the registered GUIs.
         ''' </summary>
         Public Overloads Function GUIEvent(ByVal aEvent As Global.MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver.GuiManEventType, ByVal ParamArray aEventParameters() As Object) As Boolean
-            Throw New NotImplementedException()
+            ' The derived server reaches its GUIs with GUIEvent(event, parameter); the parameters
+            ' go there as one array.
+            Dim lMethod As System.Reflection.MethodInfo = Me.GetType().GetMethod("GUIEvent", New System.Type() {GetType(Global.MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver.GuiManEventType), GetType(Object)})
+            If lMethod Is Nothing Then Return False
+            Return CBool(lMethod.Invoke(Me, New Object() {aEvent, aEventParameters}))
         End Function
 
         ''' <summary>

@@ -213,13 +213,25 @@ Namespace MIDETRA.DTM.Model.DataModel
     ''' The SDC dependency table: communication settings of the device.
     ''' </summary>
     Public Class CSDCDependTable
+        Inherits CTrovisTable
 
+        ''' <summary>
+        ''' The Name of the row whose Type is the key; "" when none.
+        ''' </summary>
         Public Function GetItem(ByVal astrKey As String) As String
-            Throw New NotImplementedException()
+            Dim lstrValue As String = String.Empty
+            GetRefString("Type", "Name", astrKey, lstrValue)
+            Return lstrValue
         End Function
 
+        ''' <summary>
+        ''' The key's Name as a number; False (anValue unchanged) when there is none.
+        ''' </summary>
         Public Function GetItemValue(ByVal astrKey As String, ByRef anValue As Integer) As Boolean
-            Throw New NotImplementedException()
+            Dim lnValue As Integer
+            If Not Integer.TryParse(GetItem(astrKey), lnValue) Then Return False
+            anValue = lnValue
+            Return True
         End Function
     End Class
 

@@ -1,6 +1,10 @@
 ' Stand-in for the outside assembly MIDETRA.DTM.Model.CommunicationModel: the device data type of a command parameter.
 Namespace MIDETRA.DTM.Model.CommunicationModel
 
+    ''' <summary>
+    ''' The device data type of a parameter's System.TypeCode: Byte one unsigned byte, Single a
+    ''' float, String a fixed-length text of the parameter's Length (big endian, packed ASCII).
+    ''' </summary>
     Public Class CCommandDataType
 
         Public Enum eDataType
@@ -41,38 +45,49 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
             eUTF32
         End Enum
 
+        Private ReadOnly m_DeviceType As eDataType
+        Private ReadOnly m_nSizeOf As Integer
+
+        Friend Sub New(ByVal aType As System.TypeCode, ByVal anLength As Integer)
+            Select Case aType
+                Case System.TypeCode.Byte : m_DeviceType = eDataType.eUI1 : m_nSizeOf = 1
+                Case System.TypeCode.Single : m_DeviceType = eDataType.eFloat : m_nSizeOf = 4
+                Case System.TypeCode.String : m_DeviceType = eDataType.eString : m_nSizeOf = anLength
+                Case Else : Throw New NotImplementedException()
+            End Select
+        End Sub
+
         Public ReadOnly Property DeviceType() As eDataType
             Get
-                Throw New NotImplementedException()
+                Return m_DeviceType
             End Get
         End Property
 
         Public ReadOnly Property ByteOrder() As eByteOrder
             Get
-                Throw New NotImplementedException()
+                Return eByteOrder.BigEndian
             End Get
         End Property
 
         Public ReadOnly Property StringAttr() As eStringAttr
             Get
-                Throw New NotImplementedException()
+                Return eStringAttr.eFixedLen
             End Get
         End Property
 
         Public ReadOnly Property Encoding() As eStringEncoding
             Get
-                Throw New NotImplementedException()
+                Return eStringEncoding.ePacked5
             End Get
         End Property
 
         ''' <summary>Size in bytes.</summary>
         Public ReadOnly Property SizeOf() As Integer
             Get
-                Throw New NotImplementedException()
+                Return m_nSizeOf
             End Get
         End Property
 
-        ''' <summary>Size in bits of a bit field.</summary>
         Public ReadOnly Property BitSizeOf() As Integer
             Get
                 Throw New NotImplementedException()

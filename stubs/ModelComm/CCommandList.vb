@@ -31,6 +31,10 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
             End Get
         End Property
 
+        Friend Sub Add(ByVal aCommand As CCommand)
+            m_Commands.Add(aCommand)
+        End Sub
+
     End Class
 
 End Namespace

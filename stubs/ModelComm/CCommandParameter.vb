@@ -1,6 +1,10 @@
 ' Stand-in for the outside assembly MIDETRA.DTM.Model.CommunicationModel: a request or response parameter of a command.
 Namespace MIDETRA.DTM.Model.CommunicationModel
 
+    ''' <summary>
+    ''' A parameter (of the mirror, or one that only its command carries) as a command sends or
+    ''' receives it.
+    ''' </summary>
     Public Class CCommandParameter
 
         Public Enum ConvertErrorType
@@ -28,15 +32,30 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
             End Set
         End Property
 
+        Private ReadOnly m_Parameter As Global.MIDETRA.DTM.Model.DataModel.CParameter
+        Private ReadOnly m_strKey As String
+        Private ReadOnly m_bNotRequested As Boolean
+        Private m_Received As Object
+        Private m_TimeStamp As Date
+
+        Friend Sub New(ByVal aParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter, ByVal astrKey As String, ByVal abNotRequested As Boolean)
+            m_Parameter = aParameter
+            m_strKey = astrKey
+            m_bNotRequested = abNotRequested
+        End Sub
+
         Public ReadOnly Property ServerKey() As String
             Get
-                Throw New NotImplementedException()
+                Return m_strKey
             End Get
         End Property
 
+        ''' <summary>
+        ''' The description's commands carry parameters only, no constants.
+        ''' </summary>
         Public ReadOnly Property IsConstant() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return False
             End Get
         End Property
 
@@ -46,30 +65,49 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The value received from the device; before one is received, the parameter's value
+        ''' (CProcessValue.Empty while it has none).
+        ''' </summary>
         Public Property DeviceValue() As Object
             Get
-                Throw New NotImplementedException()
+                If m_Received IsNot Nothing Then Return m_Received
+                Dim lValue As Object = Nothing
+                If Not m_Parameter.GetValue(lValue) Then Return Global.ICS.Libraries.ProcessModel.CProcessValue.Empty
+                Return lValue
             End Get
             Set(ByVal Value As Object)
-                Throw New NotImplementedException()
+                m_Received = Value
             End Set
         End Property
 
         Public ReadOnly Property NotRequested() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_bNotRequested
             End Get
         End Property
 
         Public ReadOnly Property DataType() As CCommandDataType
             Get
-                Throw New NotImplementedException()
+                Return New CCommandDataType(m_Parameter.DataType, m_Parameter.TextLength)
             End Get
         End Property
 
         Public Sub TouchTimeStamp()
-            Throw New NotImplementedException()
+            m_TimeStamp = Date.UtcNow
         End Sub
+
+        ''' <summary>
+        ''' The parameter takes the command's status as its error (none for status 0); with
+        ''' abCommit and status 0 it takes the received value. True when its value changed.
+        ''' </summary>
+        Friend Function Complete(ByVal aStatus As CCommandStatus, ByVal abCommit As Boolean) As Boolean
+            Dim lbOk As Boolean = (aStatus.CommunicationStatus = 0)
+            m_Parameter.m_ErrorCode = If(lbOk, Nothing, New Global.ICS.Libraries.ProcessModel.CProcessTagErrorCode(aStatus.CommunicationStatus, Global.ICS.Libraries.ProcessModel.CProcessTagErrorCode.eClass.eDeviceError, aStatus.Text))
+            If Not (lbOk AndAlso abCommit) OrElse m_Received Is Nothing Then Return False
+            Dim lOld As Global.ICS.Libraries.ProcessModel.CProcessValue = m_Parameter.Value
+            Return m_Parameter.SetValue(New Global.ICS.Libraries.ProcessModel.CProcessValue(m_Received, m_Parameter.DataType)) AndAlso lOld <> m_Parameter.Value
+        End Function
 
     End Class
 

@@ -18,9 +18,18 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
             End Get
         End Property
 
+        Public ReadOnly Property Text() As String
+            Get
+                Return m_strText
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' True for status 0: the device answered with the command's response data.
+        ''' </summary>
         Public ReadOnly Property HasResponseData() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_nCode = 0
             End Get
         End Property
 

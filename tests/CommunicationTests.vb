@@ -1,0 +1,139 @@
+Imports ExampleDeviceDtm
+Imports MIDETRA.DTM.DeviceDTM.Business
+Imports MIDETRA.DTM.FDT.Runtime
+Imports MIDETRA.DTM.GUI.Interface.Remoting
+Imports Xunit
+
+''' <summary>
+''' J3 and J4: the frame sets the parent's channel to the example device; up- and download of the whole data set.
+''' </summary>
+Public Class CommunicationTests
+
+    Private Const Hart As String = "{036D1498-387B-11D4-86E1-00E0987270B9}"
+    Private ReadOnly m_Context As New CDtmContext()
+    Private ReadOnly m_Frame As New FrameStandIn.CFrame()
+    Private ReadOnly m_Dtm As CExampleDtm
+    Private ReadOnly m_Server As CDtmServer
+    Private ReadOnly m_Gui As New GuiStandIn.CGuiObserver("Gui1", "2")
+    Private ReadOnly m_Device As New DeviceStandIn.CDevice(IO.Path.Combine(StartTests.InstallationPath, "XMLData", "DTMDataModel.xml"), 0)
+    Private ReadOnly m_Channel As New FrameStandIn.CParentCommunication(m_Device, Hart)
+
+    Public Sub New()
+        Dim lInitialized As Boolean
+        m_Dtm = StartTests.StartDtm(m_Context, m_Frame, True, lInitialized)
+        m_Server = CType(m_Dtm.DataServer, CDtmServer)
+        m_Dtm.DataServer.RegisterGuiObserver(CType(0, IGUIObserver.eControlingContext), m_Gui)
+    End Sub
+
+    Private ReadOnly Property Fdt As Jigfdt.Fdt100.IDtm
+        Get
+            Return m_Dtm
+        End Get
+    End Property
+
+    Private Function Events(ByVal aEvent As IGUIObserver.GuiManEventType) As Object()
+        Return m_Gui.Events.Where(Function(aPair) aPair.Key = aEvent).Select(Function(aPair) aPair.Value).ToArray()
+    End Function
+
+    Private Function UpDownload(ByVal abDownload As Boolean) As Boolean
+        Assert.True(Fdt.SetCommunication(m_Channel))
+        Dim lbStarted As Boolean = m_Context.DataModel.TriggerUpDownload(Guid.NewGuid().ToString(), String.Empty, abDownload)
+        m_Channel.Deliver()
+        Return lbStarted
+    End Function
+
+    <Fact>
+    Public Sub SetCommunication_TakesThePlugInsProtocolOnce_AndIsReleased()
+        Assert.True(Fdt.SetCommunication(m_Channel))
+        Assert.Equal("5", CType(m_Context.Communicator.CommProtocolObject, CHartCommProtocol).ProtocolRevision)
+        Assert.Equal(3, m_Context.Communicator.CommunicationErrorRetries)
+        Assert.Equal(ConnectionStates.OnlineConnected, m_Dtm.DataServer.Communicator.CommState)
+        Assert.Equal(New Object() {True}, Events(IGUIObserver.GuiManEventType.OnlineCommunication))
+
+        Assert.False(Fdt.SetCommunication(m_Channel))
+
+        Assert.True(Fdt.ReleaseCommunication())
+        Assert.Null(m_Context.Communicator.CommProtocolObject)
+        Assert.Equal(ConnectionStates.OnlineDisconnected, m_Dtm.DataServer.Communicator.CommState)
+        Assert.Equal(New Object() {True, False}, Events(IGUIObserver.GuiManEventType.OnlineCommunication))
+        Assert.True(Fdt.SetCommunication(m_Channel))
+    End Sub
+
+    <Fact>
+    Public Sub SetCommunication_IsRefused_WithoutMatchingProtocol_WhileTheAddressIsModified_AndForNothing()
+        Assert.False(Fdt.SetCommunication(New FrameStandIn.CParentCommunication(m_Device, "{036D1499-387B-11D4-86E1-00E0987270B9}")))
+        Assert.Contains(m_Server.GetLanguageText("Not_supported_protocol"), m_Frame.ErrorLog)
+
+        m_Server.DtmServerContext.ClientKey = "Gui1"
+        m_Server.GetParameter("_MAIN.DEVICE_ADDRESS").Value = 5
+        Assert.False(Fdt.SetCommunication(m_Channel))
+        Assert.Contains(m_Server.GetLanguageText("CommSetFailedDueModParams"), m_Frame.ErrorLog)
+
+        Assert.False(Fdt.SetCommunication(Nothing))
+        Assert.Null(m_Context.Communicator.CommProtocolObject)
+        Assert.Empty(Events(IGUIObserver.GuiManEventType.OnlineCommunication))
+    End Sub
+
+    <Fact>
+    Public Sub Upload_BringsTheDevicesValuesIntoTheMirror()
+        m_Device.Values("_PARAMETER.UPPER_RANGE") = 250.5F
+        m_Device.Values("_PARAMETER.MESSAGE") = "From the device"
+        m_Device.Values("_PARAMETER.PV") = 12.25F
+        m_Device.BusyAnswers = 2
+
+        Assert.True(UpDownload(False))
+
+        Assert.Equal(250.5F, m_Server.GetParameter("_PARAMETER.UPPER_RANGE").Value)
+        Assert.Equal("From the device", m_Server.GetParameter("_PARAMETER.MESSAGE").Value)
+        Assert.Equal(12.25F, m_Server.GetParameter("_PARAMETER.PV").Value)
+        Assert.Equal(5, m_Device.Requests.Count)
+        Assert.Equal(IRTPersist.RTDataPersistState.NotSaved, m_Context.DtmDataState.DataPersistState)
+        Assert.True(m_Server.DtmServerContext.DtmDataState.LoadedfromDevice)
+        Assert.Contains(IGUIObserver.GuiManEventType.GuiManEventProcessProgress, m_Gui.Events.Select(Function(aPair) aPair.Key))
+        Assert.Equal(New String() {"Tag1"}, m_Frame.SaveRequests)
+        Assert.Equal(String.Empty, m_Server.GetParameter("_PARAMETER.UPPER_RANGE").ErrorText)
+    End Sub
+
+    <Fact>
+    Public Sub Download_WritesTheMirrorsValuesIntoTheDevice()
+        m_Server.GetParameter("_PARAMETER.UPPER_RANGE").Value = 42.5F
+        m_Server.GetParameter("_PARAMETER.MESSAGE").Value = "To the device"
+
+        Assert.True(UpDownload(True))
+
+        Assert.Equal(42.5F, m_Device.Values("_PARAMETER.UPPER_RANGE"))
+        Assert.Equal("To the device", m_Device.Values("_PARAMETER.MESSAGE"))
+        Assert.Equal(4, m_Context.AuditTrail.Events.Count)
+    End Sub
+
+    <Theory>
+    <InlineData(False, "CommError")>
+    <InlineData(True, "CommErrorFdtTimeout")>
+    Public Sub Upload_DeviceErrorOrTimeout_EndsInTheErrorStatusAndMessage(ByVal abSilent As Boolean, ByVal astrStatusKey As String)
+        m_Context.FDTContainer.LogErrorsMode = CRTFdtContainerInterface.RTLogErrorsMode.MessageBox
+        m_Device.FailStatus = 16
+        m_Device.Silent = abSilent
+        m_Device.Values("_PARAMETER.PV") = 12.25F
+
+        Assert.True(UpDownload(False))
+
+        Assert.Equal(0.0F, m_Server.GetParameter("_PARAMETER.PV").Value)
+        Assert.Equal(m_Server.GetLanguageText(astrStatusKey), m_Server.GetParameter("_PARAMETER.PV").ErrorText)
+        Assert.Contains(m_Context.GetRuntimeDictionaryMessage("comm_err_at_param_upload"), m_Frame.DialogTexts.Single())
+        Assert.Equal(If(abSilent, 4, 1), m_Device.Requests.Count)
+        Assert.Empty(m_Frame.SaveRequests)
+    End Sub
+
+    <Fact>
+    Public Sub Abort_DuringUpload_MarksTheCommunicatorDisturbed()
+        Assert.True(Fdt.SetCommunication(m_Channel))
+        Assert.True(m_Context.DataModel.TriggerUpDownload(Guid.NewGuid().ToString(), String.Empty, False))
+
+        m_Channel.Abort()
+
+        Assert.True(m_Dtm.DataServer.Communicator.Disturbed)
+        Assert.Equal(ConnectionStates.OnlineConnectionFailed, m_Dtm.DataServer.Communicator.CommState)
+        Assert.Equal("100", m_Server.GetParameter("_PARAMETER.UPPER_RANGE").Value.ToString())
+    End Sub
+
+End Class
