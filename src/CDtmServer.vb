@@ -974,8 +974,8 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
        ''' <summary>
        ''' The configured FDT.AutoSaveRequest value is a bit mask ANDed with the requester's bit.
        ''' For example, a config of 4 and a request of UpDownLoad (4) give 4, so the save goes
-       ''' ahead, while a config of 0 gives None and returns False. Without a config file, any
-       ''' request other than None goes ahead.
+       ''' ahead, while a config of 0 gives None and returns False. The value is read through the
+       ''' mirror's environment, a CDtmAppEnvironment.
        ''' </summary>
        Public Function DoSaveRequest(ByVal aRequestedBy As AutoSaveRequestLevels) As Boolean
            Dim dtmConifg As CDtmAppEnvironment = CType(DtmMirror.Environment, CDtmAppEnvironment)

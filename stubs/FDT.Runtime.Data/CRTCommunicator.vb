@@ -69,13 +69,23 @@ Namespace MIDETRA.DTM.FDT.Runtime
             m_State = If(aCommunication Is Nothing, RTCommunicatorCommState.CommOff, RTCommunicatorCommState.CommOn)
         End Sub
 
+        ''' <summary>
+        ''' True while the parent's channel is set: the connection is the channel itself.
+        ''' </summary>
         Public Function OpenConnection() As Boolean
-            Throw New NotImplementedException()
+            Return m_FdtCommunication IsNot Nothing
         End Function
 
+        ''' <summary>
+        ''' The channel stays with the DTM until the frame releases the communication, so there
+        ''' is nothing to release here.
+        ''' </summary>
         Public Sub ReleaseConnection()
-            Throw New NotImplementedException()
         End Sub
+
+        Friend Function IsRunning(ByVal aGroup As CRTTransactionGroup) As Boolean
+            Return m_Running Is aGroup
+        End Function
 
         ''' <summary>
         ''' The transactions of the group's last run (none before).

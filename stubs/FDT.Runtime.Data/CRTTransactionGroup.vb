@@ -133,38 +133,61 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Sub
 
         Protected Overridable Sub Finish()
+            EndAuditSequence()
             m_RTContext.Communicator.Finished()
             If m_Listener IsNot Nothing Then m_Listener.OnProcessFinished(m_GroupId, m_ExtraData)
         End Sub
 
+        ''' <summary>
+        ''' RTGroupOk when the communicator has a connection to the device, else ComRejected.
+        ''' </summary>
         Public Function OpenConnection() As RTTransactionGroupStatus
-            Throw New NotImplementedException()
+            If m_RTContext.Communicator.OpenConnection() Then Return RTTransactionGroupStatus.RTGroupOk
+            Return RTTransactionGroupStatus.ComRejected
         End Function
 
+        Private m_Requests As Comm.IRTCommandList
+        Private m_strAuditSequence As String
+
         Public Function AddRequests(ByVal aCommandList As Comm.IRTCommandList) As RTTransactionGroupStatus
-            Throw New NotImplementedException()
+            m_Requests = aCommandList
+            Return RTTransactionGroupStatus.RTGroupOk
         End Function
 
         ''' <summary>
         ''' Runs the added requests. The listener gets progress and the finish with aExtraData.
+        ''' An audit trail text opens a sequence of that text in the frame's audit trail until
+        ''' the run ends. ComRejected when the run does not start.
         ''' </summary>
         Public Function ExecuteRequests(ByVal aListener As IRTProgress, ByVal aExtraData As Object, _
                                         ByVal abOpenConnection As Boolean, ByVal abCloseConnection As Boolean, _
                                         ByVal abUpdateGui As Boolean, ByVal abReadBack As Boolean, _
                                         ByVal aAuditTrailText As String) As RTTransactionGroupStatus
-            Throw New NotImplementedException()
+            If Not String.IsNullOrEmpty(aAuditTrailText) Then m_strAuditSequence = m_RTContext.AuditTrail.StartSequence(aAuditTrailText, CRTAuditTrail.RTAuditTrailEventType.Write, CRTAuditTrail.RTAuditTrailEventTarget.RTParDevice)
+            If Run(m_Requests, aListener, aExtraData) Then Return RTTransactionGroupStatus.RTGroupOk
+            EndAuditSequence()
+            Return RTTransactionGroupStatus.ComRejected
         End Function
 
+        Private Sub EndAuditSequence()
+            If m_strAuditSequence IsNot Nothing Then m_RTContext.AuditTrail.EndSequence(m_strAuditSequence)
+            m_strAuditSequence = Nothing
+        End Sub
+
+        ''' <summary>
+        ''' Ends the group's run, when it is the one running, as aborted.
+        ''' </summary>
         Public Sub CancelRequests()
-            Throw New NotImplementedException()
+            If m_RTContext.Communicator.IsRunning(Me) Then OnAbort()
         End Sub
 
         Public Sub RemoveRequests()
-            Throw New NotImplementedException()
+            m_Requests = Nothing
         End Sub
 
         Public Sub Clear()
-            Throw New NotImplementedException()
+            m_Requests = Nothing
+            m_Transactions = New CRTTransaction() {}
         End Sub
 
     End Class

@@ -16,10 +16,10 @@ Namespace MIDETRA.DTM.FDT.Runtime
             m_XmlHelpers = New CRTXmlHelpers()
             m_Communicator = New CRTCommunicator()
             m_OnlineParameters = New CRTOnlineParameters(Me)
-            m_DtmDataState = New CRTDtmDataState()
+            m_DtmDataState = New CRTDtmDataState(Me)
             m_AuditTrail = New CRTAuditTrail()
             m_UserInformation = New CRTUserInformation()
-            m_PersistMan = New CRTPersistMan()
+            m_PersistMan = New CRTPersistMan(Me)
             m_DtmDeviceInfo = New CRTDtmDeviceInfo()
             m_DtmInformation = New CRTDtmInformation()
             CurrentLanguageId = 1033
@@ -126,11 +126,19 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' </summary>
         Public Property SuppressModelVerify As Boolean
 
-        Public ReadOnly Property PrivateDialogEnabled As Boolean
+        ''' <summary>
+        ''' The frame allows the DTM's own dialogs (IDtm.PrivateDialogEnabled).
+        ''' </summary>
+        Public Property PrivateDialogEnabled As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_bPrivateDialogEnabled
             End Get
+            Friend Set(ByVal value As Boolean)
+                m_bPrivateDialogEnabled = value
+            End Set
         End Property
+
+        Private m_bPrivateDialogEnabled As Boolean
 
 #End Region
 
@@ -342,15 +350,25 @@ Namespace MIDETRA.DTM.FDT.Runtime
     ''' </summary>
     Public Class CRTPersistMan
 
+        Private ReadOnly m_RtContext As CRTContext
+        Private ReadOnly m_Properties As New Hashtable()
+
+        Friend Sub New(ByVal aRtContext As CRTContext)
+            m_RtContext = aRtContext
+        End Sub
+
         Public Function ReadProperty(ByVal aName As String, ByVal aDefaultValue As Object) As Object
-            Throw New NotImplementedException()
+            If m_Properties.ContainsKey(aName) Then Return m_Properties(aName)
+            Return aDefaultValue
         End Function
 
         ''' <summary>
-        ''' CDtmAppEnvironment passes "Not DtmDataState.HaveLocked" as the last argument.
+        ''' CDtmAppEnvironment passes "Not DtmDataState.HaveLocked" as the last argument; with
+        ''' aSetModified the data set becomes Modified.
         ''' </summary>
         Public Sub WriteProperty(ByVal aName As String, ByVal aValue As Object, ByVal aDefaultValue As Object, ByVal aSetModified As Boolean)
-            Throw New NotImplementedException()
+            m_Properties(aName) = aValue
+            If aSetModified Then m_RtContext.DtmDataState.DataPersistState = IRTPersist.RTDataPersistState.Modified
         End Sub
 
     End Class
@@ -387,11 +405,16 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
         Private m_DeviceDescriptor As String
 
+        ''' <summary>
+        ''' The languages of the DTM's texts (its data model's GetDtmLanguages).
+        ''' </summary>
         Public ReadOnly Property LanguageIds As Integer()
             Get
-                Throw New NotImplementedException()
+                Return m_LanguageIds
             End Get
         End Property
+
+        Friend m_LanguageIds As Integer()
 
         ''' <summary>
         ''' The device's bus category GUIDs as strings.
@@ -443,6 +466,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
             m_DeviceVersions = information.GetDeviceVersions()
 
             Dim deviceInfo As CRTDtmDeviceInfo = aRtContext.DtmDeviceInfo
+            deviceInfo.m_LanguageIds = information.GetDtmLanguages()
             If m_DeviceVersions Is Nothing OrElse m_DeviceVersions.Length = 0 Then
                 deviceInfo.DeviceName = Nothing
                 deviceInfo.BusCategories = Nothing
@@ -483,6 +507,17 @@ Namespace MIDETRA.DTM.FDT.Runtime
         Public ReadOnly Property Administrator As Boolean
         Public ReadOnly Property OemService As Boolean
 
+        ''' <summary>
+        ''' Takes the user the frame names (IDtm.Config): the UserInformation element's userLevel
+        ''' (a level's name), administrator and oemService ("true" or "false").
+        ''' </summary>
+        Friend Sub Load(ByVal aUserInformation As String)
+            Dim lUser As System.Xml.XmlElement = CType(New System.Xml.XmlDocument() With {.InnerXml = aUserInformation}.DocumentElement, System.Xml.XmlElement)
+            _UserLevel = CType([Enum].Parse(GetType(RTDtmUserLevel), lUser.GetAttribute("userLevel")), RTDtmUserLevel)
+            _Administrator = lUser.GetAttribute("administrator") = "true"
+            _OemService = lUser.GetAttribute("oemService") = "true"
+        End Sub
+
     End Class
 
     ''' <summary>
@@ -517,12 +552,18 @@ Namespace MIDETRA.DTM.FDT.Runtime
                 m_Target = aTarget
             End Sub
 
+            Public ReadOnly Property Name As String
+                Get
+                    Return m_Name
+                End Get
+            End Property
+
             Public Property OldValue As String
             Public Property NewValue As String
         End Class
 
         Public Sub OnEvents(ByVal aEvent As CRTAuditTrailEvent)
-            Throw New NotImplementedException()
+            Events.Add(aEvent)
         End Sub
 
         ''' <summary>
@@ -534,23 +575,36 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Events.AddRange(aEvents)
         End Sub
 
+        ''' <summary>
+        ''' Events of an open sequence are taken; those of another are dropped.
+        ''' </summary>
         Public Sub OnEvents(ByVal aSequence As String, ByVal aEvents() As CRTAuditTrailEvent)
-            Throw New NotImplementedException()
+            If IsSequenceOpened(aSequence) Then Events.AddRange(aEvents)
         End Sub
+
+        Private ReadOnly m_OpenSequences As New System.Collections.Generic.HashSet(Of String)()
 
         ''' <summary>
         ''' Returns the id of the sequence it opened.
         ''' </summary>
         Public Function StartSequence(ByVal aText As String, ByVal aType As RTAuditTrailEventType, ByVal aTarget As RTAuditTrailEventTarget) As String
-            Throw New NotImplementedException()
+            Dim lstrSequence As String = System.Guid.NewGuid().ToString()
+            m_OpenSequences.Add(lstrSequence)
+            SequenceTexts.Add(aText)
+            Return lstrSequence
         End Function
 
+        ''' <summary>
+        ''' The texts of the sequences started, in order.
+        ''' </summary>
+        Public ReadOnly Property SequenceTexts As New System.Collections.Generic.List(Of String)()
+
         Public Function IsSequenceOpened(ByVal aSequence As String) As Boolean
-            Throw New NotImplementedException()
+            Return m_OpenSequences.Contains(aSequence)
         End Function
 
         Public Sub EndSequence(ByVal aSequence As String)
-            Throw New NotImplementedException()
+            m_OpenSequences.Remove(aSequence)
         End Sub
 
     End Class

@@ -118,7 +118,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' </summary>
         Public Overridable Sub DtmEvent(ByVal aEvent As RTDtmEventType, Optional ByVal aEventParameter As Object = Nothing)
             Select Case aEvent
-                Case RTDtmEventType.StatusChanged, RTDtmEventType.rtLanguageChanged, RTDtmEventType.ProjectOpen, RTDtmEventType.FdtConfigurationLoaded
+                Case RTDtmEventType.StatusChanged, RTDtmEventType.rtLanguageChanged, RTDtmEventType.ProjectOpen, RTDtmEventType.FdtConfigurationLoaded, RTDtmEventType.DeviceCurrentLanguageIdChanged
                 Case RTDtmEventType.FdtStateChanged
                     ' The frame's new state is the event parameter.
                     m_FdtState = CType(aEventParameter, RTDtmFdtState)
@@ -348,6 +348,19 @@ Namespace MIDETRA.DTM.FDT.Runtime
                 Tracer.LeaveMethod(result)
             End Try
             Return result
+        End Function
+
+        ''' <summary>
+        ''' The frame names its user: the runtime's user information takes it.
+        ''' </summary>
+        Private Function Fdt_Config(ByVal userInformation As String) As Boolean Implements Jigfdt.Fdt100.IDtm.Config
+            m_RtContext.UserInformation.Load(userInformation)
+            Return True
+        End Function
+
+        Private Function Fdt_PrivateDialogEnabled(ByVal enabled As Boolean) As Boolean Implements Jigfdt.Fdt100.IDtm.PrivateDialogEnabled
+            m_RtContext.PrivateDialogEnabled = enabled
+            Return True
         End Function
 
         Private Function Fdt_PrepareToDelete() As Boolean Implements Jigfdt.Fdt100.IDtm.PrepareToDelete

@@ -81,29 +81,52 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Enum
 
         Private ReadOnly m_PersistObjects As New System.Collections.Generic.List(Of IRTPersist)()
+        Private ReadOnly m_RtContext As CRTContext
+
+        Friend Sub New(ByVal aRtContext As CRTContext)
+            m_RtContext = aRtContext
+        End Sub
+
+        ''' <summary>
+        ''' The frame's container, which keeps the locks of the data sets; Nothing before Environment.
+        ''' </summary>
+        Private ReadOnly Property Frame As Jigfdt.Fdt100.IFdtContainer
+            Get
+                If m_RtContext.FDTContainer Is Nothing Then Return Nothing
+                Return m_RtContext.FDTContainer.FdtContainer
+            End Get
+        End Property
 
         Public Property DataSetState As RTDtmDataSetState
         Public Property DataPersistState As IRTPersist.RTDataPersistState
         Public Property TransientAfterDataSetStateChanged As Boolean
 
+        ''' <summary>
+        ''' Another instance (of another frame client) holds the frame's lock of this data set.
+        ''' </summary>
         Public ReadOnly Property IsForeignLocked As Boolean
             Get
-                Throw New NotImplementedException()
+                If Frame Is Nothing Then Return False
+                Dim lOwner As Object = Frame.DataSetLockOwner(m_RtContext.SystemTag)
+                Return lOwner IsNot Nothing AndAlso lOwner IsNot Me
             End Get
         End Property
 
         Public ReadOnly Property HaveLocked As Boolean
             Get
-                Throw New NotImplementedException()
+                Return Frame IsNot Nothing AndAlso Frame.DataSetLockOwner(m_RtContext.SystemTag) Is Me
             End Get
         End Property
 
+        ''' <summary>
+        ''' Takes the frame's lock of the data set; False while another holds it or without a frame.
+        ''' </summary>
         Public Function LockData() As Boolean
-            Throw New NotImplementedException()
+            Return Frame IsNot Nothing AndAlso Frame.LockDataSet(m_RtContext.SystemTag, Me)
         End Function
 
         Public Function UnlockData() As Boolean
-            Throw New NotImplementedException()
+            Return Frame IsNot Nothing AndAlso Frame.UnlockDataSet(m_RtContext.SystemTag, Me)
         End Function
 
         ''' <summary>

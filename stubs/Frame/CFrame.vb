@@ -24,6 +24,28 @@ Namespace FrameStandIn
         End Function
 
         ''' <summary>
+        ''' The holder of each system tag's data set lock.
+        ''' </summary>
+        Private ReadOnly m_Locks As New Dictionary(Of String, Object)()
+
+        Private Function LockDataSet(ByVal systemTag As String, ByVal owner As Object) As Boolean Implements Jigfdt.Fdt100.IFdtContainer.LockDataSet
+            If m_Locks.ContainsKey(systemTag) AndAlso m_Locks(systemTag) IsNot owner Then Return False
+            m_Locks(systemTag) = owner
+            Return True
+        End Function
+
+        Private Function UnlockDataSet(ByVal systemTag As String, ByVal owner As Object) As Boolean Implements Jigfdt.Fdt100.IFdtContainer.UnlockDataSet
+            If DataSetLockOwner(systemTag) IsNot owner Then Return False
+            Return m_Locks.Remove(systemTag)
+        End Function
+
+        Private Function DataSetLockOwner(ByVal systemTag As String) As Object Implements Jigfdt.Fdt100.IFdtContainer.DataSetLockOwner
+            Dim lOwner As Object = Nothing
+            m_Locks.TryGetValue(systemTag, lOwner)
+            Return lOwner
+        End Function
+
+        ''' <summary>
         ''' The frame's user answers every dialog with Cancel when set, else with OK (Yes); DialogTexts keeps the questions.
         ''' </summary>
         Public Property AnswersCancel As Boolean

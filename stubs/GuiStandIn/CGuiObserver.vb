@@ -5,6 +5,7 @@ Namespace GuiStandIn
     ''' A GUI of one function call (invoke id, function id); Events holds every event in the order it came.
     ''' </summary>
     Public Class CGuiObserver
+        Inherits MarshalByRefObject
         Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver
 
         Private ReadOnly m_InvokeId As String

@@ -18,6 +18,38 @@ Namespace ICS.Libraries.Core
     End Interface
 
     ''' <summary>
+    ''' Pairs the originals with their clones while a sub server's mirror is cloned; an original
+    ''' without a clone yet is cloned through its SelfClone.
+    ''' </summary>
+    Friend Class CCloneProvider
+        Implements ICloneProvider
+
+        Private ReadOnly m_Clones As New System.Collections.Generic.Dictionary(Of Object, Object)
+
+        Public Sub Register(ByVal aOriginal As ICloneSource, ByVal aClone As ICloneSource) Implements ICloneProvider.Register
+            Pair(aOriginal, aClone)
+        End Sub
+
+        Friend Sub Pair(ByVal aOriginal As Object, ByVal aClone As Object)
+            m_Clones(aOriginal) = aClone
+        End Sub
+
+        Public Function SelfCloneOf(ByVal aOriginal As ICloneSource) As ICloneSource Implements ICloneProvider.SelfCloneOf
+            If Not m_Clones.ContainsKey(aOriginal) Then m_Clones(aOriginal) = aOriginal.SelfClone(Me)
+            Return CType(m_Clones(aOriginal), ICloneSource)
+        End Function
+
+        ''' <summary>
+        ''' The clone paired with the original; the original itself when it has none.
+        ''' </summary>
+        Friend Function CloneOf(ByVal aOriginal As Object) As Object
+            If aOriginal Is Nothing OrElse Not m_Clones.ContainsKey(aOriginal) Then Return aOriginal
+            Return m_Clones(aOriginal)
+        End Function
+
+    End Class
+
+    ''' <summary>
     ''' The point where an interrupted clone resumes.
     ''' </summary>
     Public Interface ICloneReEntryPoint

@@ -96,9 +96,26 @@ Namespace ICS.Libraries.ProcessModel
             m_Names = astrNames
         End Sub
 
+        ''' <summary>
+        ''' True when the list holds the parameter's name.
+        ''' </summary>
         Public Function IsSelected(ByVal aTag As CProcessTag) As Boolean Implements IProcessObjectSelectCondition.IsSelected
-            Throw New NotImplementedException()
+            Return Array.IndexOf(m_Names, CType(aTag, Global.MIDETRA.DTM.Model.DataModel.CParameter).Name) >= 0
         End Function
+
+    End Class
+
+    ''' <summary>
+    ''' The transaction id of a block's tag: its full name "Block.Name".
+    ''' </summary>
+    Friend Class CProcessTagName
+        Implements IProcessTransId
+
+        Friend ReadOnly FullName As String
+
+        Friend Sub New(ByVal astrFullName As String)
+            FullName = astrFullName
+        End Sub
 
     End Class
 
@@ -187,9 +204,11 @@ Namespace ICS.Libraries.ProcessModel
             End Get
         End Property
 
+        Friend m_TransId As IProcessTransId
+
         Public ReadOnly Property TransId() As IProcessTransId
             Get
-                Throw New NotImplementedException()
+                Return m_TransId
             End Get
         End Property
 

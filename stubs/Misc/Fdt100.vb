@@ -14,6 +14,14 @@ Namespace Jigfdt.Fdt100
         ''' </summary>
         Function SaveRequest(ByVal systemTag As String) As Boolean
         ''' <summary>
+        ''' The lock of the data set of the system tag, which one owner (a DTM instance of a frame
+        ''' client) holds at a time: LockDataSet is True when the owner holds it now,
+        ''' UnlockDataSet when it held it; DataSetLockOwner is Nothing while none holds it.
+        ''' </summary>
+        Function LockDataSet(ByVal systemTag As String, ByVal owner As Object) As Boolean
+        Function UnlockDataSet(ByVal systemTag As String, ByVal owner As Object) As Boolean
+        Function DataSetLockOwner(ByVal systemTag As String) As Object
+        ''' <summary>
         ''' A question or message of the DTM for the user; the answer.
         ''' </summary>
         Function DisplayMessage(ByVal systemTag As String, ByVal text As String, ByVal buttons As System.Windows.Forms.MessageBoxButtons) As System.Windows.Forms.DialogResult
@@ -37,6 +45,14 @@ Namespace Jigfdt.Fdt100
         Function Save(ByVal propertyBag As System.Collections.IDictionary) As Boolean
         Function Load(ByVal propertyBag As System.Collections.IDictionary) As Boolean
         Function PrepareToDelete() As Boolean
+        ''' <summary>
+        ''' The frame's user, as XML: &lt;UserInformation userLevel="Engineer" administrator="false" oemService="false"/&gt;.
+        ''' </summary>
+        Function Config(ByVal userInformation As String) As Boolean
+        ''' <summary>
+        ''' The frame allows or forbids the DTM's own dialogs.
+        ''' </summary>
+        Function PrivateDialogEnabled(ByVal enabled As Boolean) As Boolean
         ''' <summary>
         ''' Hands the parent's communication channel to the DTM (Nothing: no channel); released again by ReleaseCommunication.
         ''' </summary>

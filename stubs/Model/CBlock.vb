@@ -27,6 +27,7 @@ Namespace MIDETRA.DTM.Model.DataModel
     ''' </summary>
     Public MustInherit Class CBlock
         Inherits Global.ICS.Libraries.ProcessModel.CProcessBlock
+        Implements Global.ICS.Libraries.Core.ICloneSource
 
         Protected m_GlobalData As IMirrorGlobalData
         Private ReadOnly m_Tags As New Global.ICS.Libraries.ProcessModel.CProcessTagList
@@ -36,10 +37,16 @@ Namespace MIDETRA.DTM.Model.DataModel
             m_GlobalData = aGlobalData
         End Sub
 
+        ''' <summary>
+        ''' A sub server's copy: the block of the mirror's clone, with a clone of each tag.
+        ''' </summary>
         Protected Sub New(ByVal aBlock As CBlock, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider)
             MyBase.New()
-            m_GlobalData = aBlock.m_GlobalData
-            Throw New NotImplementedException()
+            m_GlobalData = CType(CType(aProvider, Global.ICS.Libraries.Core.CCloneProvider).CloneOf(aBlock.m_GlobalData), IMirrorGlobalData)
+            m_Name = aBlock.m_Name
+            For lIndex As Integer = 0 To aBlock.Tags.Count - 1
+                m_Tags.Add(CType(CType(aBlock.Tags(lIndex), CParameter).SelfClone(aProvider), Global.ICS.Libraries.ProcessModel.CProcessTag))
+            Next
         End Sub
 
         ''' <summary>
@@ -76,7 +83,14 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
-        Public MustOverride Function SelfClone(ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider) As Global.ICS.Libraries.Core.ICloneSource
+        Public MustOverride Function SelfClone(ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider) As Global.ICS.Libraries.Core.ICloneSource Implements Global.ICS.Libraries.Core.ICloneSource.SelfClone
+
+        ''' <summary>
+        ''' A block is cloned at once; there is no interrupted clone to resume.
+        ''' </summary>
+        Public Function [Resume](ByVal aReEntryPoint As Global.ICS.Libraries.Core.ICloneReEntryPoint, ByVal aOriginal As Global.ICS.Libraries.Core.ICloneSource, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider) As Boolean Implements Global.ICS.Libraries.Core.ICloneSource.Resume
+            Return False
+        End Function
 
     End Class
 

@@ -208,6 +208,18 @@ Namespace MIDETRA.DTM.Model.DataModel
             Return AnyItem(abCheckChildren, Function(aItem As CGroupItem) aItem.IsEditable(anUserLevel))
         End Function
 
+        ''' <summary>
+        ''' The parameters of the group's items (with abChildren also of its child groups').
+        ''' </summary>
+        Friend Function GetParameterList(ByVal abChildren As Boolean) As Global.ICS.Libraries.ProcessModel.CProcessTagList
+            Dim lList As New Global.ICS.Libraries.ProcessModel.CProcessTagList
+            AnyItem(abChildren, Function(aItem As CGroupItem)
+                                    If aItem.IsParameter Then lList.Add(aItem.m_Parameter)
+                                    Return False
+                                End Function)
+            Return lList
+        End Function
+
         Private Function AnyItem(ByVal abCheckChildren As Boolean, ByVal aTest As System.Predicate(Of CGroupItem)) As Boolean
             If m_Items.Exists(aTest) Then Return True
             If abCheckChildren Then
@@ -224,18 +236,24 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' A parameter of the group or of a child group is modified.
+        ''' </summary>
         Public ReadOnly Property IsModified() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return AnyItem(True, Function(aItem As CGroupItem) aItem.IsParameter AndAlso aItem.m_Parameter.IsModified)
             End Get
         End Property
 
+        ''' <summary>
+        ''' A parameter holds a modified value that is invalid (with abCheckWriteable: a writeable one).
+        ''' </summary>
         Public Function IsInvalidModified(ByVal abCheckChildren As Boolean, ByVal anUserLevel As Integer, ByVal abCheckWriteable As Boolean) As Boolean
-            Throw New NotImplementedException()
+            Return AnyItem(abCheckChildren, Function(aItem As CGroupItem) aItem.IsParameter AndAlso aItem.m_Parameter.IsInvalidModified AndAlso (Not abCheckWriteable OrElse aItem.m_Parameter.IsWriteable))
         End Function
 
         Public Function IsValidModified(ByVal abCheckChildren As Boolean, ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
+            Return AnyItem(abCheckChildren, Function(aItem As CGroupItem) aItem.IsParameter AndAlso aItem.m_Parameter.IsModified AndAlso Not aItem.m_Parameter.IsInvalid)
         End Function
 
         Public Function DoPreEdit(ByVal astrClient As String) As Boolean

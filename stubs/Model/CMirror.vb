@@ -6,9 +6,17 @@ Namespace MIDETRA.DTM.Model.DataServer
     ''' </summary>
     Public Class CTransClient
 
+        Friend m_strInvokeId As String
+        Friend m_Order As Global.MIDETRA.DTM.Model.DataModel.COrder
+
+        ''' <summary>
+        ''' The mirror's Done... function that hears of the end of the transaction; Nothing for none.
+        ''' </summary>
+        Friend m_Done As System.Func(Of CTransClient, Global.ICS.Libraries.ProcessModel.CProcessOrder, Boolean)
+
         Public ReadOnly Property InvokeId() As String
             Get
-                Throw New NotImplementedException()
+                Return m_strInvokeId
             End Get
         End Property
     End Class
@@ -24,22 +32,33 @@ Namespace MIDETRA.DTM.Model.DataServer
         ''' </summary>
         Public Class CJob
 
+            Friend m_Group As Global.MIDETRA.DTM.Model.DataModel.CGroup
+            Friend m_bChildren As Boolean
+            Friend m_nPeriod As Integer
+            Friend m_Timer As System.Threading.Timer
+            Friend m_bStopped As Boolean
+
             Public ReadOnly Property IsStopped() As Boolean
                 Get
-                    Throw New NotImplementedException()
+                    Return m_bStopped
                 End Get
             End Property
         End Class
 
+        Friend m_Job As CJob
+
+        ''' <summary>
+        ''' A read of a cyclic job (its Job).
+        ''' </summary>
         Public ReadOnly Property IsCyclic() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Job IsNot Nothing
             End Get
         End Property
 
         Public ReadOnly Property Job() As CJob
             Get
-                Throw New NotImplementedException()
+                Return m_Job
             End Get
         End Property
     End Class
@@ -72,10 +91,34 @@ Namespace MIDETRA.DTM.Model.DataServer
             m_Server = aServer
         End Sub
 
+        ''' <summary>
+        ''' The mirror of a sub server: the description, instance info, user level and settings
+        ''' of aMirror; the blocks follow (CloneContent) once the derived mirror is made.
+        ''' </summary>
         Protected Sub New(ByVal aMirror As CMirror, ByVal aServer As CTransServer, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider)
             MyBase.New()
             m_Server = aServer
-            Throw New NotImplementedException()
+            m_Database = aMirror.m_Database
+            m_strSystemTag = aMirror.m_strSystemTag
+            m_strDeviceName = aMirror.m_strDeviceName
+            m_nUserLevel = aMirror.m_nUserLevel
+            SuppressValidation = aMirror.SuppressValidation
+            CType(aProvider, Global.ICS.Libraries.Core.CCloneProvider).Pair(aMirror, Me)
+        End Sub
+
+        ''' <summary>
+        ''' Takes clones of aMirror's blocks (through their SelfClone); the group tree and the
+        ''' commands' own parameters are made from the description as Load makes them.
+        ''' </summary>
+        Friend Sub CloneContent(ByVal aMirror As CMirror, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider)
+            For Each lOriginal As Global.MIDETRA.DTM.Model.DataModel.CBlock In aMirror.m_Blocks
+                Dim lBlock As Global.MIDETRA.DTM.Model.DataModel.CBlock = CType(lOriginal.SelfClone(aProvider), Global.MIDETRA.DTM.Model.DataModel.CBlock)
+                m_Blocks.Add(lBlock)
+                For lIndex As Integer = 0 To lBlock.Tags.Count - 1
+                    m_Parameters(lBlock.Name & "." & CType(lBlock.Tags(lIndex), Global.MIDETRA.DTM.Model.DataModel.CParameter).Name) = CType(lBlock.Tags(lIndex), Global.MIDETRA.DTM.Model.DataModel.CParameter)
+                Next
+            Next
+            LoadGroupsAndComParameters()
         End Sub
 
         ''' <summary>
@@ -95,9 +138,13 @@ Namespace MIDETRA.DTM.Model.DataServer
                     m_Parameters(lBlock.Name & "." & lParameter.Name) = lParameter
                 Next
             Next
-            Dim lRoot As System.Xml.XmlElement = CType(aDatabase.Document.SelectSingleNode("/DataModel/Groups/Group"), System.Xml.XmlElement)
+            LoadGroupsAndComParameters()
+        End Sub
+
+        Private Sub LoadGroupsAndComParameters()
+            Dim lRoot As System.Xml.XmlElement = CType(m_Database.Document.SelectSingleNode("/DataModel/Groups/Group"), System.Xml.XmlElement)
             If lRoot IsNot Nothing Then m_RootGroup = LoadGroup(lRoot, Nothing)
-            For Each lCommand As System.Xml.XmlElement In aDatabase.Document.SelectNodes("/DataModel/Commands/Command")
+            For Each lCommand As System.Xml.XmlElement In m_Database.Document.SelectNodes("/DataModel/Commands/Command")
                 For Each lCom As System.Xml.XmlElement In lCommand.SelectNodes("Request/Com|Response/Com")
                     Dim lTransId As New Global.MIDETRA.DTM.Model.DataModel.CComTransId(lCommand.GetAttribute("Name"), lCom)
                     m_ComParameters(lTransId.Command & "." & lCom.GetAttribute("Name")) = CType(CreateIComParameter(lTransId), Global.MIDETRA.DTM.Model.DataModel.CParameter)
@@ -256,8 +303,15 @@ Namespace MIDETRA.DTM.Model.DataServer
             Return lParameter
         End Function
 
+        ''' <summary>
+        ''' The parameters of the list's ids ("Block.Name"); an id of no parameter is left out.
+        ''' </summary>
         Public Function GetParameters(ByVal aTransIdList As Global.ICS.Libraries.ProcessModel.CProcessTransIdList) As Global.ICS.Libraries.ProcessModel.CProcessTagList
-            Throw New NotImplementedException()
+            Dim lTags As New Global.ICS.Libraries.ProcessModel.CProcessTagList
+            For Each lstrName As String In aTransIdList.Names
+                If m_Parameters.ContainsKey(lstrName) Then lTags.Add(m_Parameters(lstrName))
+            Next
+            Return lTags
         End Function
 
         Public Function IsReferencedMainParameter(ByVal astrName As String) As Boolean
@@ -405,10 +459,18 @@ Namespace MIDETRA.DTM.Model.DataServer
         End Sub
 
         ''' <summary>
-        ''' A parameter's value changed: the server processes its update triggers.
+        ''' A parameter's value changed: the server processes its update triggers, then the
+        ''' triggers registered for a group that holds the parameter are processed.
         ''' </summary>
-        Friend Sub OnParameterChanged()
+        Friend Sub OnParameterChanged(ByVal aParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter)
             m_Server.ProcessGlobalUpdates()
+            For Each lEntry As System.Tuple(Of String, Global.ICS.Libraries.ProcessModel.CProcessTrigger) In m_GroupTriggers.ToArray()
+                Dim lGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup = GetGroup(lEntry.Item1)
+                Dim lParameters As Global.ICS.Libraries.ProcessModel.CProcessTagList = lGroup.GetParameterList(False)
+                For lIndex As Integer = 0 To lParameters.Count - 1
+                    If lParameters(lIndex) Is aParameter Then lEntry.Item2.DoProcess()
+                Next
+            Next
         End Sub
 
         Public Function GetDeviceDiagnosisState() As Integer
@@ -427,88 +489,230 @@ Namespace MIDETRA.DTM.Model.DataServer
 
 #Region " Registration "
 
+        ''' <summary>
+        ''' The triggers registered per group id: those processed when a parameter of the group
+        ''' changes (RegisterGroup) and those of the group's controlling clients (RegisterControling).
+        ''' </summary>
+        Private ReadOnly m_GroupTriggers As New System.Collections.Generic.List(Of System.Tuple(Of String, Global.ICS.Libraries.ProcessModel.CProcessTrigger))
+        Private ReadOnly m_Controlling As New System.Collections.Generic.List(Of System.Tuple(Of String, Global.ICS.Libraries.ProcessModel.CProcessTrigger))
+
         Public Function RegisterControling(ByVal anContext As Global.MIDETRA.DTM.Model.DataModel.CParameter.eControlingContext, ByVal astrGroupId As String, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger) As Boolean
-            Throw New NotImplementedException()
+            Return AddTrigger(m_Controlling, astrGroupId, aTrigger)
         End Function
 
         Public Function DeregisterControling(ByVal anContext As Global.MIDETRA.DTM.Model.DataModel.CParameter.eControlingContext, ByVal astrGroupId As String, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger) As Boolean
-            Throw New NotImplementedException()
+            Return m_Controlling.RemoveAll(Function(aEntry) aEntry.Item1 = astrGroupId AndAlso aEntry.Item2.Id = aTrigger.Id) > 0
         End Function
 
+        ''' <summary>
+        ''' With abNotify the trigger is processed at once; False for an unknown group.
+        ''' </summary>
         Public Function RegisterGroup(ByVal astrGroupId As String, ByVal astrAspect As String, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger, ByVal abNotify As Boolean) As Boolean
-            Throw New NotImplementedException()
+            If Not AddTrigger(m_GroupTriggers, astrGroupId, aTrigger) Then Return False
+            If abNotify Then aTrigger.DoProcess()
+            Return True
         End Function
 
         Public Function DeregisterGroup(ByVal astrGroupId As String, ByVal astrAspect As String, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger, ByVal abNotify As Boolean) As Boolean
-            Throw New NotImplementedException()
+            Return m_GroupTriggers.RemoveAll(Function(aEntry) aEntry.Item1 = astrGroupId AndAlso aEntry.Item2.Id = aTrigger.Id) > 0
+        End Function
+
+        Private Function AddTrigger(ByVal aList As System.Collections.Generic.List(Of System.Tuple(Of String, Global.ICS.Libraries.ProcessModel.CProcessTrigger)), ByVal astrGroupId As String, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger) As Boolean
+            If GetGroup(astrGroupId) Is Nothing Then Return False
+            aList.Add(System.Tuple.Create(astrGroupId, aTrigger))
+            Return True
         End Function
 
 #End Region
 
 #Region " Transactions "
 
+        ''' <summary>
+        ''' Reads the group's parameters (with abReadChildren also its child groups') from the
+        ''' device when CheckGroupReadCondition allows it; DoneReadGroup hears of the end.
+        ''' </summary>
         Public Function ReadGroup(ByVal astrClient As String, ByVal aGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup, ByVal abReadChildren As Boolean, ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
-            Throw New NotImplementedException()
+            Dim lClient As CTransGroup = NewGroupClient(astrClient, False, Nothing)
+            If Not CheckGroupReadCondition(aGroup, abReadChildren, CType(lClient.m_Order.Progress, Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress)) Then Return False
+            Return StartTransaction(lClient, aGroup.GetParameterList(abReadChildren))
         End Function
 
+        ''' <summary>
+        ''' Writes the group's parameters into the device when CheckGroupWriteCondition allows
+        ''' it; DoneWriteGroup hears of the end.
+        ''' </summary>
         Public Function WriteGroup(ByVal astrClient As String, ByVal aGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup, ByVal abWriteChildren As Boolean, ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
-            Throw New NotImplementedException()
+            Dim lClient As CTransGroup = NewGroupClient(astrClient, True, Nothing)
+            If Not CheckGroupWriteCondition(aGroup, abWriteChildren, CType(lClient.m_Order.Progress, Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress)) Then Return False
+            Return StartTransaction(lClient, aGroup.GetParameterList(abWriteChildren))
         End Function
 
+        ''' <summary>
+        ''' A group read or write client of a GUI (an online function's order); with aJob a read of that cyclic job.
+        ''' </summary>
+        Private Function NewGroupClient(ByVal astrClient As String, ByVal abWrite As Boolean, ByVal aJob As CTransGroup.CJob) As CTransGroup
+            Dim lOrder As New Global.MIDETRA.DTM.Model.DataModel.COrder(abWrite, False, astrClient)
+            lOrder.m_Action = Global.MIDETRA.DTM.Model.DataModel.CCallContext.eAction.OnLineFunctionStart
+            Dim lClient As New CTransGroup With {.m_strInvokeId = astrClient, .m_Order = lOrder, .m_Job = aJob}
+            If abWrite Then lClient.m_Done = AddressOf DoneWriteGroup Else lClient.m_Done = AddressOf DoneCyclicRead
+            Return lClient
+        End Function
+
+        ''' <summary>
+        ''' The cyclic jobs by their client.
+        ''' </summary>
+        Private ReadOnly m_Jobs As New System.Collections.Generic.Dictionary(Of String, CTransGroup.CJob)
+
+        ''' <summary>
+        ''' Reads the group now and again every anMilliseconds after each read ended, until
+        ''' StopReadGroupCyclic; False while the client has a job or when the first read does not start.
+        ''' </summary>
         Public Function StartReadGroupCyclic(ByVal astrClient As String, ByVal aGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup, ByVal abReadChildren As Boolean, ByVal abNotify As Boolean, ByVal anMilliseconds As Integer) As Boolean
-            Throw New NotImplementedException()
+            If m_Jobs.ContainsKey(astrClient) Then Return False
+            Dim lJob As New CTransGroup.CJob With {.m_Group = aGroup, .m_bChildren = abReadChildren, .m_nPeriod = anMilliseconds}
+            If Not StartTransaction(NewGroupClient(astrClient, False, lJob), aGroup.GetParameterList(abReadChildren)) Then Return False
+            m_Jobs(astrClient) = lJob
+            Return True
         End Function
 
+        ''' <summary>
+        ''' A group read ended: DoneReadGroup hears of it; a cyclic job not stopped reads again after its period.
+        ''' </summary>
+        Private Function DoneCyclicRead(ByVal aClient As CTransClient, ByVal aOrder As Global.ICS.Libraries.ProcessModel.CProcessOrder) As Boolean
+            DoneCyclicRead = DoneReadGroup(aClient, aOrder)
+            Dim lJob As CTransGroup.CJob = CType(aClient, CTransGroup).m_Job
+            If lJob Is Nothing OrElse lJob.m_bStopped Then Return DoneCyclicRead
+            lJob.m_Timer = New System.Threading.Timer(Sub(aState) If Not lJob.m_bStopped Then StartTransaction(NewGroupClient(aClient.InvokeId, False, lJob), lJob.m_Group.GetParameterList(lJob.m_bChildren)), Nothing, lJob.m_nPeriod, System.Threading.Timeout.Infinite)
+        End Function
+
+        ''' <summary>
+        ''' Stops the client's cyclic job (a read that runs still ends); False when it has none.
+        ''' </summary>
         Public Function StopReadGroupCyclic(ByVal astrClient As String, ByVal abNotify As Boolean) As Boolean
-            Throw New NotImplementedException()
+            Dim lJob As CTransGroup.CJob = Nothing
+            If Not m_Jobs.TryGetValue(astrClient, lJob) Then Return False
+            m_Jobs.Remove(astrClient)
+            lJob.m_bStopped = True
+            If lJob.m_Timer IsNot Nothing Then lJob.m_Timer.Dispose()
+            Return True
         End Function
 
+        ''' <summary>
+        ''' Writes the parameter of that name (a GUI's action) into the device; False for no such parameter.
+        ''' </summary>
         Public Function WriteParameter(ByVal astrClient As String, ByVal astrName As String) As Boolean
-            Throw New NotImplementedException()
+            Dim lList As Global.ICS.Libraries.ProcessModel.CProcessTagList = SelectParameters(New Global.MIDETRA.DTM.Model.DataModel.CParameterCondition(Function(aParameter) aParameter.Name = astrName))
+            If lList.Count = 0 Then Return False
+            Dim lClient As CTransGroup = NewGroupClient(astrClient, True, Nothing)
+            lClient.m_Done = Nothing
+            Return StartTransaction(lClient, lList)
         End Function
 
+        ''' <summary>
+        ''' Reads the listed parameters from the device; DoneReadParamList hears of the end.
+        ''' </summary>
         Public Function ReadParamList(ByVal astrClient As String, ByVal aParamList As Global.ICS.Libraries.ProcessModel.CProcessTagList) As Boolean
-            Throw New NotImplementedException()
+            Return StartTransaction(NewClient(astrClient, False, AddressOf DoneReadParamList), aParamList)
         End Function
 
+        ''' <summary>
+        ''' Writes the listed parameters into the device when IsParamListWriteable allows it;
+        ''' DoneWriteParamList hears of the end.
+        ''' </summary>
         Public Function WriteParamList(ByVal astrClient As String, ByVal aParamList As Global.ICS.Libraries.ProcessModel.CProcessTagList) As Boolean
-            Throw New NotImplementedException()
+            Dim lClient As CTransClient = NewClient(astrClient, True, AddressOf DoneWriteParamList)
+            If Not IsParamListWriteable(aParamList, CType(lClient.m_Order.Progress, Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress)) Then Return False
+            Return StartTransaction(lClient, aParamList)
         End Function
 
+        ''' <summary>
+        ''' Reads the parameters of the device status (state "D") from the device.
+        ''' </summary>
         Public Function DoOnlineDiagnosis(ByVal astrClient As String) As Boolean
-            Throw New NotImplementedException()
+            Return StartTransaction(NewClient(astrClient, False, Nothing), SelectParameters(Global.MIDETRA.DTM.Model.DataModel.CParameter.GetStateCondition("D", String.Empty)))
         End Function
 
+        ''' <summary>
+        ''' A client of a partial read or write order made for the frame (OnLineFunctionStart).
+        ''' </summary>
+        Private Function NewClient(ByVal astrClient As String, ByVal abWrite As Boolean, ByVal aDone As System.Func(Of CTransClient, Global.ICS.Libraries.ProcessModel.CProcessOrder, Boolean)) As CTransClient
+            Dim lOrder As New Global.MIDETRA.DTM.Model.DataModel.COrder(abWrite, False, astrClient)
+            lOrder.m_Action = Global.MIDETRA.DTM.Model.DataModel.CCallContext.eAction.OnLineFunctionStart
+            Return New CTransClient With {.m_strInvokeId = astrClient, .m_Order = lOrder, .m_Done = aDone}
+        End Function
+
+        ''' <summary>
+        ''' The transactions that run, one per client.
+        ''' </summary>
+        Private ReadOnly m_Clients As New System.Collections.Generic.List(Of CTransClient)
+
+        ''' <summary>
+        ''' Runs the client's order on the listed parameters through the server
+        ''' (CTransServer.DoTransaction); False while the client has a transaction running or
+        ''' when it does not start.
+        ''' </summary>
+        Friend Function StartTransaction(ByVal aClient As CTransClient, ByVal aParamList As Global.ICS.Libraries.ProcessModel.CProcessTagList) As Boolean
+            If m_Clients.Exists(Function(aRunning) aRunning.InvokeId = aClient.InvokeId) Then Return False
+            Dim lNames As New System.Collections.Generic.List(Of String)
+            For lIndex As Integer = 0 To aParamList.Count - 1
+                lNames.Add(CType(aParamList(lIndex).TransId, Global.ICS.Libraries.ProcessModel.CProcessTagName).FullName)
+            Next
+            m_Clients.Add(aClient)
+            If m_Server.DoTransaction(aClient.m_Order, lNames) Then Return True
+            m_Clients.Remove(aClient)
+            Return False
+        End Function
+
+        ''' <summary>
+        ''' The order's transaction ended: its client's Done... function hears of it.
+        ''' </summary>
+        Friend Sub OnTransactionDone(ByVal aOrder As Global.MIDETRA.DTM.Model.DataModel.COrder)
+            Dim lClient As CTransClient = m_Clients.Find(Function(aRunning) aRunning.m_Order Is aOrder)
+            If lClient Is Nothing Then Return
+            m_Clients.Remove(lClient)
+            If lClient.m_Done IsNot Nothing Then lClient.m_Done(lClient, aOrder)
+        End Sub
+
+        ''' <summary>
+        ''' Cancels the client's running transaction; False when it has none.
+        ''' </summary>
         Public Function CancelTransaction(ByVal astrClient As String) As Boolean
-            Throw New NotImplementedException()
+            Dim lClient As CTransClient = m_Clients.Find(Function(aRunning) aRunning.InvokeId = astrClient)
+            Return lClient IsNot Nothing AndAlso m_Server.CancelTransaction(lClient.m_Order)
         End Function
 
         Protected Overridable Function CheckGroupReadCondition(ByVal aGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup, ByVal abReadChildren As Boolean, ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
-            Throw New NotImplementedException()
+            Return True
         End Function
 
         Protected Overridable Function CheckGroupWriteCondition(ByVal aGroup As Global.MIDETRA.DTM.Model.DataModel.CGroup, ByVal abWriteChildren As Boolean, ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
-            Throw New NotImplementedException()
+            Return True
         End Function
 
+        ''' <summary>
+        ''' False when a listed parameter holds a modified value that the last validation found invalid.
+        ''' </summary>
         Protected Overridable Function IsParamListWriteable(ByVal aParamList As Global.ICS.Libraries.ProcessModel.CProcessTagList, ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
-            Throw New NotImplementedException()
+            For lIndex As Integer = 0 To aParamList.Count - 1
+                If CType(aParamList(lIndex), Global.MIDETRA.DTM.Model.DataModel.CParameter).IsInvalidModified Then Return False
+            Next
+            Return True
         End Function
 
         Protected Overridable Function DoneReadGroup(ByVal aTransClient As CTransClient, ByVal aOrder As Global.ICS.Libraries.ProcessModel.CProcessOrder) As Boolean
-            Throw New NotImplementedException()
+            Return True
         End Function
 
         Protected Overridable Function DoneReadParamList(ByVal aTransClient As CTransClient, ByVal aOrder As Global.ICS.Libraries.ProcessModel.CProcessOrder) As Boolean
-            Throw New NotImplementedException()
+            Return True
         End Function
 
         Protected Overridable Function DoneWriteGroup(ByVal aTransClient As CTransClient, ByVal aOrder As Global.ICS.Libraries.ProcessModel.CProcessOrder) As Boolean
-            Throw New NotImplementedException()
+            Return True
         End Function
 
         Protected Overridable Function DoneWriteParamList(ByVal aTransClient As CTransClient, ByVal aOrder As Global.ICS.Libraries.ProcessModel.CProcessOrder) As Boolean
-            Throw New NotImplementedException()
+            Return True
         End Function
 
         Protected Overridable Function IParameterNotify_SetValue(ByVal astrClient As String, ByVal aParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter, ByVal aValue As Global.ICS.Libraries.ProcessModel.CProcessValue, ByVal abForced As Boolean) As Boolean

@@ -173,9 +173,15 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The action the order was made for; the frame's reads and writes of parameter lists
+        ''' and its device status read run as OnLineFunctionStart.
+        ''' </summary>
+        Friend m_Action As CCallContext.eAction
+
         Public ReadOnly Property CurrentAction() As CCallContext.eAction
             Get
-                Throw New NotImplementedException()
+                Return m_Action
             End Get
         End Property
 
@@ -206,10 +212,18 @@ Namespace MIDETRA.DTM.Model.DataModel
             m_Progress.m_State = CCommunicationProgress.eState.WaitProcessed
         End Sub
 
+        ''' <summary>
+        ''' A canceled order stays Canceled.
+        ''' </summary>
         Friend Sub Finish(ByVal abSucceeded As Boolean, ByVal aErrorCode As Global.MIDETRA.DTM.Model.CommunicationModel.CCommandStatus)
             m_bSucceeded = abSucceeded
             m_ErrorCode = aErrorCode
+            If IsAnyCanceled Then Return
             m_Progress.m_State = If(abSucceeded, CCommunicationProgress.eState.Finished, CCommunicationProgress.eState.FinishedWithError)
+        End Sub
+
+        Friend Sub Cancel()
+            m_Progress.m_State = CCommunicationProgress.eState.Canceled
         End Sub
     End Class
 

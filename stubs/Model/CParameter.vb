@@ -132,6 +132,7 @@ Namespace MIDETRA.DTM.Model.DataModel
     ''' </summary>
     Public Class CParameter
         Inherits Global.ICS.Libraries.ProcessModel.CProcessTag
+        Implements Global.ICS.Libraries.Core.ICloneSource
 
         ''' <summary>
         ''' Who controls the parameter while it is registered.
@@ -160,6 +161,7 @@ Namespace MIDETRA.DTM.Model.DataModel
             Dim lTransId As CComTransId = CType(aTransId, CComTransId)
             m_Name = lTransId.Desc.GetAttribute("Name")
             m_DataType = CType([Enum].Parse(GetType(System.TypeCode), lTransId.Desc.GetAttribute("Type")), System.TypeCode)
+            m_TransId = aTransId
             Load(lTransId.Desc)
         End Sub
 
@@ -170,15 +172,31 @@ Namespace MIDETRA.DTM.Model.DataModel
             m_GlobalData = aGlobalData
         End Sub
 
+        ''' <summary>
+        ''' A sub server's copy: description, value, modified flag, error and state keys; it
+        ''' belongs to the clone of the parameter's mirror.
+        ''' </summary>
         Protected Sub New(ByVal aParam As CParameter, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider)
             MyBase.New()
-            Throw New NotImplementedException()
+            m_Name = aParam.m_Name
+            m_DataType = aParam.m_DataType
+            m_GlobalData = CType(CType(aProvider, Global.ICS.Libraries.Core.CCloneProvider).CloneOf(aParam.m_GlobalData), IMirrorGlobalData)
+            m_Desc = aParam.m_Desc
+            m_strDefault = aParam.m_strDefault
+            m_bInvalid = aParam.m_bInvalid
+            m_TransId = aParam.m_TransId
+            m_Value = aParam.m_Value
+            m_bModified = aParam.m_bModified
+            m_ErrorCode = aParam.m_ErrorCode
+            m_EnabledKeys.UnionWith(aParam.m_EnabledKeys)
         End Sub
 
         ''' <summary>
-        ''' Keeps the description of the parameter; the value starts as its Default.
+        ''' Keeps the description of the parameter; the value starts as its Default. A block's
+        ''' parameter is known to transactions by "Block.Name".
         ''' </summary>
         Friend Sub Load(ByVal aDesc As System.Xml.XmlElement)
+            If m_TransId Is Nothing Then m_TransId = New Global.ICS.Libraries.ProcessModel.CProcessTagName(CType(aDesc.ParentNode, System.Xml.XmlElement).GetAttribute("Name") & "." & m_Name)
             m_Desc = aDesc
             m_strDefault = aDesc.GetAttribute("Default")
             m_Value = New Global.ICS.Libraries.ProcessModel.CProcessValue(m_strDefault, m_DataType)
@@ -246,7 +264,8 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Property
 
         ''' <summary>
-        ''' The text of the error the last transaction left (ErrorCode); "" when there is none.
+        ''' The text of the error the last transaction left (ErrorCode), else why the last edit
+        ''' was refused; "" when there is none.
         ''' </summary>
         Public ReadOnly Property ErrorText() As String
             Get
@@ -392,7 +411,7 @@ Namespace MIDETRA.DTM.Model.DataModel
             lValue.TimeStamp = aValue.TimeStamp
             m_Value = lValue
             Dim lMirror As Global.MIDETRA.DTM.Model.DataServer.CMirror = TryCast(m_GlobalData, Global.MIDETRA.DTM.Model.DataServer.CMirror)
-            If lMirror IsNot Nothing Then lMirror.OnParameterChanged()
+            If lMirror IsNot Nothing Then lMirror.OnParameterChanged(Me)
             Return True
         End Function
 
@@ -706,8 +725,15 @@ Namespace MIDETRA.DTM.Model.DataModel
 
 #Region " Cloning "
 
-        Public Overridable Function SelfClone(ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider) As Global.ICS.Libraries.Core.ICloneSource
+        Public Overridable Function SelfClone(ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider) As Global.ICS.Libraries.Core.ICloneSource Implements Global.ICS.Libraries.Core.ICloneSource.SelfClone
             Return New CParameter(Me, aProvider)
+        End Function
+
+        ''' <summary>
+        ''' A parameter is cloned at once; there is no interrupted clone to resume.
+        ''' </summary>
+        Public Function [Resume](ByVal aReEntryPoint As Global.ICS.Libraries.Core.ICloneReEntryPoint, ByVal aOriginal As Global.ICS.Libraries.Core.ICloneSource, ByVal aProvider As Global.ICS.Libraries.Core.ICloneProvider) As Boolean Implements Global.ICS.Libraries.Core.ICloneSource.Resume
+            Return False
         End Function
 
 #End Region

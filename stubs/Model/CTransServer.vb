@@ -34,8 +34,15 @@ Namespace MIDETRA.DTM.Model.DataServer
         Protected Sub New(ByVal aServer As CTransServer)
             MyBase.New()
             m_bIsSubServer = True
-            Throw New NotImplementedException()
+            m_Environment = aServer.m_Environment
+            m_ModelBase = aServer.m_ModelBase
+            m_CachedModelBase = aServer.GetCachedModelBase()
         End Sub
+
+        ''' <summary>
+        ''' The data set id of a sub server (StartSubServer).
+        ''' </summary>
+        Private m_Id As System.Guid = MainServerId
 
 #Region " Startup and factories "
 
@@ -183,7 +190,60 @@ Namespace MIDETRA.DTM.Model.DataServer
             Next
             aAsyncCommandList.Order.Finish(lbCommit AndAlso lError Is Nothing, If(lError, New Global.MIDETRA.DTM.Model.CommunicationModel.CCommandStatus(0, String.Empty)))
             IDeviceProvider_OnOrderDone(aAsyncCommandList.Order)
+            Dim lProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress = CType(aAsyncCommandList.Order.Progress, Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress)
+            If lProgress Is m_Starting Then
+                m_bEndedWhileStarting = True
+            ElseIf m_Transactions.ContainsKey(lProgress) Then
+                EndTransaction(lProgress)
+            End If
             Return aAsyncCommandList.Order.IsSucceeded()
+        End Function
+
+        ''' <summary>
+        ''' The command lists of the mirror's running transactions, by their progress.
+        ''' </summary>
+        Private ReadOnly m_Transactions As New System.Collections.Generic.Dictionary(Of Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress, Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList)
+        Private m_Starting As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress
+        Private m_bEndedWhileStarting As Boolean
+
+        ''' <summary>
+        ''' Starts a transaction of the mirror: the order's command list for the parameters named
+        ''' "Block.Name" goes through IDeviceProvider_OnDoTransaction. Its end (ExecuteCompleted,
+        ''' also one while it starts) tells the mirror, then IDeviceProvider_OnTransactionDone.
+        ''' False without a communication module or when it does not start.
+        ''' </summary>
+        Friend Function DoTransaction(ByVal aOrder As Global.MIDETRA.DTM.Model.DataModel.COrder, ByVal aNames As System.Collections.Generic.IEnumerable(Of String)) As Boolean
+            If m_ComModule Is Nothing Then Return False
+            Dim lProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress = CType(aOrder.Progress, Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress)
+            m_Transactions(lProgress) = m_ComModule.CreateCommandList(aOrder, aNames)
+            aOrder.SetSubmitted()
+            m_Starting = lProgress
+            m_bEndedWhileStarting = False
+            Dim lbStarted As Boolean = IDeviceProvider_OnDoTransaction(lProgress)
+            m_Starting = Nothing
+            If Not lbStarted Then
+                m_Transactions.Remove(lProgress)
+                Return False
+            End If
+            If m_bEndedWhileStarting Then EndTransaction(lProgress)
+            Return True
+        End Function
+
+        Private Sub EndTransaction(ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress)
+            Dim lList As Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList = m_Transactions(aProgress)
+            m_Transactions.Remove(aProgress)
+            CType(m_Mirror, CMirror).OnTransactionDone(lList.Order)
+            IDeviceProvider_OnTransactionDone(aProgress)
+        End Sub
+
+        ''' <summary>
+        ''' Cancels the running transaction of the order (CancelExecutingCommandList).
+        ''' </summary>
+        Friend Function CancelTransaction(ByVal aOrder As Global.MIDETRA.DTM.Model.DataModel.COrder) As Boolean
+            Dim lList As Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList = Nothing
+            If Not m_Transactions.TryGetValue(CType(aOrder.Progress, Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress), lList) Then Return False
+            aOrder.Cancel()
+            Return CancelExecutingCommandList(lList)
         End Function
 
         ''' <summary>
@@ -235,12 +295,19 @@ Namespace MIDETRA.DTM.Model.DataServer
 
 #Region " Device provider "
 
+        ''' <summary>
+        ''' Runs the transaction's command list: ReadCommandList for a read order,
+        ''' WriteCommandList for a write order.
+        ''' </summary>
         Protected Overridable Function IDeviceProvider_OnDoTransaction(ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
-            Throw New NotImplementedException()
+            Dim lList As Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList = m_Transactions(aProgress)
+            lList.Order.SetWaitProcessed()
+            If lList.Order.IsWrite Then Return WriteCommandList(lList)
+            Return ReadCommandList(lList)
         End Function
 
         Protected Overridable Function IDeviceProvider_OnTransactionDone(ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
-            Throw New NotImplementedException()
+            Return True
         End Function
 
         Protected Overridable Sub IDeviceProvider_OnOrderDone(ByVal aOrder As Global.MIDETRA.DTM.Model.DataModel.COrder)
@@ -305,17 +372,29 @@ Namespace MIDETRA.DTM.Model.DataServer
 
 #Region " Sub-servers, validation and GUI registration "
 
+        ''' <summary>
+        ''' Starts a sub server with a data set of its own: the derived server's CloneSubServer,
+        ''' whose mirror is the mirror's Clone, filled with clones of the blocks; with a
+        ''' communication module when this server has one. Returns its id.
+        ''' </summary>
         Public Function StartSubServer(ByVal aCondition As Global.ICS.Libraries.ProcessModel.CSelectConditionSet) As System.Guid
-            Throw New NotImplementedException()
+            Dim lSubServer As CTransServer = CType(CloneSubServer(), CTransServer)
+            Dim lProvider As New Global.ICS.Libraries.Core.CCloneProvider()
+            lSubServer.m_Mirror = CType(m_Mirror, CMirror).Clone(lSubServer, lProvider)
+            CType(lSubServer.m_Mirror, CMirror).CloneContent(CType(m_Mirror, CMirror), lProvider)
+            If m_ComModule IsNot Nothing Then lSubServer.CreateCommunicationModule()
+            lSubServer.m_Id = System.Guid.NewGuid()
+            m_SubServers.Add(lSubServer)
+            Return lSubServer.m_Id
         End Function
 
         ''' <summary>
-        ''' MainServerId gives this server; no sub-server has been started, so any other id gives
-        ''' Nothing.
+        ''' MainServerId gives this server, the id of a started sub server that one; any other id
+        ''' gives Nothing.
         ''' </summary>
         Public Function GetSubServer(ByVal aServerId As System.Guid) As Global.ICS.Libraries.ProcessModel.CProcessTransServer
             If aServerId = MainServerId Then Return Me
-            Return Nothing
+            Return m_SubServers.Find(Function(aSubServer) CType(aSubServer, CTransServer).m_Id = aServerId)
         End Function
 
         ''' <summary>

@@ -110,20 +110,27 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
             Return Not m_Requests.Concat(m_Responses).Any(Function(aParameter) aParameter.NotRequested)
         End Function
 
+        ''' <summary>
+        ''' The parameter of that id (a block's "Block.Name") takes the value as its device value.
+        ''' </summary>
         Public Sub SetValue(ByVal aTransId As ICS.Libraries.ProcessModel.IProcessTransId, ByVal aValue As ICS.Libraries.ProcessModel.CProcessValue)
-            Throw New NotImplementedException()
+            Dim lValue As Object = Nothing
+            If aValue Is Nothing OrElse Not aValue.GetValue(lValue) Then Return
+            For Each lParameter As CCommandParameter In m_Requests.Concat(m_Responses)
+                If lParameter.ServerKey = CType(aTransId, ICS.Libraries.ProcessModel.CProcessTagName).FullName Then lParameter.DeviceValue = lValue
+            Next
         End Sub
 
         ''' <summary>
-        ''' After the order: every parameter takes the status (an error, or none for status 0);
-        ''' with abCommit and status 0 the received values go into the parameters. Returns how
-        ''' many values changed.
+        ''' After the order: every requested parameter takes the status (an error, or none for
+        ''' status 0); with abCommit and status 0 the received values go into them. The parameters
+        ''' the order did not request stay as they are. Returns how many values changed.
         ''' </summary>
         Friend Function Complete(ByVal abCommit As Boolean) As Integer
             If m_Status Is Nothing Then Return 0
             Dim lnChanged As Integer = 0
             For Each lParameter As CCommandParameter In m_Requests.Concat(m_Responses)
-                If lParameter.Complete(m_Status, abCommit) Then lnChanged += 1
+                If Not lParameter.NotRequested AndAlso lParameter.Complete(m_Status, abCommit) Then lnChanged += 1
             Next
             Return lnChanged
         End Function
