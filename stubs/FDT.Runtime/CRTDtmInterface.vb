@@ -234,11 +234,15 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
 #Region "Jigfdt.Fdt100.IDtm (the frame's calls, traced)"
 
-        Private Function Fdt_Environment(ByVal systemTag As String, ByVal container As Jigfdt.Fdt100.IFdtContainer) As Boolean Implements Jigfdt.Fdt100.IDtm.Environment
+        ''' <summary>
+        ''' Runs one of the frame's calls between EnterMethod and LeaveMethod; an exception is
+        ''' reported and gives False.
+        ''' </summary>
+        Private Function Traced(ByVal aMethod As System.Reflection.MethodBase, ByVal aCall As Func(Of Boolean), ByVal ParamArray aArguments() As Object) As Boolean
             Dim result As Boolean = False
-            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), systemTag, container)
+            Tracer.EnterMethod(aMethod, aArguments)
             Try
-                result = IDtm_Environment(systemTag, container)
+                result = aCall()
             Catch ex As Exception
                 Tracer.ReportException(ex)
             Finally
@@ -247,25 +251,23 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Return result
         End Function
 
+        Private Function Fdt_Environment(ByVal systemTag As String, ByVal container As Jigfdt.Fdt100.IFdtContainer) As Boolean Implements Jigfdt.Fdt100.IDtm.Environment
+            Return Traced(System.Reflection.MethodBase.GetCurrentMethod(), Function() IDtm_Environment(systemTag, container), systemTag, container)
+        End Function
+
         ''' <summary>
         ''' Builds the init data from the first device version, passes it to every persist object
         ''' and to the data model, then moves to FDT_DTM_STATUS_INIT. False when the data model refuses.
         ''' </summary>
         Private Function Fdt_InitNew(ByVal deviceType As String) As Boolean Implements Jigfdt.Fdt100.IDtm.InitNew
-            Dim result As Boolean = False
-            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), deviceType)
-            Try
-                Dim dtmInit As CRTDtmInit = CreateDtmInit()
-                m_RtContext.DtmDataState.InitNew(dtmInit)
-                m_RtContext.DataModel.CreateDataModel(dtmInit)
-                SetFdtState(RTDtmFdtState.FDT_DTM_STATUS_INIT)
-                result = True
-            Catch ex As Exception
-                Tracer.ReportException(ex)
-            Finally
-                Tracer.LeaveMethod(result)
-            End Try
-            Return result
+            Return Traced(System.Reflection.MethodBase.GetCurrentMethod(),
+                Function()
+                    Dim dtmInit As CRTDtmInit = CreateDtmInit()
+                    m_RtContext.DtmDataState.InitNew(dtmInit)
+                    m_RtContext.DataModel.CreateDataModel(dtmInit)
+                    SetFdtState(RTDtmFdtState.FDT_DTM_STATUS_INIT)
+                    Return True
+                End Function, deviceType)
         End Function
 
         Private Function CreateDtmInit() As CRTDtmInit
@@ -278,20 +280,14 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' Every persist object writes to the frame's bag, then the format id; the data set is persistent.
         ''' </summary>
         Private Function Fdt_Save(ByVal propertyBag As System.Collections.IDictionary) As Boolean Implements Jigfdt.Fdt100.IDtm.Save
-            Dim result As Boolean = False
-            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), propertyBag)
-            Try
-                Dim bag As New CRTPropertyBag(propertyBag)
-                m_RtContext.DtmDataState.WriteToPropBag(bag)
-                bag.WriteProperty(DATA_SET_FORMAT_KEY, DataSetFormatId)
-                m_RtContext.DtmDataState.DataPersistState = IRTPersist.RTDataPersistState.Persistent
-                result = True
-            Catch ex As Exception
-                Tracer.ReportException(ex)
-            Finally
-                Tracer.LeaveMethod(result)
-            End Try
-            Return result
+            Return Traced(System.Reflection.MethodBase.GetCurrentMethod(),
+                Function()
+                    Dim bag As New CRTPropertyBag(propertyBag)
+                    m_RtContext.DtmDataState.WriteToPropBag(bag)
+                    bag.WriteProperty(DATA_SET_FORMAT_KEY, DataSetFormatId)
+                    m_RtContext.DtmDataState.DataPersistState = IRTPersist.RTDataPersistState.Persistent
+                    Return True
+                End Function, propertyBag)
         End Function
 
         ''' <summary>
@@ -300,54 +296,33 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' FDT_DTM_STATUS_INIT.
         ''' </summary>
         Private Function Fdt_Load(ByVal propertyBag As System.Collections.IDictionary) As Boolean Implements Jigfdt.Fdt100.IDtm.Load
-            Dim result As Boolean = False
-            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), propertyBag)
-            Try
-                m_RtContext.DataModel.CreateDataModel(CreateDtmInit())
-                Dim bag As New CRTPropertyBag(propertyBag)
-                Dim loadedFormatId As String = CStr(bag.ReadProperty(DATA_SET_FORMAT_KEY, String.Empty))
-                If loadedFormatId <> DataSetFormatId Then UpdateLoadedDataSet(bag, loadedFormatId, DataSetFormatId)
-                m_RtContext.DtmDataState.ReadFromPropBag(bag)
-                m_RtContext.DtmDataState.DataPersistState = IRTPersist.RTDataPersistState.Persistent
-                SetFdtState(RTDtmFdtState.FDT_DTM_STATUS_INIT)
-                result = True
-            Catch ex As Exception
-                Tracer.ReportException(ex)
-            Finally
-                Tracer.LeaveMethod(result)
-            End Try
-            Return result
+            Return Traced(System.Reflection.MethodBase.GetCurrentMethod(),
+                Function()
+                    m_RtContext.DataModel.CreateDataModel(CreateDtmInit())
+                    Dim bag As New CRTPropertyBag(propertyBag)
+                    Dim loadedFormatId As String = CStr(bag.ReadProperty(DATA_SET_FORMAT_KEY, String.Empty))
+                    If loadedFormatId <> DataSetFormatId Then UpdateLoadedDataSet(bag, loadedFormatId, DataSetFormatId)
+                    m_RtContext.DtmDataState.ReadFromPropBag(bag)
+                    m_RtContext.DtmDataState.DataPersistState = IRTPersist.RTDataPersistState.Persistent
+                    SetFdtState(RTDtmFdtState.FDT_DTM_STATUS_INIT)
+                    Return True
+                End Function, propertyBag)
         End Function
 
         Private Function Fdt_SetLanguage(ByVal languageId As Integer) As Boolean Implements Jigfdt.Fdt100.IDtm.SetLanguage
-            Dim result As Boolean = False
-            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), languageId)
-            Try
-                result = IDtm_SetLanguage(languageId)
-            Catch ex As Exception
-                Tracer.ReportException(ex)
-            Finally
-                Tracer.LeaveMethod(result)
-            End Try
-            Return result
+            Return Traced(System.Reflection.MethodBase.GetCurrentMethod(), Function() IDtm_SetLanguage(languageId), languageId)
         End Function
 
         ''' <summary>
         ''' Moves to FDT_DTM_STATUS_CLOSE, then calls ReleaseEnvironment().
         ''' </summary>
         Private Function Fdt_ReleaseEnvironment() As Boolean Implements Jigfdt.Fdt100.IDtm.ReleaseEnvironment
-            Dim result As Boolean = False
-            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod())
-            Try
-                SetFdtState(RTDtmFdtState.FDT_DTM_STATUS_CLOSE)
-                ReleaseEnvironment()
-                result = True
-            Catch ex As Exception
-                Tracer.ReportException(ex)
-            Finally
-                Tracer.LeaveMethod(result)
-            End Try
-            Return result
+            Return Traced(System.Reflection.MethodBase.GetCurrentMethod(),
+                Function()
+                    SetFdtState(RTDtmFdtState.FDT_DTM_STATUS_CLOSE)
+                    ReleaseEnvironment()
+                    Return True
+                End Function)
         End Function
 
         ''' <summary>
@@ -364,42 +339,15 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Function
 
         Private Function Fdt_PrepareToDelete() As Boolean Implements Jigfdt.Fdt100.IDtm.PrepareToDelete
-            Dim result As Boolean = False
-            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod())
-            Try
-                result = IDtm_PrepareToDelete()
-            Catch ex As Exception
-                Tracer.ReportException(ex)
-            Finally
-                Tracer.LeaveMethod(result)
-            End Try
-            Return result
+            Return Traced(System.Reflection.MethodBase.GetCurrentMethod(), Function() IDtm_PrepareToDelete())
         End Function
 
         Private Function Fdt_SetCommunication(ByVal communication As Jigfdt.Fdt100.IFdtCommunication) As Boolean Implements Jigfdt.Fdt100.IDtm.SetCommunication
-            Dim result As Boolean = False
-            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod(), communication)
-            Try
-                result = IDtm_SetCommunication(communication)
-            Catch ex As Exception
-                Tracer.ReportException(ex)
-            Finally
-                Tracer.LeaveMethod(result)
-            End Try
-            Return result
+            Return Traced(System.Reflection.MethodBase.GetCurrentMethod(), Function() IDtm_SetCommunication(communication), communication)
         End Function
 
         Private Function Fdt_ReleaseCommunication() As Boolean Implements Jigfdt.Fdt100.IDtm.ReleaseCommunication
-            Dim result As Boolean = False
-            Tracer.EnterMethod(System.Reflection.MethodBase.GetCurrentMethod())
-            Try
-                result = IDtm_ReleaseCommunication()
-            Catch ex As Exception
-                Tracer.ReportException(ex)
-            Finally
-                Tracer.LeaveMethod(result)
-            End Try
-            Return result
+            Return Traced(System.Reflection.MethodBase.GetCurrentMethod(), Function() IDtm_ReleaseCommunication())
         End Function
 
 #End Region
