@@ -143,6 +143,7 @@ Public Class GuiEditTests
         Assert.Null(lEnvironment.GetConfigValue("FDT.CommunicationTimeout", Nothing))
         Assert.Equal("x", lEnvironment.GetConfigValue("FDT.NoSuchEntry", "x"))
         Assert.Equal(StartTests.InstallationPath, lEnvironment.ApplicationPath.TrimEnd(IO.Path.DirectorySeparatorChar))
+        Assert.EndsWith("(Tag1)", lEnvironment.AppropriateGuiLabel)
 
         m_Frame.AnswersCancel = True
         Assert.Equal("Cancel", m_Gui.Ask("Sure?"))

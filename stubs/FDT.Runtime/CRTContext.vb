@@ -144,8 +144,11 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
 #Region "Services"
 
+        ''' <summary>
+        ''' The label a GUI shows for this DTM instance: the device name with the frame's system tag.
+        ''' </summary>
         Public Function GetAppropriateGuiLabel() As String
-            Throw New NotImplementedException()
+            Return String.Format("{0} ({1})", DtmDeviceInfo.DeviceName, SystemTag)
         End Function
 
         ''' <summary>
