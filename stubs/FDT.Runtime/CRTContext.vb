@@ -158,7 +158,12 @@ Namespace MIDETRA.DTM.FDT.Runtime
             {"comm_err_at_param_upload", "Communication error while uploading the parameters."},
             {"comm_err_at_param_download", "Communication error while downloading the parameters."},
             {"comm_err_at_device_validation", "Communication error while validating the device."},
-            {"comm_recover_hint", "Check the connection to the device and try again."}}
+            {"comm_recover_hint", "Check the connection to the device and try again."},
+            {"no_commands_for_param_upload", "There are no commands to upload the parameters."},
+            {"no_commands_for_param_download", "There are no commands to download the parameters."},
+            {"cannot_start_incon_param_download", "The download cannot start while parameters are invalid."},
+            {"cannot_con_to_dev", "The connection to the device cannot be opened."},
+            {"semantic_datatype_not_match", "The data type of parameter {0} does not match its semantic."}}
 
         ''' <summary>
         ''' The runtime's text of the key; the key itself when the runtime has none.
