@@ -148,6 +148,61 @@ Public Class FunctionTests
         Assert.DoesNotContain("Primary value", lText)
     End Sub
 
+    ''' <summary>
+    ''' The headings (label and what lies under them) and variables (name) of a printout.
+    ''' </summary>
+    Private Shared Function Outline(ByVal aElement As Xml.XmlElement) As String
+        Dim lParts As New List(Of String)
+        For Each lChild As Xml.XmlElement In aElement.SelectNodes("Heading|Variable")
+            If lChild.LocalName = "Heading" Then lParts.Add(lChild.GetAttribute("label") & "(" & Outline(lChild) & ")")
+            If lChild.LocalName = "Variable" Then lParts.Add(lChild.GetAttribute("name", "x-schema:FDTDataTypesSchema.xml"))
+        Next
+        Return String.Join(", ", lParts)
+    End Function
+
+    Private Shared Function PrintRoot(ByVal aContext As CDtmContext, ByVal aDtm As CExampleDtm) As String
+        Dim lCallXml As String = New CDtmFunctionCall(aContext, 2).CreateXML(aContext)
+        Assert.True(CType(Mirror(aDtm), IGUIMirror).PrintGroupParameter(lCallXml, "1", True))
+        Dim lDoc As New Xml.XmlDocument()
+        lDoc.LoadXml(aContext.FunctionMan.GetDocumentationXML(New CRTFunctionCall() With {.FunctionId = 2}))
+        Return Outline(lDoc.DocumentElement)
+    End Function
+
+    <Fact>
+    Public Sub GetDocumentationXML_OfTheRoot_HoldsEveryGroupNested_LeavesAGroupHiddenAtTheUserLevelOut()
+        Dim lContext As New CDtmContext()
+        Dim lDtm As CExampleDtm = Start(lContext, New FrameStandIn.CFrame())
+
+        Assert.Equal("> Example Device(> > Parameterize(Device tag, --- Measuring range ---(Upper range value [UpperRange], Transfer function), " &
+                     "--- Information ---(Message, Alarm mask)), > > Diagnosis(> > > Observe(Primary value, Device status)))", PrintRoot(lContext, lDtm))
+
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Config("<UserInformation userLevel=""Expert"" administrator=""false"" oemService=""false""/>"))
+        lDtm.DtmEvent(CRTDtmInterface.RTDtmEventType.FdtStateChanged, CRTDtmInterface.RTDtmFdtState.Prepared)
+        Assert.EndsWith("> > Diagnosis(> > > Observe(Primary value, Device status), > > > Service(Device address)))", PrintRoot(lContext, lDtm))
+    End Sub
+
+    <Fact>
+    Public Sub GetDocumentationXML_OfABitField_ChecksItsSetBits_TransfersKeepTheDeviceSize()
+        Dim lContext As New CDtmContext()
+        Dim lDtm As CExampleDtm = Start(lContext, New FrameStandIn.CFrame())
+        Dim lDevice As New DeviceStandIn.CDevice(IO.Path.Combine(StartTests.InstallationPath, "XMLData", "DTMDataModel.xml"), 0)
+        Dim lChannel As New FrameStandIn.CParentCommunication(lDevice, "{036D1498-387B-11D4-86E1-00E0987270B9}")
+        Dim lParameter As CDtmParameter = CType(CType(lDtm.DataServer, CDtmServer).GetParameter("_PARAMETER.ALARM_MASK"), CDtmParameter)
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).SetCommunication(lChannel))
+
+        lDevice.Values("_PARAMETER.ALARM_MASK") = CByte(5)
+        Assert.True(lContext.DataModel.TriggerUpDownload("Up", String.Empty, False))
+        lChannel.Deliver()
+        Assert.Equal(5L, lParameter.Value)
+        Assert.Contains("fdt:name=""Alarm mask"" fdt:display=""[x] Low alarm, [ ] High alarm, [x] Sensor fault""", lContext.FunctionMan.GetDocumentationXML(New CRTFunctionCall() With {.FunctionId = 2}))
+
+        lParameter.Value = 2L
+        Assert.True(lContext.DataModel.TriggerUpDownload("Down", String.Empty, True))
+        lChannel.Deliver()
+        Assert.Equal(CByte(2), lDevice.Values("_PARAMETER.ALARM_MASK"))
+        Assert.Equal(100.0F, lDevice.Values("_PARAMETER.UPPER_RANGE"))
+    End Sub
+
     <Fact>
     Public Sub GetDocumentationXML_NotPrintableOrCancelledOnline_IsEmpty()
         Dim lContext As New CDtmContext()

@@ -62,12 +62,14 @@ Namespace MIDETRA.DTM.Model.DataModel
 
         ''' <summary>
         ''' Takes name and parameters from the description's Block element; each Parameter
-        ''' element becomes a tag through CreateTag (Type is a System.TypeCode name).
+        ''' element becomes a tag through CreateTag (Type is a System.TypeCode name; a bit
+        ''' enumerator, with Bit entries, holds its value as Int64).
         ''' </summary>
         Friend Sub Load(ByVal aBlock As System.Xml.XmlElement)
             m_Name = aBlock.GetAttribute("Name")
             For Each lDesc As System.Xml.XmlElement In aBlock.SelectNodes("Parameter")
                 Dim lType As System.TypeCode = CType([Enum].Parse(GetType(System.TypeCode), lDesc.GetAttribute("Type")), System.TypeCode)
+                If lDesc.SelectSingleNode("Bit") IsNot Nothing Then lType = System.TypeCode.Int64
                 Dim lParameter As CParameter = CType(CreateTag(lDesc.GetAttribute("Name"), lType), CParameter)
                 lParameter.Load(lDesc)
                 m_Tags.Add(lParameter)

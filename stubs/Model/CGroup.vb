@@ -69,8 +69,12 @@ Namespace MIDETRA.DTM.Model.DataModel
 
 #Region " Tree "
 
+        ''' <summary>
+        ''' The next child of the parent, after the last one the first again; Nothing for the root.
+        ''' </summary>
         Public Function Successor() As CGroup
-            Throw New NotImplementedException()
+            If m_Parent Is Nothing Then Return Nothing
+            Return CType(m_Parent.GetChild((m_Parent.m_Children.IndexOf(Me) + 1) Mod m_Parent.ChildCount), CGroup)
         End Function
 
         Public ReadOnly Property Items() As System.Collections.Generic.List(Of CGroupItem)
@@ -200,8 +204,12 @@ Namespace MIDETRA.DTM.Model.DataModel
             Return AnyItem(abCheckChildren, Function(aItem As CGroupItem) aItem.IsParameter AndAlso aItem.m_Parameter.IsWriteable)
         End Function
 
+        ''' <summary>
+        ''' Visible at the user level, with a printable item of its own or a printable child group.
+        ''' </summary>
         Public Function IsPrintable(ByVal anUserLevel As Integer) As Boolean
-            Return AnyItem(False, Function(aItem As CGroupItem) aItem.IsPrintable(anUserLevel))
+            If Not IsVisible(anUserLevel) Then Return False
+            Return AnyItem(False, Function(aItem As CGroupItem) aItem.IsPrintable(anUserLevel)) OrElse m_Children.Exists(Function(aChild As Global.ICS.Libraries.ProcessModel.CProcessGroup) CType(aChild, CGroup).IsPrintable(anUserLevel))
         End Function
 
         Public Function HasEditableParameters(ByVal anUserLevel As Integer, ByVal abCheckChildren As Boolean) As Boolean

@@ -312,6 +312,15 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Property
 
         ''' <summary>
+        ''' The type of the value in the device: the description's Type (DataType may differ, a bit enumerator's is Int64).
+        ''' </summary>
+        Friend ReadOnly Property DeviceDataType() As System.TypeCode
+            Get
+                Return CType([Enum].Parse(GetType(System.TypeCode), m_Desc.GetAttribute("Type")), System.TypeCode)
+            End Get
+        End Property
+
+        ''' <summary>
         ''' Enumeration with Enum entries in the description, Bitfield with Bit entries.
         ''' </summary>
         Public ReadOnly Property Style() As Global.MIDETRA.DTM.Model.DataBinding.ParameterStyle

@@ -117,7 +117,7 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
             Dim lValue As Object = Nothing
             If aValue Is Nothing OrElse Not aValue.GetValue(lValue) Then Return
             For Each lParameter As CCommandParameter In m_Requests.Concat(m_Responses)
-                If lParameter.ServerKey = CType(aTransId, ICS.Libraries.ProcessModel.CProcessTagName).FullName Then lParameter.DeviceValue = lValue
+                If lParameter.ServerKey = CType(aTransId, ICS.Libraries.ProcessModel.CProcessTagName).FullName Then lParameter.DeviceValue = lParameter.ToDeviceValue(lValue)
             Next
         End Sub
 

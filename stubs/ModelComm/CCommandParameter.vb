@@ -67,19 +67,29 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
 
         ''' <summary>
         ''' The value received from the device; before one is received, the parameter's value
-        ''' (CProcessValue.Empty while it has none).
+        ''' (CProcessValue.Empty while it has none) in its device type.
         ''' </summary>
         Public Property DeviceValue() As Object
             Get
                 If m_Received IsNot Nothing Then Return m_Received
                 Dim lValue As Object = Nothing
                 If Not m_Parameter.GetValue(lValue) Then Return Global.ICS.Libraries.ProcessModel.CProcessValue.Empty
-                Return lValue
+                Return ToDeviceValue(lValue)
             End Get
             Set(ByVal Value As Object)
                 m_Received = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A value of the model (in the parameter's DataType) in the device type of the description
+        ''' (DeviceDataType); CProcessValue.Empty when it does not fit.
+        ''' </summary>
+        Friend Function ToDeviceValue(ByVal aValue As Object) As Object
+            Dim lDeviceValue As Object = Global.ICS.Libraries.ProcessModel.CProcessValue.Empty
+            Call New Global.ICS.Libraries.ProcessModel.CProcessValue(aValue, m_Parameter.DeviceDataType).GetValue(lDeviceValue)
+            Return lDeviceValue
+        End Function
 
         Public ReadOnly Property NotRequested() As Boolean
             Get
@@ -89,7 +99,7 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
 
         Public ReadOnly Property DataType() As CCommandDataType
             Get
-                Return New CCommandDataType(m_Parameter.DataType, m_Parameter.TextLength)
+                Return New CCommandDataType(m_Parameter.DeviceDataType, m_Parameter.TextLength)
             End Get
         End Property
 
@@ -99,7 +109,8 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
 
         ''' <summary>
         ''' The parameter takes the command's status as its error (none for status 0); with
-        ''' abCommit and status 0 it takes the received value. True when its value changed.
+        ''' abCommit and status 0 it takes the received value, converted to its DataType. True when
+        ''' its value changed.
         ''' </summary>
         Friend Function Complete(ByVal aStatus As CCommandStatus, ByVal abCommit As Boolean) As Boolean
             Dim lbOk As Boolean = (aStatus.CommunicationStatus = 0)
