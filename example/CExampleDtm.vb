@@ -26,4 +26,12 @@ Public Class CExampleDtm
         Return New CExampleDataModel(aRtContext)
     End Function
 
+    ''' <summary>
+    ''' The DTM's name, vendor and version from its DTM information, in the frame's message dialog.
+    ''' </summary>
+    Public Overrides Sub AboutDialog()
+        Dim lInfo As MIDETRA.DTM.FDT.Runtime.RTDtmInfo = RTContext.DataModel.DtmInformation.GetDtmInfo()
+        RTContext.DisplayMessage(lInfo.Name & System.Environment.NewLine & lInfo.Vendor & System.Environment.NewLine & lInfo.Version, lInfo.Name, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
+    End Sub
+
 End Class

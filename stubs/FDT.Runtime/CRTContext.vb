@@ -379,6 +379,43 @@ Namespace MIDETRA.DTM.FDT.Runtime
             If aSetModified Then m_RtContext.DtmDataState.DataPersistState = IRTPersist.RTDataPersistState.Modified
         End Sub
 
+        Private Const PROPERTIES_KEY As String = "RTPersistMan"
+
+        ''' <summary>
+        ''' The properties go into the instance data set as copies, under one key.
+        ''' </summary>
+        Friend Sub WriteToPropBag(ByVal aPropBag As CRTPropertyBag)
+            Dim lSaved As New Hashtable()
+            For Each lEntry As DictionaryEntry In m_Properties
+                lSaved(lEntry.Key) = Copy(lEntry.Value)
+            Next
+            aPropBag.WriteProperty(PROPERTIES_KEY, lSaved)
+        End Sub
+
+        ''' <summary>
+        ''' The data set's properties come back; a table already handed out (a property store's)
+        ''' takes the loaded entries in place of its own.
+        ''' </summary>
+        Friend Sub ReadFromPropBag(ByVal aPropBag As CRTPropertyBag)
+            Dim lLoaded As Hashtable = CType(aPropBag.ReadProperty(PROPERTIES_KEY, New Hashtable()), Hashtable)
+            For Each lEntry As DictionaryEntry In lLoaded
+                Dim lTable As Hashtable = TryCast(m_Properties(lEntry.Key), Hashtable)
+                If lTable Is Nothing OrElse Not TypeOf lEntry.Value Is Hashtable Then
+                    m_Properties(lEntry.Key) = Copy(lEntry.Value)
+                Else
+                    lTable.Clear()
+                    For Each lItem As DictionaryEntry In CType(lEntry.Value, Hashtable)
+                        lTable(lItem.Key) = lItem.Value
+                    Next
+                End If
+            Next
+        End Sub
+
+        Private Shared Function Copy(ByVal aValue As Object) As Object
+            If TypeOf aValue Is ICloneable Then Return CType(aValue, ICloneable).Clone()
+            Return aValue
+        End Function
+
     End Class
 
     ''' <summary>

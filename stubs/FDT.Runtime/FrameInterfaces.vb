@@ -74,8 +74,11 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Return m_FdtContainer.CloseActiveXControlRequest(aInvokeId)
         End Function
 
+        ''' <summary>
+        ''' The user interface of the invoke id has closed: the frame's container removes it; without a container nothing is told.
+        ''' </summary>
         Public Sub OnApplicationClosed(ByVal aInvokeId As String)
-            Throw New NotImplementedException()
+            If m_FdtContainer IsNot Nothing Then m_FdtContainer.CloseActiveXControlRequest(aInvokeId)
         End Sub
 
     End Class

@@ -150,15 +150,17 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Sub
 
         ''' <summary>
-        ''' Load and Save: every registered object reads or writes the bag, in the order they were registered.
+        ''' Load and Save: the persistence manager's properties, then every registered object reads or writes the bag, in the order they were registered.
         ''' </summary>
         Friend Sub ReadFromPropBag(ByVal aPropBag As CRTPropertyBag)
+            m_RtContext.PersistMan.ReadFromPropBag(aPropBag)
             For Each persistObject As IRTPersist In m_PersistObjects.ToArray()
                 persistObject.ReadFromPropBag(aPropBag)
             Next
         End Sub
 
         Friend Sub WriteToPropBag(ByVal aPropBag As CRTPropertyBag)
+            m_RtContext.PersistMan.WriteToPropBag(aPropBag)
             For Each persistObject As IRTPersist In m_PersistObjects.ToArray()
                 persistObject.WriteToPropBag(aPropBag)
             Next

@@ -31,6 +31,7 @@ Namespace GuiStandIn
         ''' </summary>
         Public Sub Connect(ByVal aRoot As System.Runtime.Remoting.ObjRef)
             Dim lRoot As IRemoteConnectionPoint = CType(System.Runtime.Remoting.RemotingServices.Unmarshal(aRoot), IRemoteConnectionPoint)
+            m_Root = lRoot
             m_DataServer = lRoot.GetConnectionPoint()
             m_Mirror = m_DataServer.CreateStub(GetType(IGUIMirror))
         End Sub

@@ -337,9 +337,11 @@ Namespace ICS.Libraries.ProcessModel
     End Class
 
     ''' <summary>
-    ''' The transaction server of the process model; the main server and its sub servers.
+    ''' The transaction server of the process model; the main server and its sub servers. A GUI
+    ''' in another application domain reaches it by reference.
     ''' </summary>
     Public MustInherit Class CProcessTransServer
+        Inherits MarshalByRefObject
         Implements IProcessTransProvider
 
         ''' <summary>

@@ -426,10 +426,21 @@ Namespace MIDETRA.DTM.Model.DataServer
         End Property
 
         ''' <summary>
-        ''' Brings the mirrors of the sub-servers in line after a wholesale change (a load); no
-        ''' sub-server is started from this mirror, so there is nothing to bring in line.
+        ''' Brings the mirrors of the running sub-servers in line after a wholesale change (a load):
+        ''' each of their parameters takes this mirror's value and modified flag, with abForce also
+        ''' one that a client of the sub-server has modified; abNotify processes their triggers.
         ''' </summary>
         Public Sub Synchronize(ByVal abForce As Boolean, ByVal abNotify As Boolean)
+            For Each lSubServer As CTransServer In m_Server.GetSubServers()
+                Dim lMirror As CMirror = CType(lSubServer.Mirror, CMirror)
+                For Each lEntry As System.Collections.Generic.KeyValuePair(Of String, Global.MIDETRA.DTM.Model.DataModel.CParameter) In m_Parameters
+                    Dim lParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter = lMirror.GetParameter(lEntry.Key)
+                    If lParameter Is Nothing OrElse (lParameter.m_bModified AndAlso Not abForce) Then Continue For
+                    lParameter.m_Value = lEntry.Value.m_Value
+                    lParameter.m_bModified = lEntry.Value.m_bModified
+                    If abNotify Then lMirror.OnParameterChanged(lParameter)
+                Next
+            Next
         End Sub
 
         ''' <summary>
@@ -473,8 +484,18 @@ Namespace MIDETRA.DTM.Model.DataServer
             Next
         End Sub
 
+        ''' <summary>
+        ''' The device status the mirror holds: the values of the device status parameters (state
+        ''' "D") bitwise or-ed; one without a value adds nothing.
+        ''' </summary>
         Public Function GetDeviceDiagnosisState() As Integer
-            Throw New NotImplementedException()
+            Dim lnState As Integer = 0
+            Dim lStatus As Global.ICS.Libraries.ProcessModel.CProcessTagList = SelectParameters(Global.MIDETRA.DTM.Model.DataModel.CParameter.GetStateCondition("D", String.Empty))
+            For lIndex As Integer = 0 To lStatus.Count - 1
+                Dim lValue As Object = Nothing
+                If CType(lStatus(lIndex), Global.MIDETRA.DTM.Model.DataModel.CParameter).GetValue(lValue) Then lnState = lnState Or System.Convert.ToInt32(lValue)
+            Next
+            Return lnState
         End Function
 
 #End Region

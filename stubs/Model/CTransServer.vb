@@ -44,6 +44,11 @@ Namespace MIDETRA.DTM.Model.DataServer
         ''' </summary>
         Private m_Id As System.Guid = MainServerId
 
+        ''' <summary>
+        ''' The server that started this sub server; Nothing for a main server.
+        ''' </summary>
+        Private m_MainServer As CTransServer
+
 #Region " Startup and factories "
 
         ''' <summary>
@@ -384,6 +389,7 @@ Namespace MIDETRA.DTM.Model.DataServer
             CType(lSubServer.m_Mirror, CMirror).CloneContent(CType(m_Mirror, CMirror), lProvider)
             If m_ComModule IsNot Nothing Then lSubServer.CreateCommunicationModule()
             lSubServer.m_Id = System.Guid.NewGuid()
+            lSubServer.m_MainServer = Me
             m_SubServers.Add(lSubServer)
             Return lSubServer.m_Id
         End Function
@@ -405,9 +411,10 @@ Namespace MIDETRA.DTM.Model.DataServer
         End Sub
 
         ''' <summary>
-        ''' Keeps the trigger; every parameter change of the mirror processes it.
+        ''' Keeps the trigger, once per id; every parameter change of the mirror processes it.
         ''' </summary>
         Public Function RegisterGlobalUpdate(ByVal anContext As Global.MIDETRA.DTM.Model.DataModel.CParameter.eControlingContext, ByVal aTrigger As Global.ICS.Libraries.ProcessModel.CProcessTrigger) As Boolean
+            If m_GlobalUpdates.Exists(Function(aRegistered) aRegistered.Id = aTrigger.Id) Then Return False
             m_GlobalUpdates.Add(aTrigger)
             Return True
         End Function
@@ -428,8 +435,12 @@ Namespace MIDETRA.DTM.Model.DataServer
             Next
         End Sub
 
+        ''' <summary>
+        ''' The GUI of this server ends: a sub server is stopped (its main server lets it go); the main
+        ''' server serves the other GUIs on.
+        ''' </summary>
         Protected Sub OnTerminateGUI()
-            Throw New NotImplementedException()
+            If m_MainServer IsNot Nothing Then m_MainServer.m_SubServers.Remove(Me)
         End Sub
 
         ''' <summary>
