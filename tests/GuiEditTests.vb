@@ -72,17 +72,53 @@ Public Class GuiEditTests
         m_Gui.Edit("G1", "_PARAMETER.UPPER_RANGE", "300")
         m_Gui.Edit("G1", "_PARAMETER.MESSAGE", "Hello")
         Assert.True(m_Gui.Mirror.IsDatasetModifiedByGui("G1", "2"))
+        Dim lnEdits As Integer = m_Context.AuditTrail.Events.Count
         m_Gui.Mirror.StopRecording("G1")
 
-        Dim lEvents As String() = m_Context.AuditTrail.Events.Cast(Of MIDETRA.DTM.FDT.Runtime.CRTAuditTrail.CRTAuditTrailVariableEvent)().Select(Function(e) e.Name & ":" & e.OldValue & "->" & e.NewValue).ToArray()
-        Assert.Equal(New String() {"UPPER_RANGE:100->300", "MESSAGE:Example message->Hello"}, lEvents)
+        Assert.Equal(New String() {"UPPER_RANGE:100->300", "MESSAGE:Example message->Hello"}, AuditEvents().Skip(lnEdits))
         Assert.False(m_Gui.Mirror.IsDatasetModifiedByGui("G1", "2"))
 
         m_Gui.Edit("G2", "_PARAMETER.UPPER_RANGE", "400")
         m_Gui.Mirror.RestoreRecorded("G2")
         Assert.Equal("300", m_Gui.ShowParameter("_PARAMETER.UPPER_RANGE")("Value"))
+        lnEdits = m_Context.AuditTrail.Events.Count
         m_Gui.Mirror.StopRecording("G2")
-        Assert.Equal(2, m_Context.AuditTrail.Events.Count)
+        Assert.Equal(lnEdits, m_Context.AuditTrail.Events.Count)
+    End Sub
+
+    Private Function AuditEvents() As String()
+        Return m_Context.AuditTrail.Events.Cast(Of MIDETRA.DTM.FDT.Runtime.CRTAuditTrail.CRTAuditTrailVariableEvent)().Select(Function(e) e.Name & ":" & e.OldValue & "->" & e.NewValue).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub Change_ByAGuiOrTheFrame_IsAuditedWithOldAndNewValue_AnUnchangedValueIsNot()
+        m_Gui.Edit("G1", "_PARAMETER.UPPER_RANGE", "250")
+        m_Gui.Edit("G1", "_PARAMETER.UPPER_RANGE", "250")
+        m_Dtm.DtmEvent(MIDETRA.DTM.FDT.Runtime.CRTDtmInterface.RTDtmEventType.UIHandlerApplicationCreated, Nothing)
+        CType(m_Context.DataModel.GetParameterList("_PARAMETER").Lookup("MESSAGE"), MIDETRA.DTM.FDT.Runtime.IRTParameter2).Value = "From the frame"
+
+        Assert.Equal(New String() {"UPPER_RANGE:100->250", "MESSAGE:Example message->From the frame"}, AuditEvents())
+    End Sub
+
+    <Fact>
+    Public Sub EditThroughAGroup_ProtectsItsParameters_TheGroupShowsModifiedThenInvalid_PersistentValueUntilStored()
+        Assert.True(m_Gui.EditNode("G1", "2", True))
+        Assert.True(CBool(m_Gui.ShowParameter("_PARAMETER.MESSAGE")("ProtectedByEdit")))
+        Dim lBefore As Date = Date.UtcNow
+        Assert.True(m_Gui.Edit("G1", "_PARAMETER.UPPER_RANGE", "250"))
+        Assert.InRange(CDate(m_Gui.ShowParameter("_PARAMETER.UPPER_RANGE")("TimeStamp")), lBefore, Date.UtcNow)
+        Dim lNode As Hashtable = m_Gui.ShowNode("GetGroup", "2")
+        Assert.Equal(ParameterState.Modified, lNode("State"))
+        Dim lRange As Hashtable = CType(lNode("Items"), Hashtable())(2)
+        Assert.Equal("250", lRange("Value"))
+        Assert.Equal("100", lRange("PersistentValue"))
+        Assert.True(m_Gui.EditNode("G1", "2", False))
+        Assert.False(CBool(m_Gui.ShowParameter("_PARAMETER.MESSAGE")("ProtectedByEdit")))
+
+        Assert.False(m_Gui.Edit("G1", "_PARAMETER.UPPER_RANGE", "5000"))
+        Assert.Equal(ParameterState.Invalid, m_Gui.ShowNode("GetGroup", "2")("State"))
+        m_Gui.Mirror.StopRecording("G1")
+        Assert.Equal("250", CType(m_Gui.ShowNode("GetGroup", "2")("Items"), Hashtable())(2)("PersistentValue"))
     End Sub
 
     <Fact>
@@ -186,6 +222,53 @@ Public Class GuiEditTests
         m_Gui.Edit("G1", "_PARAMETER.UPPER_RANGE", "5000")
         Assert.False(m_Gui.Mirror.WriteGroupParameter("G1", "2", String.Empty, False))
         Assert.Contains(m_Context.GetRuntimeDictionaryMessage("cannot_start_incon_param_download"), m_Frame.DialogTexts)
+    End Sub
+
+    <Fact>
+    Public Sub WriteGroupParameter_RefusedOrUnanswered_ShowsACommandOrCommunicationError_AndTheFramesDtmItemTheError()
+        Dim lChannel As FrameStandIn.CParentCommunication = Online()
+        m_Gui.Edit("G1", "_PARAMETER.UPPER_RANGE", "250")
+        m_Device.FailStatus = 16
+        Assert.True(m_Gui.Mirror.WriteGroupParameter("G1", "2", String.Empty, False))
+        lChannel.Deliver()
+        Dim lShown As Hashtable = m_Gui.ShowParameter("_PARAMETER.UPPER_RANGE")
+        Assert.Equal(ParameterState.Invalid, lShown("State"))
+        Assert.True(CBool(lShown("IsCommandError")))
+        Assert.False(CBool(lShown("IsCommunicationError")))
+
+        m_Device.FailStatus = 0
+        m_Device.Silent = True
+        Assert.True(m_Gui.Mirror.WriteGroupParameter("G1", "2", String.Empty, False))
+        lChannel.Deliver()
+        lShown = m_Gui.ShowParameter("_PARAMETER.UPPER_RANGE")
+        Assert.Equal(ParameterState.Invalid, lShown("State"))
+        Assert.False(CBool(lShown("IsCommandError")))
+        Assert.True(CBool(lShown("IsCommunicationError")))
+
+        Dim lDocument As New Xml.XmlDocument()
+        Dim lItem As Xml.XmlElement = CType(lDocument.AppendChild(lDocument.CreateElement("fdt", "DtmItem", "x-schema:FDTDataTypesSchema.xml")), Xml.XmlElement)
+        Assert.True(CType(m_Context.DataModel.GetParameterList("_PARAMETER").Lookup("UPPER_RANGE"), MIDETRA.DTM.FDT.Runtime.IRTParameter2).WriteToDtmItem(lItem, True))
+        Dim lError As Xml.XmlElement = CType(lItem.SelectSingleNode("*[local-name()='ItemError']/*[local-name()='CommunicationError']"), Xml.XmlElement)
+        Assert.Equal("ErrorFromDevice", lError.GetAttribute("communicationError"))
+        Assert.Equal(Convert.ToString(m_Context.DataModel.DeviceData(MIDETRA.DTM.FDT.Runtime.IRTDataModel.RTDeviceDataKey.PhysicalAddress)), lError.GetAttribute("tag"))
+    End Sub
+
+    <Fact>
+    Public Sub CyclicRefreshGroupParameter_StopAnswersTrueAfterARefreshRan_FalseWithoutOne_ItsProgressIsCyclic()
+        Dim lChannel As FrameStandIn.CParentCommunication = Online()
+        Dim lObserver As GuiStandIn.CGuiObserver = m_Gui.RegisterObserver("G1", "4")
+        Assert.False(m_Gui.Mirror.CyclicRefreshGroupParameter(0, "G1", "4", String.Empty, False))
+        Assert.True(m_Gui.Mirror.CyclicRefreshGroupParameter(200, "G1", "4", String.Empty, False))
+        lChannel.Deliver()
+        Assert.True(m_Gui.Mirror.CyclicRefreshGroupParameter(0, "G1", "4", String.Empty, False))
+        Assert.False(m_Gui.Mirror.CyclicRefreshGroupParameter(0, "G1", "4", String.Empty, False))
+        Dim lCyclic As Object() = Events(lObserver, IGUIObserver.GuiManEventType.GuiManEventProcessProgress).Select(Function(aArgs) CType(aArgs, Object())(2)).ToArray()
+        Assert.NotEmpty(lCyclic)
+        Assert.All(lCyclic, Sub(aCyclic) Assert.True(CBool(aCyclic)))
+
+        Assert.True(m_Gui.Mirror.ReadGroupParameter("G1", "4", String.Empty, False))
+        lChannel.Deliver()
+        Assert.False(CBool(CType(Events(lObserver, IGUIObserver.GuiManEventType.GuiManEventProcessProgress).Last(), Object())(2)))
     End Sub
 
     <Fact>

@@ -1,6 +1,8 @@
 Imports ExampleDeviceDtm
 Imports MIDETRA.DTM.DeviceDTM.Business
+Imports MIDETRA.DTM.FDT.Runtime
 Imports MIDETRA.DTM.GUI.Interface.Remoting
+Imports MIDETRA.DTM.Model.DataBinding
 Imports Xunit
 
 ''' <summary>
@@ -27,6 +29,7 @@ Public Class RemotingTests
     End Class
 
     Private ReadOnly m_Frame As New FrameStandIn.CFrame()
+    Private ReadOnly m_Context As New CDtmContext()
     Private ReadOnly m_Gui As GuiStandIn.CGui
 
     ''' <summary>
@@ -34,7 +37,7 @@ Public Class RemotingTests
     ''' </summary>
     Public Sub New()
         Dim lInitialized As Boolean
-        Dim lDtm As CExampleDtm = StartTests.StartDtm(New CDtmContext(), m_Frame, True, lInitialized)
+        Dim lDtm As CExampleDtm = StartTests.StartDtm(m_Context, m_Frame, True, lInitialized)
         Assert.True(lInitialized)
         m_Gui = GuiStandIn.CGui.CreateInNewDomain()
         m_Gui.Connect(lDtm.MarshalRemotingRoot())
@@ -121,6 +124,62 @@ Public Class RemotingTests
         Assert.False(CBool(lObserve("HasEditableParameters")))
         Assert.Equal("Chart", lObserve("ViewOption"))
         Assert.True(CBool(m_Gui.ShowNode("GetGroup", "2")("HasEditableParameters")))
+    End Sub
+
+    ''' <summary>
+    ''' A copy of the example's installation whose configuration sets GUI.ShowInvisibleParameter.
+    ''' </summary>
+    Private Shared Function InstallShowingInvisibleParameters() As String
+        Dim lPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())
+        For Each lFile As String In IO.Directory.GetFiles(IO.Path.Combine(StartTests.InstallationPath, "XMLData"), "*", IO.SearchOption.AllDirectories)
+            Dim lCopy As String = lPath & lFile.Substring(StartTests.InstallationPath.Length)
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lCopy))
+            IO.File.Copy(lFile, lCopy)
+        Next
+        Dim lConfig As String = IO.Path.Combine(lPath, "XMLData", "ExampleDeviceDtm.xml")
+        IO.File.WriteAllText(lConfig, IO.File.ReadAllText(lConfig).Replace("ShowInvisibleParameter"">False", "ShowInvisibleParameter"">True"))
+        Return lPath
+    End Function
+
+    <Fact>
+    Public Sub Browse_FlagsFollowUserLevelLocksAndDescription_ParameterView_ShowInvisibleParameterPrintsHiddenItems()
+        Dim lNode As Hashtable = m_Gui.ShowNode("GetGroup", "2")
+        Dim lItems As Hashtable() = CType(lNode("Items"), Hashtable())
+        Assert.Equal(New Object() {True, False, False, ParameterState.Valid}, {lNode("IsVisible"), lNode("IsExpanded"), lNode("IsLocked"), lNode("State")})
+        Assert.True(CBool(m_Gui.ShowNode("GetGroup", "3")("IsExpanded")))
+        Assert.Equal(New Object() {False, True, True, False}, {lItems(6)("IsVisible"), lItems(5)("IsExecutable"), lItems(2)("IsVisible"), lItems(2)("IsExecutable")})
+        Assert.True(CBool(CType(m_Gui.ShowNode("GetGroup", "2", 2)("Items"), Hashtable())(6)("IsVisible")))
+
+        CType(m_Context.DataModel.GetParameterList("_PARAMETER").Lookup("TRANSFER_FUNCTION"), IRTParameter2).SetLocked(True)
+        lNode = m_Gui.ShowNode("GetGroup", "2")
+        Assert.True(CBool(CType(lNode("Items"), Hashtable())(3)("IsLocked")))
+        Assert.False(CBool(CType(lNode("Items"), Hashtable())(2)("IsLocked")))
+        Assert.True(CBool(lNode("IsLocked")))
+        Assert.False(CBool(m_Gui.ShowNode("GetGroup", "4")("IsLocked")))
+
+        Dim lRange As Hashtable = m_Gui.ShowParameter("_PARAMETER.UPPER_RANGE")
+        Assert.Equal(New Object() {"URV", 1, -1, False}, {lRange("ShortName"), lRange("ParameterIconIndex"), lRange("ValueIconIndex"), lRange("IsAction")})
+        Assert.Equal("URV", CType(m_Context.DataModel.GetParameterList("_PARAMETER").Lookup("UPPER_RANGE"), IRTParameter2).ShortName)
+        Assert.Equal("DEVICE_TAG", m_Gui.ShowParameter("_MAIN.DEVICE_TAG")("ShortName"))
+        Dim lMessage As Hashtable = m_Gui.ShowParameter("_PARAMETER.MESSAGE")
+        Assert.Equal(New Object() {True, False, -1}, {lMessage("IsAction"), lMessage("IsExecute"), lMessage("ParameterIconIndex")})
+        Assert.Equal(New String() {"0", "1"}, m_Gui.ShowParameter("_PARAMETER.TRANSFER_FUNCTION")("RawDisplayList"))
+        Assert.Equal(-1, m_Gui.ShowParameter("_PARAMETER.TRANSFER_FUNCTION")("ValueIconIndex"))
+        m_Context.DataModel.GetParameterList("_PARAMETER").Lookup("TRANSFER_FUNCTION").Value = CByte(1)
+        Assert.Equal(1, m_Gui.ShowParameter("_PARAMETER.TRANSFER_FUNCTION")("ValueIconIndex"))
+
+        Dim lCall As New CRTFunctionCall() With {.FunctionId = 2}
+        Assert.DoesNotContain("Alarm mask", m_Context.FunctionMan.GetDocumentationXML(lCall))
+        Dim lShowing As New CDtmContext()
+        Dim lPath As String = InstallShowingInvisibleParameters()
+        Dim lDtm As New CExampleDtm(lShowing, lPath, True)
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Environment("Tag3", m_Frame))
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).InitNew(String.Empty))
+        Dim lGui As GuiStandIn.CGui = GuiStandIn.CGui.CreateInNewDomain()
+        lGui.Connect(lDtm.MarshalRemotingRoot())
+        Assert.True(CBool(lGui.ShowData(GetType(IGUIApplicationArea))("ShowInvisibleParameter")))
+        Assert.Contains("Alarm mask", lShowing.FunctionMan.GetDocumentationXML(lCall))
+        IO.Directory.Delete(lPath, True)
     End Sub
 
     <Fact>

@@ -31,10 +31,13 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         End Enum
 
         ''' <summary>
-        ''' The text of a communication error code for an FDT CommunicationError element.
+        ''' The text of a communication error code for an FDT CommunicationError element: the
+        ''' code's name without the prefix "cec" (cecTimeout gives "Timeout").
         ''' </summary>
         Public Shared Function EncodeCommunicationError(ByVal aCode As RTCommErrorCode) As String
-            Throw New NotImplementedException()
+            Dim lstrName As String = aCode.ToString()
+            If lstrName.StartsWith("cec") Then Return lstrName.Substring(3)
+            Return lstrName
         End Function
 
     End Class

@@ -45,9 +45,10 @@ Namespace GuiStandIn
 
         ''' <summary>
         ''' The node that the mirror's GetGroup or GetRootGroupOfFunction (astrSelector) finds, at
-        ''' user level 0: texts, flags, the texts of its children and its items; Nothing when none.
+        ''' the user level (0 unless given): texts, flags, the texts of its children and its items;
+        ''' Nothing when none.
         ''' </summary>
-        Public Function ShowNode(ByVal astrSelector As String, ByVal astrId As String) As Hashtable
+        Public Function ShowNode(ByVal astrSelector As String, ByVal astrId As String, Optional ByVal anUserLevel As Integer = 0) As Hashtable
             Dim lStub As CRemoteStub = m_Mirror.CreateStub(GetType(IGUINavigationNode), astrSelector, astrId)
             If lStub Is Nothing Then Return Nothing
             Dim lNode As IGUINavigationNode = CType(lStub, IGUINavigationNode)
@@ -57,10 +58,14 @@ Namespace GuiStandIn
             lShown("UiLabel") = lNode.UiLabel
             lShown("ToolTipText") = lNode.ToolTipText
             lShown("ViewOption") = lNode.ControlViewOption()
-            lShown("IsReadable") = lNode.IsReadable(0, NodeChildOption.Self)
-            lShown("IsWriteable") = lNode.IsWriteable(0, NodeChildOption.Self)
-            lShown("IsPrintable") = lNode.IsPrintable(0, NodeChildOption.Self)
-            lShown("HasEditableParameters") = lNode.HasEditableParameters(0, NodeChildOption.Self)
+            lShown("IsReadable") = lNode.IsReadable(anUserLevel, NodeChildOption.Self)
+            lShown("IsWriteable") = lNode.IsWriteable(anUserLevel, NodeChildOption.Self)
+            lShown("IsPrintable") = lNode.IsPrintable(anUserLevel, NodeChildOption.Self)
+            lShown("HasEditableParameters") = lNode.HasEditableParameters(anUserLevel, NodeChildOption.Self)
+            lShown("IsVisible") = lNode.IsVisible(anUserLevel)
+            lShown("IsExpanded") = lNode.IsExpanded(anUserLevel)
+            lShown("IsLocked") = lNode.IsLocked(anUserLevel)
+            lShown("State") = lNode.State
             Dim lChildren(lNode.ChildNodeCount - 1) As String
             For lIndex As Integer = 0 To lChildren.Length - 1
                 lChildren(lIndex) = CType(lStub.CreateStub(GetType(IGUINavigationNode), String.Empty, CStr(lIndex)), IGUINavigationNode).Text
@@ -68,21 +73,24 @@ Namespace GuiStandIn
             lShown("Children") = lChildren
             Dim lItems(lNode.NodeItemsCount - 1) As Hashtable
             For lIndex As Integer = 0 To lItems.Length - 1
-                lItems(lIndex) = ShowItem(lNode, lStub.CreateStub(GetType(IGUINodeItem), CStr(lIndex)))
+                lItems(lIndex) = ShowItem(lNode, lStub.CreateStub(GetType(IGUINodeItem), CStr(lIndex)), anUserLevel)
             Next
             lShown("Items") = lItems
             Return lShown
         End Function
 
         ''' <summary>
-        ''' A node item: a separator's or a parameter's label in the node, and a parameter's value,
-        ''' help and tooltip.
+        ''' A node item: its flags at the user level, a separator's or a parameter's label in the
+        ''' node, and a parameter's value, persistent value, help and tooltip.
         ''' </summary>
-        Private Shared Function ShowItem(ByVal aNode As IGUINavigationNode, ByVal aItemStub As CRemoteStub) As Hashtable
+        Private Shared Function ShowItem(ByVal aNode As IGUINavigationNode, ByVal aItemStub As CRemoteStub, ByVal anUserLevel As Integer) As Hashtable
             Dim lItem As IGUINodeItem = CType(aItemStub, IGUINodeItem)
             Dim lShown As New Hashtable
             lShown("Name") = lItem.Name
             lShown("IsSeparator") = lItem.IsSeparator
+            lShown("IsVisible") = lItem.IsVisible(anUserLevel)
+            lShown("IsLocked") = lItem.IsLocked(anUserLevel)
+            lShown("IsExecutable") = lItem.IsExecutable(anUserLevel)
             If lItem.IsSeparator Then
                 Dim lSeparator As IGUISeparator = CType(aItemStub.CreateStub(GetType(IGUISeparator)), IGUISeparator)
                 lShown("Label") = lSeparator.Label
@@ -92,6 +100,7 @@ Namespace GuiStandIn
                 lShown("Label") = lParameter.Label
                 lShown("UiLabel") = lParameter.UiLabel(aNode)
                 lShown("Value") = lParameter.Value
+                lShown("PersistentValue") = lParameter.PersistentValue(aNode)
                 lShown("Help") = lParameter.Help
                 lShown("ToolTipText") = lParameter.ToolTipText(aNode)
             End If

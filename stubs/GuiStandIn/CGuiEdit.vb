@@ -92,7 +92,26 @@ Namespace GuiStandIn
             lShown("StateErrorText") = lParameter.StateErrorText
             lShown("Source") = lParameter.Source
             lShown("ProtectedByEdit") = lParameter.ProtectedByEdit
+            lShown("ShortName") = lParameter.ShortName
+            lShown("TimeStamp") = lParameter.TimeStamp
+            lShown("RawDisplayList") = lParameter.RawDisplayList
+            lShown("IsAction") = lParameter.IsAction
+            lShown("IsExecute") = lParameter.IsExecute
+            lShown("ParameterIconIndex") = lParameter.ParameterIconIndex
+            lShown("ValueIconIndex") = lParameter.ValueIconIndex
+            lShown("IsCommunicationError") = lParameter.IsCommunicationError
+            lShown("IsCommandError") = lParameter.IsCommandError
             Return lShown
+        End Function
+
+        ''' <summary>
+        ''' The GUI begins (abBegin) or ends its edit of the node of that id (DoPreEdit or
+        ''' DoPostEdit through the node's stub); the node's answer.
+        ''' </summary>
+        Public Function EditNode(ByVal astrInvokeId As String, ByVal astrNodeId As String, ByVal abBegin As Boolean) As Boolean
+            Dim lNode As IGUINavigationNode = CType(m_Mirror.CreateStub(GetType(IGUINavigationNode), "GetGroup", astrNodeId), IGUINavigationNode)
+            If abBegin Then Return lNode.DoPreEdit(astrInvokeId)
+            Return lNode.DoPostEdit(astrInvokeId)
         End Function
 
     End Class

@@ -312,6 +312,16 @@ Namespace ICS.Libraries.ProcessModel
         End Function
 
         ''' <summary>
+        ''' The tag's value from before a client's change that is still recorded; Nothing when none is.
+        ''' </summary>
+        Friend Function GetRecordedValue(ByVal aTag As CProcessTag) As CProcessValue
+            For Each lTags As System.Collections.Generic.Dictionary(Of CProcessTag, System.Tuple(Of CProcessValue, Boolean)) In m_History.Values
+                If lTags.ContainsKey(aTag) Then Return lTags(aTag).Item1
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>
         ''' Clears the history of the originator for the objects the condition selects (Nothing:
         ''' all objects).
         ''' </summary>

@@ -205,6 +205,8 @@ Namespace ICS.Libraries.ProcessModel
             eBusy
             eSucceeded
             eDeviceError
+            eCommandError
+            eCommunicationError
         End Enum
 
         Private ReadOnly m_Class As eClass
@@ -233,9 +235,12 @@ Namespace ICS.Libraries.ProcessModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The device did not answer (timeout, abort, no connection).
+        ''' </summary>
         Public ReadOnly Property IsCommunicationError() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Class = eClass.eCommunicationError
             End Get
         End Property
 
@@ -245,9 +250,12 @@ Namespace ICS.Libraries.ProcessModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The device answered and refused the command with this code.
+        ''' </summary>
         Public ReadOnly Property IsCommandError() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Class = eClass.eCommandError
             End Get
         End Property
 

@@ -156,8 +156,15 @@ Namespace MIDETRA.DTM.Model.DataModel
             Return New Global.MIDETRA.DTM.Model.PrivateFunctions.CFunctionDepend(m_Desc.GetAttribute(astrName))
         End Function
 
+        ''' <summary>
+        ''' The display value of the group's parameter of that Name as the instance data set holds
+        ''' it, i.e. from before the clients' changes still recorded; "" when the group has none.
+        ''' </summary>
         Public Function GetPersistentValue(ByVal astrParameterName As String) As String
-            Throw New NotImplementedException()
+            Dim lItem As CGroupItem = GetItemOfParameter(astrParameterName)
+            If lItem Is Nothing Then Return String.Empty
+            Dim lValue As Global.ICS.Libraries.ProcessModel.CProcessValue = CType(m_GlobalData, Global.ICS.Libraries.ProcessModel.CProcessMirror).GetRecordedValue(lItem.m_Parameter)
+            Return lItem.m_Parameter.GetClassDisplayValue(If(lValue, lItem.m_Parameter.Value))
         End Function
 
         ''' <summary>
@@ -181,12 +188,18 @@ Namespace MIDETRA.DTM.Model.DataModel
             Return Not Integer.TryParse(m_Desc.GetAttribute("UserLevel"), lnLevel) OrElse anUserLevel >= lnLevel
         End Function
 
+        ''' <summary>
+        ''' Shown expanded when the description says Expanded="True" and the group is visible.
+        ''' </summary>
         Public Function IsExpanded(ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
+            Return m_Desc.GetAttribute("Expanded") = "True" AndAlso IsVisible(anUserLevel)
         End Function
 
+        ''' <summary>
+        ''' A parameter item of the group is locked.
+        ''' </summary>
         Public Function IsLocked(ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
+            Return AnyItem(False, Function(aItem As CGroupItem) aItem.IsLocked(anUserLevel))
         End Function
 
         ''' <summary>
@@ -230,9 +243,12 @@ Namespace MIDETRA.DTM.Model.DataModel
             Return False
         End Function
 
+        ''' <summary>
+        ''' A parameter of the group or of a child group is invalid.
+        ''' </summary>
         Public ReadOnly Property IsInvalid() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return AnyItem(True, Function(aItem As CGroupItem) aItem.IsParameter AndAlso aItem.m_Parameter.IsInvalid)
             End Get
         End Property
 
@@ -256,12 +272,19 @@ Namespace MIDETRA.DTM.Model.DataModel
             Return AnyItem(abCheckChildren, Function(aItem As CGroupItem) aItem.IsParameter AndAlso aItem.m_Parameter.IsModified AndAlso Not aItem.m_Parameter.IsInvalid)
         End Function
 
+        ''' <summary>
+        ''' The client begins to edit the group: each of its parameters begins (DoPreEdit); True
+        ''' when every one did.
+        ''' </summary>
         Public Function DoPreEdit(ByVal astrClient As String) As Boolean
-            Throw New NotImplementedException()
+            Return Not AnyItem(False, Function(aItem As CGroupItem) aItem.IsParameter AndAlso Not aItem.m_Parameter.DoPreEdit(astrClient))
         End Function
 
+        ''' <summary>
+        ''' The client ends its edit of the group: each of its parameters ends (DoPostEdit).
+        ''' </summary>
         Public Function DoPostEdit(ByVal astrClient As String) As Boolean
-            Throw New NotImplementedException()
+            Return Not AnyItem(False, Function(aItem As CGroupItem) aItem.IsParameter AndAlso Not aItem.m_Parameter.DoPostEdit(astrClient))
         End Function
 
 #End Region
@@ -344,20 +367,30 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' Visible from the user level in the item's UserLevel attribute on (without it: always), as a group is.
+        ''' </summary>
         Public Function IsVisible(ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
-        End Function
-
-        Public Function IsLocked(ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
-        End Function
-
-        Public Function IsExecutable(ByVal anUserLevel As Integer) As Boolean
-            Throw New NotImplementedException()
+            Dim lnLevel As Integer
+            Return Not Integer.TryParse(m_Desc.GetAttribute("UserLevel"), lnLevel) OrElse anUserLevel >= lnLevel
         End Function
 
         ''' <summary>
-        ''' A writeable parameter is editable, a parameter readable; every item (parameter or separator) is printed.
+        ''' The item's parameter is locked (a state key such as the frame's LOCKED is on).
+        ''' </summary>
+        Public Function IsLocked(ByVal anUserLevel As Integer) As Boolean
+            Return IsParameter AndAlso m_Parameter.IsLocked
+        End Function
+
+        ''' <summary>
+        ''' A visible parameter that is an action and can be written.
+        ''' </summary>
+        Public Function IsExecutable(ByVal anUserLevel As Integer) As Boolean
+            Return IsParameter AndAlso m_Parameter.IsAction AndAlso m_Parameter.IsWriteable AndAlso IsVisible(anUserLevel)
+        End Function
+
+        ''' <summary>
+        ''' A writeable parameter is editable, a parameter readable; an item (parameter or separator) is printed where it is visible.
         ''' </summary>
         Public Function IsEditable(ByVal anUserLevel As Integer) As Boolean
             Return IsParameter AndAlso m_Parameter.IsWriteable
@@ -368,7 +401,7 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Function
 
         Public Function IsPrintable(ByVal anUserLevel As Integer) As Boolean
-            Return True
+            Return IsVisible(anUserLevel)
         End Function
     End Class
 

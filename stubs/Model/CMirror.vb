@@ -554,6 +554,7 @@ Namespace MIDETRA.DTM.Model.DataServer
             Dim lOrder As New Global.MIDETRA.DTM.Model.DataModel.COrder(abWrite, False, astrClient)
             lOrder.m_Action = Global.MIDETRA.DTM.Model.DataModel.CCallContext.eAction.OnLineFunctionStart
             Dim lClient As New CTransGroup With {.m_strInvokeId = astrClient, .m_Order = lOrder, .m_Job = aJob}
+            CType(lOrder.Progress, Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress).m_IsCyclic = lClient.IsCyclic
             If abWrite Then lClient.m_Done = AddressOf DoneWriteGroup Else lClient.m_Done = AddressOf DoneCyclicRead
             Return lClient
         End Function
@@ -586,15 +587,17 @@ Namespace MIDETRA.DTM.Model.DataServer
         End Function
 
         ''' <summary>
-        ''' Stops the client's cyclic job (a read that runs still ends); False when it has none.
+        ''' Stops the client's cyclic job (a read that runs still ends). As its caller
+        ''' (IGUIMirror.CyclicRefreshGroupParameter) reads it, the result tells of a failure: False
+        ''' once a running job is stopped, True when the client has none to stop.
         ''' </summary>
         Public Function StopReadGroupCyclic(ByVal astrClient As String, ByVal abNotify As Boolean) As Boolean
             Dim lJob As CTransGroup.CJob = Nothing
-            If Not m_Jobs.TryGetValue(astrClient, lJob) Then Return False
+            If Not m_Jobs.TryGetValue(astrClient, lJob) Then Return True
             m_Jobs.Remove(astrClient)
             lJob.m_bStopped = True
             If lJob.m_Timer IsNot Nothing Then lJob.m_Timer.Dispose()
-            Return True
+            Return False
         End Function
 
         ''' <summary>
@@ -715,8 +718,20 @@ Namespace MIDETRA.DTM.Model.DataServer
             Return True
         End Function
 
+        ''' <summary>
+        ''' A client sets the parameter's value (CParameter.SetValueModified): the value before it
+        ''' goes into the client's history, then the value is set and the parameter is modified;
+        ''' False when the value is not taken.
+        ''' </summary>
         Protected Overridable Function IParameterNotify_SetValue(ByVal astrClient As String, ByVal aParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter, ByVal aValue As Global.ICS.Libraries.ProcessModel.CProcessValue, ByVal abForced As Boolean) As Boolean
-            Throw New NotImplementedException()
+            RecordHistory(astrClient, aParameter)
+            If Not aParameter.SetValue(aValue, abForced) Then Return False
+            aParameter.m_bModified = True
+            Return True
+        End Function
+
+        Friend Function NotifySetValue(ByVal astrClient As String, ByVal aParameter As Global.MIDETRA.DTM.Model.DataModel.CParameter, ByVal aValue As Global.ICS.Libraries.ProcessModel.CProcessValue) As Boolean
+            Return IParameterNotify_SetValue(astrClient, aParameter, aValue, False)
         End Function
 
 #End Region

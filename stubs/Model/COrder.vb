@@ -28,7 +28,10 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Enum
 
         Private m_InvokeId As String
-        Private m_IsCyclic As Boolean
+        ''' <summary>
+        ''' The order reads for a cyclic job (its transaction group is cyclic).
+        ''' </summary>
+        Friend m_IsCyclic As Boolean
         Friend m_Progress As Integer
         Friend m_State As eState
         Private m_Phase As ePhase

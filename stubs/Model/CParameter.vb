@@ -230,9 +230,13 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The description's ShortName (a text reference translated); without one the Name.
+        ''' </summary>
         Public Overridable ReadOnly Property ShortName() As String
             Get
-                Throw New NotImplementedException()
+                If Not m_Desc.HasAttribute("ShortName") Then Return m_Name
+                Return Translate(m_Desc.GetAttribute("ShortName"))
             End Get
         End Property
 
@@ -334,9 +338,13 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' When the value was taken (UTC); Date.MinValue while there is none.
+        ''' </summary>
         Public ReadOnly Property TimeStamp() As Date
             Get
-                Throw New NotImplementedException()
+                If m_Value Is Nothing Then Return Date.MinValue
+                Return m_Value.TimeStamp
             End Get
         End Property
 
@@ -371,9 +379,16 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The raw values (Value) of the Enum and Bit entries, in the order of their display names (GetRawDispValues).
+        ''' </summary>
         Public ReadOnly Property RawDisplayList() As String()
             Get
-                Throw New NotImplementedException()
+                Dim lRaws As New System.Collections.Generic.List(Of String)
+                For Each lEntry As System.Xml.XmlElement In m_Desc.SelectNodes("Enum|Bit")
+                    lRaws.Add(lEntry.GetAttribute("Value"))
+                Next
+                Return lRaws.ToArray()
             End Get
         End Property
 
@@ -416,12 +431,12 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Function
 
         ''' <summary>
-        ''' A client's change: the mirror keeps the value before it in the client's history, then
-        ''' the value is set and the parameter is modified.
+        ''' A client's change goes through the mirror's IParameterNotify_SetValue, which keeps the
+        ''' value before it in the client's history, sets the value and marks the parameter modified.
         ''' </summary>
         Public Function SetValueModified(ByVal astrClient As String, ByVal aValue As Global.ICS.Libraries.ProcessModel.CProcessValue) As Boolean
-            Dim lMirror As Global.ICS.Libraries.ProcessModel.CProcessMirror = TryCast(m_GlobalData, Global.ICS.Libraries.ProcessModel.CProcessMirror)
-            If lMirror IsNot Nothing Then lMirror.RecordHistory(astrClient, Me)
+            Dim lMirror As Global.MIDETRA.DTM.Model.DataServer.CMirror = TryCast(m_GlobalData, Global.MIDETRA.DTM.Model.DataServer.CMirror)
+            If lMirror IsNot Nothing Then Return lMirror.NotifySetValue(astrClient, Me, aValue)
             If Not SetValue(aValue) Then Return False
             m_bModified = True
             Return True
@@ -590,15 +605,31 @@ Namespace MIDETRA.DTM.Model.DataModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The description gives the parameter an Action: a GUI offers it as an action that writes
+        ''' it into the device (DoParameterAction).
+        ''' </summary>
         Public ReadOnly Property IsAction() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Desc.HasAttribute("Action")
             End Get
         End Property
 
+        ''' <summary>
+        ''' The description's Action is "Execute": the action runs at once, without a value being edited first.
+        ''' </summary>
         Public ReadOnly Property IsExecute() As Boolean
             Get
-                Throw New NotImplementedException()
+                Return m_Desc.GetAttribute("Action") = "Execute"
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' A state key is switched on (SetEnabled), e.g. the frame's LOCKED.
+        ''' </summary>
+        Friend ReadOnly Property IsLocked() As Boolean
+            Get
+                Return m_EnabledKeys.Count > 0
             End Get
         End Property
 
@@ -698,17 +729,35 @@ Namespace MIDETRA.DTM.Model.DataModel
 
 #Region " Icons and trace "
 
+        ''' <summary>
+        ''' The description's Icon, an ID of the icon list (ICONLIST); -1 without one.
+        ''' </summary>
         Public ReadOnly Property IconIndex() As Integer
             Get
-                Throw New NotImplementedException()
+                Return IconOf(m_Desc)
             End Get
         End Property
 
+        ''' <summary>
+        ''' The Icon of the Enum entry of the value; -1 when it has none.
+        ''' </summary>
         Public ReadOnly Property ValueIconIndex() As Integer
             Get
-                Throw New NotImplementedException()
+                Dim lObject As Object = Nothing
+                If Not GetValue(lObject) Then Return -1
+                Dim lstrValue As String = System.Convert.ToString(lObject, System.Globalization.CultureInfo.InvariantCulture)
+                For Each lEnum As System.Xml.XmlElement In m_Desc.SelectNodes("Enum")
+                    If lEnum.GetAttribute("Value") = lstrValue Then Return IconOf(lEnum)
+                Next
+                Return -1
             End Get
         End Property
+
+        Private Shared Function IconOf(ByVal aDesc As System.Xml.XmlElement) As Integer
+            Dim lnIcon As Integer
+            If Not Integer.TryParse(aDesc.GetAttribute("Icon"), lnIcon) Then Return -1
+            Return lnIcon
+        End Function
 
         ''' <summary>
         ''' The event log of the parameter's mirror; Nothing without one.

@@ -208,7 +208,8 @@ Namespace MIDETRA.DTM.Model.DataServer
 
         ''' <summary>
         ''' Starts a transaction of the mirror: the order's command list for the parameters named
-        ''' "Block.Name" goes through IDeviceProvider_OnDoTransaction. Its end (ExecuteCompleted,
+        ''' "Block.Name" goes through IDeviceProvider_OnDoTransaction (a cyclic job's read, once
+        ''' accepted there, is run here: the provider opens no connection for it). Its end (ExecuteCompleted,
         ''' also one while it starts) tells the mirror, then IDeviceProvider_OnTransactionDone.
         ''' False without a communication module or when it does not start.
         ''' </summary>
@@ -219,7 +220,7 @@ Namespace MIDETRA.DTM.Model.DataServer
             aOrder.SetSubmitted()
             m_Starting = lProgress
             m_bEndedWhileStarting = False
-            Dim lbStarted As Boolean = IDeviceProvider_OnDoTransaction(lProgress)
+            Dim lbStarted As Boolean = IDeviceProvider_OnDoTransaction(lProgress) AndAlso (Not lProgress.IsCyclic OrElse RunCommandList(lProgress))
             m_Starting = Nothing
             If Not lbStarted Then
                 m_Transactions.Remove(lProgress)
@@ -296,10 +297,18 @@ Namespace MIDETRA.DTM.Model.DataServer
 #Region " Device provider "
 
         ''' <summary>
-        ''' Runs the transaction's command list: ReadCommandList for a read order,
-        ''' WriteCommandList for a write order.
+        ''' Runs the transaction's command list (RunCommandList); a read of a cyclic job is only
+        ''' accepted here, DoTransaction runs it.
         ''' </summary>
         Protected Overridable Function IDeviceProvider_OnDoTransaction(ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
+            If aProgress.IsCyclic Then Return True
+            Return RunCommandList(aProgress)
+        End Function
+
+        ''' <summary>
+        ''' ReadCommandList for a read order, WriteCommandList for a write order.
+        ''' </summary>
+        Private Function RunCommandList(ByVal aProgress As Global.MIDETRA.DTM.Model.DataModel.CCommunicationProgress) As Boolean
             Dim lList As Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList = m_Transactions(aProgress)
             lList.Order.SetWaitProcessed()
             If lList.Order.IsWrite Then Return WriteCommandList(lList)

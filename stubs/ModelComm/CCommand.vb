@@ -123,14 +123,16 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
 
         ''' <summary>
         ''' After the order: every requested parameter takes the status (an error, or none for
-        ''' status 0); with abCommit and status 0 the received values go into them. The parameters
-        ''' the order did not request stay as they are. Returns how many values changed.
+        ''' status 0; a status that is the device's response code is its command error, any other
+        ''' a communication error); with abCommit and status 0 the received values go into them.
+        ''' The parameters the order did not request stay as they are. Returns how many values changed.
         ''' </summary>
         Friend Function Complete(ByVal abCommit As Boolean) As Integer
             If m_Status Is Nothing Then Return 0
             Dim lnChanged As Integer = 0
+            Dim lbAnswered As Boolean = ResponseCode IsNot Nothing AndAlso ResponseCode.Code = m_Status.CommunicationStatus
             For Each lParameter As CCommandParameter In m_Requests.Concat(m_Responses)
-                If Not lParameter.NotRequested AndAlso lParameter.Complete(m_Status, abCommit) Then lnChanged += 1
+                If Not lParameter.NotRequested AndAlso lParameter.Complete(m_Status, abCommit, lbAnswered) Then lnChanged += 1
             Next
             Return lnChanged
         End Function

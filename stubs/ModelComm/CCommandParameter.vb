@@ -98,12 +98,15 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
         End Sub
 
         ''' <summary>
-        ''' The parameter takes the command's status as its error (none for status 0); with
-        ''' abCommit and status 0 it takes the received value. True when its value changed.
+        ''' The parameter takes the command's status as its error (none for status 0): a command
+        ''' error when the device answered with it (abAnswered), else a communication error (no
+        ''' answer, timeout, abort); with abCommit and status 0 it takes the received value. True
+        ''' when its value changed.
         ''' </summary>
-        Friend Function Complete(ByVal aStatus As CCommandStatus, ByVal abCommit As Boolean) As Boolean
+        Friend Function Complete(ByVal aStatus As CCommandStatus, ByVal abCommit As Boolean, ByVal abAnswered As Boolean) As Boolean
             Dim lbOk As Boolean = (aStatus.CommunicationStatus = 0)
-            m_Parameter.m_ErrorCode = If(lbOk, Nothing, New Global.ICS.Libraries.ProcessModel.CProcessTagErrorCode(aStatus.CommunicationStatus, Global.ICS.Libraries.ProcessModel.CProcessTagErrorCode.eClass.eDeviceError, aStatus.Text))
+            Dim lClass As Global.ICS.Libraries.ProcessModel.CProcessTagErrorCode.eClass = If(abAnswered, Global.ICS.Libraries.ProcessModel.CProcessTagErrorCode.eClass.eCommandError, Global.ICS.Libraries.ProcessModel.CProcessTagErrorCode.eClass.eCommunicationError)
+            m_Parameter.m_ErrorCode = If(lbOk, Nothing, New Global.ICS.Libraries.ProcessModel.CProcessTagErrorCode(aStatus.CommunicationStatus, lClass, aStatus.Text))
             If Not (lbOk AndAlso abCommit) OrElse m_Received Is Nothing Then Return False
             Dim lOld As Global.ICS.Libraries.ProcessModel.CProcessValue = m_Parameter.Value
             Return m_Parameter.SetValue(New Global.ICS.Libraries.ProcessModel.CProcessValue(m_Received, m_Parameter.DataType)) AndAlso lOld <> m_Parameter.Value
