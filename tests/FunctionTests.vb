@@ -174,11 +174,11 @@ Public Class FunctionTests
         Dim lDtm As CExampleDtm = Start(lContext, New FrameStandIn.CFrame())
 
         Assert.Equal("> Example Device(> > Parameterize(Device tag, --- Measuring range ---(Upper range value [UpperRange], Transfer function), " &
-                     "--- Information ---(Message, Alarm mask)), > > Diagnosis(> > > Observe(Primary value, Device status)))", PrintRoot(lContext, lDtm))
+                     "--- Information ---(Message)), > > Diagnosis(> > > Observe(Primary value, Device status)))", PrintRoot(lContext, lDtm))
 
         Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Config("<UserInformation userLevel=""Expert"" administrator=""false"" oemService=""false""/>"))
         lDtm.DtmEvent(CRTDtmInterface.RTDtmEventType.FdtStateChanged, CRTDtmInterface.RTDtmFdtState.Prepared)
-        Assert.EndsWith("> > Diagnosis(> > > Observe(Primary value, Device status), > > > Service(Device address)))", PrintRoot(lContext, lDtm))
+        Assert.EndsWith("--- Information ---(Message, Alarm mask)), > > Diagnosis(> > > Observe(Primary value, Device status), > > > Service(Device address)))", PrintRoot(lContext, lDtm))
     End Sub
 
     <Fact>
@@ -189,6 +189,8 @@ Public Class FunctionTests
         Dim lChannel As New FrameStandIn.CParentCommunication(lDevice, "{036D1498-387B-11D4-86E1-00E0987270B9}")
         Dim lParameter As CDtmParameter = CType(CType(lDtm.DataServer, CDtmServer).GetParameter("_PARAMETER.ALARM_MASK"), CDtmParameter)
         Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).SetCommunication(lChannel))
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Config("<UserInformation userLevel=""Expert"" administrator=""false"" oemService=""false""/>"))
+        lDtm.DtmEvent(CRTDtmInterface.RTDtmEventType.FdtStateChanged, CRTDtmInterface.RTDtmFdtState.Prepared)
 
         lDevice.Values("_PARAMETER.ALARM_MASK") = CByte(5)
         Assert.True(lContext.DataModel.TriggerUpDownload("Up", String.Empty, False))
