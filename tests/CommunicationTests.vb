@@ -106,6 +106,91 @@ Public Class CommunicationTests
         Assert.Equal(4, m_Context.AuditTrail.Events.Count)
     End Sub
 
+    ''' <summary>
+    ''' The example's description with a block of further device data types (an integer, a
+    ''' 3-byte integer, a double, a date) and the commands that read and write them, in an
+    ''' installation of its own.
+    ''' </summary>
+    Private Shared Function TypesInstallation() As String
+        Dim lPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "DtmTypes" & Guid.NewGuid().ToString("N"))
+        For Each lFile As String In IO.Directory.GetFiles(IO.Path.Combine(StartTests.InstallationPath, "XMLData"), "*", IO.SearchOption.AllDirectories)
+            Dim lTarget As String = lPath & lFile.Substring(StartTests.InstallationPath.Length)
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lTarget))
+            IO.File.Copy(lFile, lTarget)
+        Next
+        Dim lDescription As String = IO.Path.Combine(lPath, "XMLData", "DTMDataModel.xml")
+        Dim lDocument As New Xml.XmlDocument()
+        lDocument.Load(lDescription)
+        Dim lItems As String = "<Parameter Name='_TYPES.COUNT' /><Parameter Name='_TYPES.OFFSET' /><Parameter Name='_TYPES.FACTOR' /><Parameter Name='_TYPES.CALIBRATED' />"
+        lDocument.SelectSingleNode("/DataModel/Blocks").InnerXml &= "<Block Name='_TYPES'>" &
+            "<Parameter Name='COUNT' Type='Int32' Default='0' Access='RW' /><Parameter Name='OFFSET' Type='Int32' Length='3' Default='0' Access='RW' />" &
+            "<Parameter Name='FACTOR' Type='Double' Default='1' Access='RW' /><Parameter Name='CALIBRATED' Type='DateTime' Default='2000-01-01' Access='RW' /></Block>"
+        lDocument.SelectSingleNode("/DataModel/Commands").InnerXml &=
+            "<Command Name='READ_TYPES' Address='50' Access='Read'><Request /><Response><Com Name='RESPONSE_CODE' Type='Byte' Default='0' />" & lItems & "</Response></Command>" &
+            "<Command Name='WRITE_TYPES' Address='51' Access='Write'><Request>" & lItems & "</Request><Response><Com Name='RESPONSE_CODE' Type='Byte' Default='0' /></Response></Command>"
+        lDocument.Save(lDescription)
+        Return lPath
+    End Function
+
+    <Fact>
+    Public Sub UpAndDownload_CarryAnInteger_A3ByteInteger_ADoubleAndADate()
+        Dim lPath As String = TypesInstallation()
+        Dim lFrame As New FrameStandIn.CFrame()
+        Dim lDtm As New CExampleDtm(New CDtmContext(), lPath, True)
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Environment("Tag1", lFrame))
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).InitNew(String.Empty))
+        Dim lServer As CDtmServer = CType(lDtm.DataServer, CDtmServer)
+        Dim lDevice As New DeviceStandIn.CDevice(IO.Path.Combine(lPath, "XMLData", "DTMDataModel.xml"), 0)
+        Dim lChannel As New FrameStandIn.CParentCommunication(lDevice, Hart)
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).SetCommunication(lChannel))
+        Dim lNames As String() = {"_TYPES.COUNT", "_TYPES.OFFSET", "_TYPES.FACTOR", "_TYPES.CALIBRATED"}
+        Dim lFromDevice As Object() = {-70000, -5000, 0.125, New Date(2024, 3, 5)}
+        For lIndex As Integer = 0 To 3
+            lDevice.Values(lNames(lIndex)) = lFromDevice(lIndex)
+        Next
+
+        Assert.True(lDtm.DataModelRequest(Function(aModel) aModel.TriggerUpDownload(Guid.NewGuid().ToString(), String.Empty, False)))
+        lChannel.Deliver()
+
+        Assert.Equal(lFromDevice, lNames.Select(Function(aName) lServer.GetParameter(aName).Value))
+        Dim lToDevice As Object() = {123456, 8388607, -2.5, New Date(2025, 12, 31)}
+        For lIndex As Integer = 0 To 3
+            lServer.GetParameter(lNames(lIndex)).Value = lToDevice(lIndex)
+        Next
+
+        Assert.True(lDtm.DataModelRequest(Function(aModel) aModel.TriggerUpDownload(Guid.NewGuid().ToString(), String.Empty, True)))
+        lChannel.Deliver()
+
+        Assert.Equal(lToDevice, lNames.Select(Function(aName) lDevice.Values(aName)))
+        Assert.Equal(New Byte() {0, 51, 0, 1, &HE2, &H40, &H7F, &HFF, &HFF, &HC0, 4, 0, 0, 0, 0, 0, 0, 31, 12, 125}, lDevice.Requests.Last())
+        Assert.Empty(lFrame.DialogTexts)
+        IO.Directory.Delete(lPath, True)
+    End Sub
+
+    ''' <summary>
+    ''' An upload requested through the runtime, as the frame requests it.
+    ''' </summary>
+    Private Function Upload() As Boolean
+        Return m_Dtm.DataModelRequest(Function(aModel) aModel.TriggerUpDownload(Guid.NewGuid().ToString(), String.Empty, False))
+    End Function
+
+    <Fact>
+    Public Sub Upload_WhileOneRuns_IsRefused_TheRunningOneEndsWithItsValues_ThenAnotherRuns()
+        Assert.True(Fdt.SetCommunication(m_Channel))
+        m_Device.Values("_PARAMETER.UPPER_RANGE") = 250.5F
+        Assert.True(Upload())
+
+        Assert.False(Upload())
+        Assert.False(Upload())
+        m_Channel.Deliver()
+
+        Assert.Equal(250.5F, m_Server.GetParameter("_PARAMETER.UPPER_RANGE").Value)
+        m_Device.Values("_PARAMETER.UPPER_RANGE") = 7.5F
+        Assert.True(Upload())
+        m_Channel.Deliver()
+        Assert.Equal(7.5F, m_Server.GetParameter("_PARAMETER.UPPER_RANGE").Value)
+    End Sub
+
     <Theory>
     <InlineData(False, "CommError")>
     <InlineData(True, "CommErrorFdtTimeout")>

@@ -76,6 +76,16 @@ Public Class ReadWriteTests
     End Sub
 
     <Fact>
+    Public Sub Read_SelectingNothing_ReportsItsFinish_OnceTheFramesCallReturns()
+        Dim lList As IRTParameterList = m_Context.DataModel.GetParameterList(New String() {"NO_SUCH_PARAMETER"})
+
+        Assert.True(m_Dtm.DataModelRequest(Function(aModel) aModel.TriggerReadWrite("R0", lList, False, String.Empty, m_Progress)))
+
+        Assert.Equal(New String() {"Finished R0 True"}, m_Progress.Calls)
+        Assert.Empty(m_Device.Requests)
+    End Sub
+
+    <Fact>
     Public Sub TriggerReadWrite_RefusesAnInvokeIdInUse_UntilItsRunEnds()
         Dim lList As IRTParameterList = m_Context.DataModel.GetParameterList(New String() {"MESSAGE"})
         Assert.True(m_Context.DataModel.TriggerReadWrite("R1", lList, False, String.Empty, m_Progress))

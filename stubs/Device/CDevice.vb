@@ -6,8 +6,10 @@ Namespace DeviceStandIn
     ''' <summary>
     ''' A device at a polling address. Its commands and parameters are those of the device
     ''' description; a request is address, command number and request data, the answer address,
-    ''' command number, status and response data (numbers big endian, texts ASCII of the
-    ''' parameter's Length, padded with NUL).
+    ''' command number, status and response data (numbers big endian, of Length 3 three bytes;
+    ''' bit enumerators least significant byte first; dates day, month, year - 1900; texts ASCII
+    ''' of the parameter's Length padded with NUL, or as long as they are without one; hex strings
+    ''' Length bytes).
     ''' </summary>
     Public Class CDevice
 
@@ -87,24 +89,63 @@ Namespace DeviceStandIn
             lAnswer.WriteUI1(lnStatus, False)
             If lnStatus <> 0 Then Return lAnswer.Bytes
             For Each lItem As System.Xml.XmlElement In lCommand.SelectNodes("Request/Parameter")
-                Dim lDesc As System.Xml.XmlElement = Parameter(lItem.GetAttribute("Name"))
-                Select Case TypeOf_(lDesc)
-                    Case TypeCode.Byte : Values(lItem.GetAttribute("Name")) = lRequest.ReadUI1(False)
-                    Case TypeCode.Single : Values(lItem.GetAttribute("Name")) = lRequest.ReadSingle(False, False)
-                    Case Else : Values(lItem.GetAttribute("Name")) = lRequest.ReadString(CRTByteStream.RTByteStreamStringCoding.RTAsciiString, CInt(lDesc.GetAttribute("Length")), True, ControlChars.NullChar, True, True)
-                End Select
+                Values(lItem.GetAttribute("Name")) = Read(lRequest, Parameter(lItem.GetAttribute("Name")))
             Next
             For Each lItem As System.Xml.XmlElement In lCommand.SelectNodes("Response/Parameter")
-                Dim lDesc As System.Xml.XmlElement = Parameter(lItem.GetAttribute("Name"))
-                Dim lValue As Object = Values(lItem.GetAttribute("Name"))
-                Select Case TypeOf_(lDesc)
-                    Case TypeCode.Byte : lAnswer.WriteUI1(CByte(lValue), False)
-                    Case TypeCode.Single : lAnswer.WriteSingle(CSng(lValue), False, False)
-                    Case Else : lAnswer.WriteString(CStr(lValue), CRTByteStream.RTByteStreamStringCoding.RTAsciiString, CInt(lDesc.GetAttribute("Length")), True, True, ControlChars.NullChar, True)
-                End Select
+                Write(lAnswer, Parameter(lItem.GetAttribute("Name")), Values(lItem.GetAttribute("Name")))
             Next
             Return lAnswer.Bytes
         End Function
+
+        Private Shared Function Length(ByVal aDesc As System.Xml.XmlElement) As Integer
+            Dim lnLength As Integer
+            Integer.TryParse(aDesc.GetAttribute("Length"), lnLength)
+            Return lnLength
+        End Function
+
+        Private Shared Function Read(ByVal aStream As CRTByteStream, ByVal aDesc As System.Xml.XmlElement) As Object
+            Dim lbBits As Boolean = (aDesc.GetAttribute("FdtType") = "bitEnumerator")
+            Dim lb3 As Boolean = (Length(aDesc) = 3)
+            Select Case TypeOf_(aDesc)
+                Case TypeCode.SByte : Return CSByte(aStream.ReadI1(False))
+                Case TypeCode.Byte : Return aStream.ReadUI1(False)
+                Case TypeCode.Int16 : Return aStream.ReadI2(lbBits, False)
+                Case TypeCode.UInt16 : Return CUShort(aStream.ReadUI2(lbBits, False))
+                Case TypeCode.Int32 : Return If(lb3, aStream.ReadI3(lbBits, False), aStream.ReadI4(lbBits, False))
+                Case TypeCode.UInt32 : Return CUInt(If(lb3, aStream.ReadUI3(lbBits, False), aStream.ReadUI4(lbBits, False)))
+                Case TypeCode.Single : Return aStream.ReadSingle(False, False)
+                Case TypeCode.Double : Return aStream.ReadDouble(False, False)
+                Case TypeCode.DateTime
+                    Dim lDate As Byte() = aStream.ReadBytes(3)
+                    Return New Date(1900 + lDate(2), lDate(1), lDate(0))
+            End Select
+            If aDesc.GetAttribute("FdtType") = "hexString" Then Return CRTConvStr.ByteArrayToHexStr(aStream.ReadBytes(Length(aDesc)))
+            Return aStream.ReadString(CRTByteStream.RTByteStreamStringCoding.RTAsciiString, Length(aDesc), True, ControlChars.NullChar, True, True)
+        End Function
+
+        Private Shared Sub Write(ByVal aStream As CRTByteStream, ByVal aDesc As System.Xml.XmlElement, ByVal aValue As Object)
+            Dim lbBits As Boolean = (aDesc.GetAttribute("FdtType") = "bitEnumerator")
+            Dim lb3 As Boolean = (Length(aDesc) = 3)
+            Select Case TypeOf_(aDesc)
+                Case TypeCode.SByte : aStream.WriteI1(CShort(aValue), False)
+                Case TypeCode.Byte : aStream.WriteUI1(CByte(aValue), False)
+                Case TypeCode.Int16 : aStream.WriteI2(CShort(aValue), lbBits, False)
+                Case TypeCode.UInt16 : aStream.WriteUI2(CInt(aValue), lbBits, False)
+                Case TypeCode.Int32 : If lb3 Then aStream.WriteI3(CInt(aValue), lbBits, False) Else aStream.WriteI4(CInt(aValue), lbBits, False)
+                Case TypeCode.UInt32 : If lb3 Then aStream.WriteUI3(CInt(aValue), lbBits, False) Else aStream.WriteUI4(CLng(aValue), lbBits, False)
+                Case TypeCode.Single : aStream.WriteSingle(CSng(aValue), False, False)
+                Case TypeCode.Double : aStream.WriteDouble(CDbl(aValue), False, False)
+                Case TypeCode.DateTime
+                    Dim lDate As Date = CDate(aValue)
+                    aStream.WriteBytes(New Byte() {CByte(lDate.Day), CByte(lDate.Month), CByte(lDate.Year - 1900)}, 3)
+                Case Else
+                    If aDesc.GetAttribute("FdtType") = "hexString" Then
+                        aStream.WriteBytes(CRTConvStr.HexStrToByteArray(CStr(aValue), True), Length(aDesc))
+                    Else
+                        aStream.WriteString(CStr(aValue), CRTByteStream.RTByteStreamStringCoding.RTAsciiString, If(Length(aDesc) > 0, Length(aDesc), CStr(aValue).Length), True, True, ControlChars.NullChar, True)
+                    End If
+            End Select
+        End Sub
 
     End Class
 

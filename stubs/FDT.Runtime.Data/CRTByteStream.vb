@@ -56,6 +56,28 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         End Function
 
         ''' <summary>
+        ''' Writes the anSize low bytes of an integer.
+        ''' </summary>
+        Private Sub WriteInteger(ByVal aValue As Long, ByVal anSize As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
+            Dim lBytes As Byte() = System.BitConverter.GetBytes(aValue)
+            System.Array.Resize(lBytes, anSize)
+            WriteNumber(lBytes, abLittleEndian, abBitOrderMSB0)
+        End Sub
+
+        ''' <summary>
+        ''' Reads an integer of anSize bytes, signed (two's complement) or not.
+        ''' </summary>
+        Private Function ReadInteger(ByVal anSize As Integer, ByVal abSigned As Boolean, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Long
+            Dim lBytes As Byte() = ReadNumber(anSize, abLittleEndian, abBitOrderMSB0)
+            Dim lnValue As Long = 0
+            For lIndex As Integer = anSize - 1 To 0 Step -1
+                lnValue = (lnValue << 8) Or lBytes(lIndex)
+            Next
+            If abSigned AndAlso lBytes(anSize - 1) >= &H80 Then lnValue -= 1L << (8 * anSize)
+            Return lnValue
+        End Function
+
+        ''' <summary>
         ''' Reverses the bit order of every byte in place.
         ''' </summary>
         Public Shared Sub LSBToMSB(ByVal aBytes As Byte())
@@ -92,31 +114,31 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         End Sub
 
         Public Sub WriteI1(ByVal aValue As Short, ByVal abBitOrderMSB0 As Boolean)
-            Throw New NotImplementedException()
+            WriteInteger(aValue, 1, True, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteI2(ByVal aValue As Short, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            Throw New NotImplementedException()
+            WriteInteger(aValue, 2, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteI3(ByVal aValue As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            Throw New NotImplementedException()
+            WriteInteger(aValue, 3, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteI4(ByVal aValue As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            Throw New NotImplementedException()
+            WriteInteger(aValue, 4, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteUI2(ByVal aValue As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            Throw New NotImplementedException()
+            WriteInteger(aValue, 2, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteUI3(ByVal aValue As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            Throw New NotImplementedException()
+            WriteInteger(aValue, 3, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteUI4(ByVal aValue As Long, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            Throw New NotImplementedException()
+            WriteInteger(aValue, 4, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteSingle(ByVal aValue As Single, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
@@ -124,7 +146,7 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         End Sub
 
         Public Sub WriteDouble(ByVal aValue As Double, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            Throw New NotImplementedException()
+            WriteNumber(System.BitConverter.GetBytes(aValue), abLittleEndian, abBitOrderMSB0)
         End Sub
 
         ''' <summary>
@@ -161,31 +183,31 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         End Function
 
         Public Function ReadI1(ByVal abBitOrderMSB0 As Boolean) As Short
-            Throw New NotImplementedException()
+            Return CShort(ReadInteger(1, True, True, abBitOrderMSB0))
         End Function
 
         Public Function ReadI2(ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Short
-            Throw New NotImplementedException()
+            Return CShort(ReadInteger(2, True, abLittleEndian, abBitOrderMSB0))
         End Function
 
         Public Function ReadI3(ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Integer
-            Throw New NotImplementedException()
+            Return CInt(ReadInteger(3, True, abLittleEndian, abBitOrderMSB0))
         End Function
 
         Public Function ReadI4(ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Integer
-            Throw New NotImplementedException()
+            Return CInt(ReadInteger(4, True, abLittleEndian, abBitOrderMSB0))
         End Function
 
         Public Function ReadUI2(ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Integer
-            Throw New NotImplementedException()
+            Return CInt(ReadInteger(2, False, abLittleEndian, abBitOrderMSB0))
         End Function
 
         Public Function ReadUI3(ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Integer
-            Throw New NotImplementedException()
+            Return CInt(ReadInteger(3, False, abLittleEndian, abBitOrderMSB0))
         End Function
 
         Public Function ReadUI4(ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Long
-            Throw New NotImplementedException()
+            Return ReadInteger(4, False, abLittleEndian, abBitOrderMSB0)
         End Function
 
         Public Function ReadSingle(ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Single
@@ -193,7 +215,7 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         End Function
 
         Public Function ReadDouble(ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean) As Double
-            Throw New NotImplementedException()
+            Return System.BitConverter.ToDouble(ReadNumber(8, abLittleEndian, abBitOrderMSB0), 0)
         End Function
 
         ''' <summary>

@@ -75,8 +75,17 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
             Return System.BitConverter.ToString(aBytes).Replace("-", "")
         End Function
 
+        ''' <summary>
+        ''' The bytes of two hex digits each, e.g. "01AB" gives {1, 171}; an odd count is padded
+        ''' with a leading 0 when abPadOdd is set, else its last digit is dropped.
+        ''' </summary>
         Public Shared Function HexStrToByteArray(ByVal aHexStr As String, ByVal abPadOdd As Boolean) As Byte()
-            Throw New NotImplementedException()
+            If abPadOdd AndAlso aHexStr.Length Mod 2 = 1 Then aHexStr = "0" & aHexStr
+            Dim lBytes(aHexStr.Length \ 2 - 1) As Byte
+            For lIndex As Integer = 0 To lBytes.Length - 1
+                lBytes(lIndex) = System.Convert.ToByte(aHexStr.Substring(2 * lIndex, 2), 16)
+            Next
+            Return lBytes
         End Function
 
     End Class

@@ -48,7 +48,8 @@ Namespace MIDETRA.DTM.FDT.Runtime
         ''' <summary>
         ''' Takes the list's commands as transactions, in list order, and starts sending them;
         ''' the listener gets progress after each and the finish with aExtraData. False when the
-        ''' communicator refuses or the first request cannot be sent.
+        ''' communicator refuses (the group keeps its transactions) or the first request cannot
+        ''' be sent.
         ''' </summary>
         Protected Function Run(ByVal aCommandList As Comm.IRTCommandList, ByVal aListener As IRTProgress, ByVal aExtraData As Object) As Boolean
             Dim lTransactions As New System.Collections.Generic.List(Of CRTTransaction)
@@ -59,8 +60,9 @@ Namespace MIDETRA.DTM.FDT.Runtime
                 lTransactions.Add(New CRTTransaction(lCommand, lbDownload))
                 aCommandList.NextElement(lCommand, lbDownload)
             End While
-            m_Transactions = lTransactions.ToArray()
-            If Not m_RTContext.Communicator.Start(Me, m_Transactions) Then Return False
+            Dim lRun As CRTTransaction() = lTransactions.ToArray()
+            If Not m_RTContext.Communicator.Start(Me, lRun) Then Return False
+            m_Transactions = lRun
             m_Listener = aListener
             m_ExtraData = aExtraData
             m_nCurrent = 0
@@ -241,9 +243,10 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Property
 
         ''' <summary>
-        ''' A process runs from the request until EndProcess, or until it ends with a failure;
-        ''' meanwhile another request is refused. The DTM hears of its start and, after the
-        ''' listener, of its end (DtmEvent ComPlugIn..., True when it succeeded).
+        ''' A process runs from the request until EndProcess after its transactions, or until it
+        ''' ends with a failure; meanwhile another request is refused and changes nothing of it.
+        ''' The DTM hears of its start and, after the listener, of its end (DtmEvent
+        ''' ComPlugIn..., True when it succeeded).
         ''' </summary>
         Private Function Request(ByVal aInvokeId As String, ByVal aCommandList As Comm.IRTCommandList, ByVal aState As RTOnlineTransactionState, ByVal aListener As IRTProgress, ByVal aExtraData As Object) As Boolean
             If m_bInProcess Then Return False
@@ -278,10 +281,12 @@ Namespace MIDETRA.DTM.FDT.Runtime
         End Sub
 
         ''' <summary>
-        ''' Ends the up/download process; called by name through the DTM interface's queue.
+        ''' Ends the up/download process once its transactions have ended (while they run, an
+        ''' EndProcess, e.g. of a refused request, leaves it); called by name through the DTM
+        ''' interface's queue.
         ''' </summary>
         Public Sub EndProcess(ByVal abAborted As Boolean)
-            m_bInProcess = False
+            If Not m_RTContext.Communicator.IsRunning(Me) Then m_bInProcess = False
         End Sub
 
     End Class

@@ -236,7 +236,7 @@ Namespace MIDETRA.DTM.FDT.Runtime
 
         ''' <summary>
         ''' Runs one of the frame's calls between EnterMethod and LeaveMethod; an exception is
-        ''' reported and gives False.
+        ''' reported and gives False. The calls that the DTM queued meanwhile run once it returns.
         ''' </summary>
         Private Function Traced(ByVal aMethod As System.Reflection.MethodBase, ByVal aCall As Func(Of Boolean), ByVal ParamArray aArguments() As Object) As Boolean
             Dim result As Boolean = False
@@ -248,7 +248,16 @@ Namespace MIDETRA.DTM.FDT.Runtime
             Finally
                 Tracer.LeaveMethod(result)
             End Try
+            m_InQueue.Run()
             Return result
+        End Function
+
+        ''' <summary>
+        ''' A request of the frame that the runtime passes to the data model (up- or download,
+        ''' reading or writing chosen parameters, the device status, a cancel), run as a frame's call.
+        ''' </summary>
+        Public Function DataModelRequest(ByVal aRequest As Func(Of IRTDataModel, Boolean)) As Boolean
+            Return Traced(System.Reflection.MethodBase.GetCurrentMethod(), Function() aRequest(m_RtContext.DataModel))
         End Function
 
         Private Function Fdt_Environment(ByVal systemTag As String, ByVal container As Jigfdt.Fdt100.IFdtContainer) As Boolean Implements Jigfdt.Fdt100.IDtm.Environment
@@ -355,8 +364,8 @@ Namespace MIDETRA.DTM.FDT.Runtime
     End Class
 
     ''' <summary>
-    ''' Queue of calls that run later on the DTM's thread: the runtime runs them (Run) when an
-    ''' event of the frame's channel has been handled.
+    ''' Queue of calls that run later on the DTM's thread: the runtime runs them (Run) when a
+    ''' call of the frame or an event of the frame's channel has been handled.
     ''' </summary>
     Public Class CRTInQueue
 

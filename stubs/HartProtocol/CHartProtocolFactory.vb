@@ -105,12 +105,19 @@ Namespace MIDETRA.DTM.DeviceDTM.Business
             Return EvaluateCommandResponsesFromStream(lData, aDownload, False) AndAlso lnStatus = 0
         End Function
 
+        ''' <summary>
+        ''' A HART date: day, month, year - 1900, one byte each.
+        ''' </summary>
         Protected Overrides Sub WriteDateToStream(ByVal aStream As CRTByteStream, ByVal aDate As Date)
-            Throw New NotImplementedException()
+            aStream.WriteUI1(CByte(aDate.Day), False)
+            aStream.WriteUI1(CByte(aDate.Month), False)
+            aStream.WriteUI1(CByte(aDate.Year - 1900), False)
         End Sub
 
         Protected Overrides Function ReadDateFromStream(ByVal aStream As CRTByteStream) As Date
-            Throw New NotImplementedException()
+            Dim lnDay As Byte = aStream.ReadUI1(False)
+            Dim lnMonth As Byte = aStream.ReadUI1(False)
+            Return New Date(1900 + aStream.ReadUI1(False), lnMonth, lnDay)
         End Function
 
     End Class

@@ -352,6 +352,15 @@ Namespace MIDETRA.DTM.Model.DataModel
         End Property
 
         ''' <summary>
+        ''' The parameter's element of the device description.
+        ''' </summary>
+        Friend ReadOnly Property Description() As System.Xml.XmlElement
+            Get
+                Return m_Desc
+            End Get
+        End Property
+
+        ''' <summary>
         ''' The texts (translated) of the Enum entries in order, of the Bit entries by bit number ("" for a bit without one).
         ''' </summary>
         Public ReadOnly Property ValueList() As String()

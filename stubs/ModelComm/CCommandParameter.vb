@@ -67,19 +67,26 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
 
         ''' <summary>
         ''' The value received from the device; before one is received, the parameter's value
-        ''' (CProcessValue.Empty while it has none).
+        ''' (CProcessValue.Empty while it has none). A date is handed as an RFC 1123 text.
         ''' </summary>
         Public Property DeviceValue() As Object
             Get
-                If m_Received IsNot Nothing Then Return m_Received
-                Dim lValue As Object = Nothing
-                If Not m_Parameter.GetValue(lValue) Then Return Global.ICS.Libraries.ProcessModel.CProcessValue.Empty
+                Dim lValue As Object = m_Received
+                If lValue Is Nothing AndAlso Not m_Parameter.GetValue(lValue) Then Return Global.ICS.Libraries.ProcessModel.CProcessValue.Empty
+                If TypeOf lValue Is Date Then Return CDate(lValue).ToString(RFC1123, System.Globalization.CultureInfo.InvariantCulture)
                 Return lValue
             End Get
             Set(ByVal Value As Object)
+                If TypeOf Value Is String AndAlso DataType.DeviceType = CCommandDataType.eDataType.eDateAndTime Then Value = Date.ParseExact(CStr(Value), RFC1123, System.Globalization.CultureInfo.InvariantCulture)
                 m_Received = Value
             End Set
         End Property
+
+        ''' <summary>
+        ''' A date goes to and from commands as a text of this pattern; a received one becomes the
+        ''' date it reads (its GMT is not taken for a time zone).
+        ''' </summary>
+        Private Shared ReadOnly RFC1123 As String = System.Globalization.DateTimeFormatInfo.InvariantInfo.RFC1123Pattern
 
         Public ReadOnly Property NotRequested() As Boolean
             Get
@@ -89,7 +96,7 @@ Namespace MIDETRA.DTM.Model.CommunicationModel
 
         Public ReadOnly Property DataType() As CCommandDataType
             Get
-                Return New CCommandDataType(m_Parameter.DataType, m_Parameter.TextLength)
+                Return New CCommandDataType(m_Parameter.Description)
             End Get
         End Property
 
