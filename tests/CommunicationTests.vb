@@ -112,12 +112,7 @@ Public Class CommunicationTests
     ''' installation of its own.
     ''' </summary>
     Private Shared Function TypesInstallation() As String
-        Dim lPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "DtmTypes" & Guid.NewGuid().ToString("N"))
-        For Each lFile As String In IO.Directory.GetFiles(IO.Path.Combine(StartTests.InstallationPath, "XMLData"), "*", IO.SearchOption.AllDirectories)
-            Dim lTarget As String = lPath & lFile.Substring(StartTests.InstallationPath.Length)
-            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lTarget))
-            IO.File.Copy(lFile, lTarget)
-        Next
+        Dim lPath As String = StartTests.CopyInstallation()
         Dim lDescription As String = IO.Path.Combine(lPath, "XMLData", "DTMDataModel.xml")
         Dim lDocument As New Xml.XmlDocument()
         lDocument.Load(lDescription)

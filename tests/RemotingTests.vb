@@ -130,12 +130,7 @@ Public Class RemotingTests
     ''' A copy of the example's installation whose configuration sets GUI.ShowInvisibleParameter.
     ''' </summary>
     Private Shared Function InstallShowingInvisibleParameters() As String
-        Dim lPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())
-        For Each lFile As String In IO.Directory.GetFiles(IO.Path.Combine(StartTests.InstallationPath, "XMLData"), "*", IO.SearchOption.AllDirectories)
-            Dim lCopy As String = lPath & lFile.Substring(StartTests.InstallationPath.Length)
-            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lCopy))
-            IO.File.Copy(lFile, lCopy)
-        Next
+        Dim lPath As String = StartTests.CopyInstallation()
         Dim lConfig As String = IO.Path.Combine(lPath, "XMLData", "ExampleDeviceDtm.xml")
         IO.File.WriteAllText(lConfig, IO.File.ReadAllText(lConfig).Replace("ShowInvisibleParameter"">False", "ShowInvisibleParameter"">True"))
         Return lPath

@@ -12,6 +12,19 @@ Public Class StartTests
     Friend Shared ReadOnly InstallationPath As String = IO.Path.GetDirectoryName(New Uri(GetType(CExampleDtm).Assembly.CodeBase).LocalPath)
 
     ''' <summary>
+    ''' A copy of the example's XMLData in an installation folder of its own; its path.
+    ''' </summary>
+    Friend Shared Function CopyInstallation() As String
+        Dim lPath As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        For Each lFile As String In IO.Directory.GetFiles(IO.Path.Combine(InstallationPath, "XMLData"), "*", IO.SearchOption.AllDirectories)
+            Dim lCopy As String = lPath & lFile.Substring(InstallationPath.Length)
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lCopy))
+            IO.File.Copy(lFile, lCopy)
+        Next
+        Return lPath
+    End Function
+
+    ''' <summary>
     ''' The frame's part: a context, the concrete DTM, Environment and InitNew.
     ''' </summary>
     Friend Shared Function StartDtm(ByVal aContext As CDtmContext, ByVal aFrame As FrameStandIn.CFrame, ByVal abSuppressModelVerify As Boolean, ByRef aInitialized As Boolean) As CExampleDtm
