@@ -188,8 +188,12 @@ Namespace MIDETRA.DTM.Model.DataModel
         ''' Visible from the user level in the description's UserLevel attribute on (without it: always).
         ''' </summary>
         Public Function IsVisible(ByVal anUserLevel As Integer) As Boolean
+            Return IsVisible(m_Desc, anUserLevel)
+        End Function
+
+        Friend Shared Function IsVisible(ByVal aDesc As System.Xml.XmlElement, ByVal anUserLevel As Integer) As Boolean
             Dim lnLevel As Integer
-            Return Not Integer.TryParse(m_Desc.GetAttribute("UserLevel"), lnLevel) OrElse anUserLevel >= lnLevel
+            Return Not Integer.TryParse(aDesc.GetAttribute("UserLevel"), lnLevel) OrElse anUserLevel >= lnLevel
         End Function
 
         ''' <summary>
@@ -379,8 +383,7 @@ Namespace MIDETRA.DTM.Model.DataModel
         ''' Visible from the user level in the item's UserLevel attribute on (without it: always), as a group is.
         ''' </summary>
         Public Function IsVisible(ByVal anUserLevel As Integer) As Boolean
-            Dim lnLevel As Integer
-            Return Not Integer.TryParse(m_Desc.GetAttribute("UserLevel"), lnLevel) OrElse anUserLevel >= lnLevel
+            Return CGroup.IsVisible(m_Desc, anUserLevel)
         End Function
 
         ''' <summary>

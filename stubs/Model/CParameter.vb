@@ -481,10 +481,19 @@ Namespace MIDETRA.DTM.Model.DataModel
             Dim lObject As Object = Nothing
             If aValue Is Nothing OrElse Not aValue.GetValue(lObject) Then Return String.Empty
             Dim lstrValue As String = System.Convert.ToString(lObject, System.Globalization.CultureInfo.InvariantCulture)
+            Dim lEnum As System.Xml.XmlElement = EnumEntryOf(lstrValue)
+            If lEnum Is Nothing Then Return lstrValue
+            Return Translate(lEnum.GetAttribute("Text"))
+        End Function
+
+        ''' <summary>
+        ''' The Enum entry whose Value is the value in invariant notation; Nothing when none is.
+        ''' </summary>
+        Private Function EnumEntryOf(ByVal astrValue As String) As System.Xml.XmlElement
             For Each lEnum As System.Xml.XmlElement In m_Desc.SelectNodes("Enum")
-                If lEnum.GetAttribute("Value") = lstrValue Then Return Translate(lEnum.GetAttribute("Text"))
+                If lEnum.GetAttribute("Value") = astrValue Then Return lEnum
             Next
-            Return lstrValue
+            Return Nothing
         End Function
 
         ''' <summary>
@@ -763,11 +772,9 @@ Namespace MIDETRA.DTM.Model.DataModel
             Get
                 Dim lObject As Object = Nothing
                 If Not GetValue(lObject) Then Return -1
-                Dim lstrValue As String = System.Convert.ToString(lObject, System.Globalization.CultureInfo.InvariantCulture)
-                For Each lEnum As System.Xml.XmlElement In m_Desc.SelectNodes("Enum")
-                    If lEnum.GetAttribute("Value") = lstrValue Then Return IconOf(lEnum)
-                Next
-                Return -1
+                Dim lEnum As System.Xml.XmlElement = EnumEntryOf(System.Convert.ToString(lObject, System.Globalization.CultureInfo.InvariantCulture))
+                If lEnum Is Nothing Then Return -1
+                Return IconOf(lEnum)
             End Get
         End Property
 
