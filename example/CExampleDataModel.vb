@@ -35,4 +35,12 @@ Public Class CExampleDataModel
         Return GetDataServer(ICS.Libraries.ProcessModel.CProcessTransServer.MainServerId).GetParameter("_MAIN.DEVICE_ADDRESS").IsModified
     End Function
 
+    ''' <summary>
+    ''' The device's physical address is its polling address; the other keys are the base's.
+    ''' </summary>
+    Protected Overrides Function DeviceDataKeyToParamName(ByVal aKey As IRTDataModel.RTDeviceDataKey) As String
+        If aKey = IRTDataModel.RTDeviceDataKey.PhysicalAddress Then Return "_MAIN.DEVICE_ADDRESS"
+        Return MyBase.DeviceDataKeyToParamName(aKey)
+    End Function
+
 End Class

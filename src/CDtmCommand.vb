@@ -327,7 +327,7 @@ Public MustInherit Class CDtmCommand
                         Dim nIdx As Integer = 0
                         Dim nBitPos As Long = 0
 
-                        nBitPos = Convert.ToInt32(pParValue)
+                        nBitPos = Convert.ToInt64(pParValue)
 
                         ' A bit field of BitSizeOf bits accepts 0 to 2^BitSizeOf - 1. For
                         ' example, 3 bits accept 0..7, and 8 is rejected before anything is

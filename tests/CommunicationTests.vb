@@ -108,57 +108,84 @@ Public Class CommunicationTests
 
     ''' <summary>
     ''' The example's description with a block of further device data types (an integer, a
-    ''' 3-byte integer, a double, a date) and the commands that read and write them, in an
-    ''' installation of its own.
+    ''' 3-byte integer, a double, a date, a 32-bit bit field) and the commands that read and write
+    ''' them, in the installation at aPath; the example DTM started on it, on line to its device.
     ''' </summary>
-    Private Shared Function TypesInstallation() As String
-        Dim lPath As String = StartTests.CopyInstallation()
-        Dim lDescription As String = IO.Path.Combine(lPath, "XMLData", "DTMDataModel.xml")
+    Private Shared Function StartOnTypes(ByVal aPath As String, ByVal aFrame As FrameStandIn.CFrame, ByRef aDevice As DeviceStandIn.CDevice, ByRef aChannel As FrameStandIn.CParentCommunication) As CExampleDtm
+        Dim lDescription As String = IO.Path.Combine(aPath, "XMLData", "DTMDataModel.xml")
         Dim lDocument As New Xml.XmlDocument()
         lDocument.Load(lDescription)
         Dim lItems As String = "<Parameter Name='_TYPES.COUNT' /><Parameter Name='_TYPES.OFFSET' /><Parameter Name='_TYPES.FACTOR' /><Parameter Name='_TYPES.CALIBRATED' />"
         lDocument.SelectSingleNode("/DataModel/Blocks").InnerXml &= "<Block Name='_TYPES'>" &
             "<Parameter Name='COUNT' Type='Int32' Default='0' Access='RW' /><Parameter Name='OFFSET' Type='Int32' Length='3' Default='0' Access='RW' />" &
-            "<Parameter Name='FACTOR' Type='Double' Default='1' Access='RW' /><Parameter Name='CALIBRATED' Type='DateTime' Default='2000-01-01' Access='RW' /></Block>"
-        lDocument.SelectSingleNode("/DataModel/Commands").InnerXml &=
+            "<Parameter Name='FACTOR' Type='Double' Default='1' Access='RW' /><Parameter Name='CALIBRATED' Type='DateTime' Default='2000-01-01' Access='RW' />" &
+            "<Parameter Name='MASK' Type='UInt32' FdtType='bitEnumerator' Default='0' Access='RW' /></Block>"
+        Dim lCommands As Xml.XmlNode = lDocument.SelectSingleNode("/DataModel/Commands")
+        lCommands.InnerXml = "<Command Name='READ_MASK' Address='52' Access='Read'><Request /><Response><Com Name='RESPONSE_CODE' Type='Byte' Default='0' /><Parameter Name='_TYPES.MASK' /></Response></Command>" &
+            "<Command Name='WRITE_MASK' Address='53' Access='Write'><Request><Parameter Name='_TYPES.MASK' /></Request><Response><Com Name='RESPONSE_CODE' Type='Byte' Default='0' /></Response></Command>" & lCommands.InnerXml &
             "<Command Name='READ_TYPES' Address='50' Access='Read'><Request /><Response><Com Name='RESPONSE_CODE' Type='Byte' Default='0' />" & lItems & "</Response></Command>" &
             "<Command Name='WRITE_TYPES' Address='51' Access='Write'><Request>" & lItems & "</Request><Response><Com Name='RESPONSE_CODE' Type='Byte' Default='0' /></Response></Command>"
         lDocument.Save(lDescription)
-        Return lPath
+
+        Dim lDtm As New CExampleDtm(New CDtmContext(), aPath, True)
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Environment("Tag1", aFrame))
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).InitNew(String.Empty))
+        aDevice = New DeviceStandIn.CDevice(lDescription, 0)
+        aChannel = New FrameStandIn.CParentCommunication(aDevice, Hart)
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).SetCommunication(aChannel))
+        Return lDtm
     End Function
 
     <Fact>
-    Public Sub UpAndDownload_CarryAnInteger_A3ByteInteger_ADoubleAndADate()
-        Dim lPath As String = TypesInstallation()
+    Public Sub UpAndDownload_CarryAnInteger_A3ByteInteger_ADouble_ADateAnd32BitField()
         Dim lFrame As New FrameStandIn.CFrame()
-        Dim lDtm As New CExampleDtm(New CDtmContext(), lPath, True)
-        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Environment("Tag1", lFrame))
-        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).InitNew(String.Empty))
+        Dim lDevice As DeviceStandIn.CDevice = Nothing
+        Dim lChannel As FrameStandIn.CParentCommunication = Nothing
+        Dim lPath As String = StartTests.CopyInstallation()
+        Dim lDtm As CExampleDtm = StartOnTypes(lPath, lFrame, lDevice, lChannel)
         Dim lServer As CDtmServer = CType(lDtm.DataServer, CDtmServer)
-        Dim lDevice As New DeviceStandIn.CDevice(IO.Path.Combine(lPath, "XMLData", "DTMDataModel.xml"), 0)
-        Dim lChannel As New FrameStandIn.CParentCommunication(lDevice, Hart)
-        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).SetCommunication(lChannel))
         Dim lNames As String() = {"_TYPES.COUNT", "_TYPES.OFFSET", "_TYPES.FACTOR", "_TYPES.CALIBRATED"}
         Dim lFromDevice As Object() = {-70000, -5000, 0.125, New Date(2024, 3, 5)}
         For lIndex As Integer = 0 To 3
             lDevice.Values(lNames(lIndex)) = lFromDevice(lIndex)
         Next
+        lDevice.Values("_TYPES.MASK") = 2147483649UI
 
         Assert.True(lDtm.DataModelRequest(Function(aModel) aModel.TriggerUpDownload(Guid.NewGuid().ToString(), String.Empty, False)))
         lChannel.Deliver()
 
         Assert.Equal(lFromDevice, lNames.Select(Function(aName) lServer.GetParameter(aName).Value))
+        Assert.Equal(2147483649L, lServer.GetParameter("_TYPES.MASK").Value)
         Dim lToDevice As Object() = {123456, 8388607, -2.5, New Date(2025, 12, 31)}
         For lIndex As Integer = 0 To 3
             lServer.GetParameter(lNames(lIndex)).Value = lToDevice(lIndex)
         Next
+        lServer.GetParameter("_TYPES.MASK").Value = 2147483650L
 
         Assert.True(lDtm.DataModelRequest(Function(aModel) aModel.TriggerUpDownload(Guid.NewGuid().ToString(), String.Empty, True)))
         lChannel.Deliver()
 
         Assert.Equal(lToDevice, lNames.Select(Function(aName) lDevice.Values(aName)))
+        Assert.Equal(2147483650UI, lDevice.Values("_TYPES.MASK"))
         Assert.Equal(New Byte() {0, 51, 0, 1, &HE2, &H40, &H7F, &HFF, &HFF, &HC0, 4, 0, 0, 0, 0, 0, 0, 31, 12, 125}, lDevice.Requests.Last())
         Assert.Empty(lFrame.DialogTexts)
+        IO.Directory.Delete(lPath, True)
+    End Sub
+
+    <Fact>
+    Public Sub Download_OfAValueWiderThanItsDeviceType_FailsAndTheDeviceKeepsItsValue()
+        Dim lFrame As New FrameStandIn.CFrame()
+        Dim lDevice As DeviceStandIn.CDevice = Nothing
+        Dim lChannel As FrameStandIn.CParentCommunication = Nothing
+        Dim lPath As String = StartTests.CopyInstallation()
+        Dim lDtm As CExampleDtm = StartOnTypes(lPath, lFrame, lDevice, lChannel)
+        CType(lDtm.DataServer, CDtmServer).GetParameter("_TYPES.OFFSET").Value = -8388609
+
+        lDtm.DataModelRequest(Function(aModel) aModel.TriggerUpDownload(Guid.NewGuid().ToString(), String.Empty, True))
+        lChannel.Deliver()
+
+        Assert.Equal(0, lDevice.Values("_TYPES.OFFSET"))
+        Assert.Contains("Writing parameter '_TYPES.OFFSET' with value '-8388609' to request stream failed.", String.Join(Environment.NewLine, lFrame.ErrorLog))
         IO.Directory.Delete(lPath, True)
     End Sub
 

@@ -250,7 +250,7 @@ Public Class GuiEditTests
         Assert.True(CType(m_Context.DataModel.GetParameterList("_PARAMETER").Lookup("UPPER_RANGE"), MIDETRA.DTM.FDT.Runtime.IRTParameter2).WriteToDtmItem(lItem, True))
         Dim lError As Xml.XmlElement = CType(lItem.SelectSingleNode("*[local-name()='ItemError']/*[local-name()='CommunicationError']"), Xml.XmlElement)
         Assert.Equal("ErrorFromDevice", lError.GetAttribute("communicationError"))
-        Assert.Equal(Convert.ToString(m_Context.DataModel.DeviceData(MIDETRA.DTM.FDT.Runtime.IRTDataModel.RTDeviceDataKey.PhysicalAddress)), lError.GetAttribute("tag"))
+        Assert.Equal("0", lError.GetAttribute("tag"))
     End Sub
 
     <Fact>

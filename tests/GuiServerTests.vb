@@ -40,11 +40,25 @@ Public Class GuiServerTests
     End Function
 
     <Fact>
-    Public Sub OnTerminateGUI_OfAnOnlineFunction_StopsItsSubServerAndTellsTheFrame()
+    Public Sub OnTerminateGUI_OfAnOnlineFunction_StopsItsSubServerAndItsCyclicRead_AndTellsTheFrame()
+        Dim lDevice As New DeviceStandIn.CDevice(IO.Path.Combine(StartTests.InstallationPath, "XMLData", "DTMDataModel.xml"), 0)
+        Dim lChannel As New FrameStandIn.CParentCommunication(lDevice, "{036D1498-387B-11D4-86E1-00E0987270B9}")
+        Assert.True(CType(m_Dtm, Jigfdt.Fdt100.IDtm).SetCommunication(lChannel))
         Dim lServer As IGUIDataServer = m_Gui.FunctionDataServer(ObserveCall())
         Assert.Single(Server().GetSubServers())
+        Assert.True(lServer.Mirror.CyclicRefreshGroupParameter(120, "G4", "4", String.Empty, False))
+        lChannel.Deliver()
+        Dim lWatch As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        While m_Context.Communicator.CommState <> CRTCommunicator.RTCommunicatorCommState.CommTxWaiting AndAlso lWatch.ElapsedMilliseconds < 5000
+            Threading.Thread.Sleep(10)
+        End While
 
         Assert.True(lServer.OnTerminateGUI(False, "G4"))
+        lChannel.Deliver()
+        Dim lnRequests As Integer = lDevice.Requests.Count
+        Threading.Thread.Sleep(400)
+        lChannel.Deliver()
+        Assert.Equal(lnRequests, lDevice.Requests.Count)
         Assert.Empty(Server().GetSubServers())
         Assert.Equal(New String() {"G4"}, m_Frame.ClosedControls.ToArray())
     End Sub

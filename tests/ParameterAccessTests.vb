@@ -157,11 +157,22 @@ Public Class ParameterAccessTests
 
         lModel.DeviceData(IRTDataModel.RTDeviceDataKey.DeviceAddress) = 5
         Assert.Equal(CByte(5), lServer.GetParameter("_MAIN.DEVICE_ADDRESS").Value)
+        Assert.Equal(CByte(5), lModel.DeviceData(IRTDataModel.RTDeviceDataKey.PhysicalAddress))
         Assert.Null(lModel.DeviceData(IRTDataModel.RTDeviceDataKey.Bmcp))
 
         Dim lProfibus As String = "036D1499-387B-11D4-86E1-00E0987270B9"
         Assert.Throws(Of InvalidOperationException)(Sub() lModel.ActiveBusCategory = lProfibus)
         Assert.NotEqual(lProfibus, lModel.ActiveBusCategory)
+    End Sub
+
+    <Fact>
+    Public Sub IsReferencedMainParameter_TrueForTheIDNameOfAMainParameterOnly()
+        Dim lContext As CDtmContext = Nothing
+        Dim lServer As CDtmServer = CType(StartModel(lContext), CDtmDataModel).GetDataServer(Guid.Empty)
+        Assert.True(lServer.IsReferencedMainParameter("DEVICE_TAG"))
+        Assert.True(lServer.IsReferencedMainParameter("POLL_ADDRESS"))
+        Assert.False(lServer.IsReferencedMainParameter("UPPER_RANGE"))
+        Assert.False(lServer.IsReferencedMainParameter("0"))
     End Sub
 
     <Fact>

@@ -127,13 +127,15 @@ Public Class RemotingTests
     End Sub
 
     ''' <summary>
-    ''' A copy of the example's installation whose configuration sets GUI.ShowInvisibleParameter.
+    ''' The example DTM started on the installation at aPath, and a GUI in its own domain connected to it.
     ''' </summary>
-    Private Shared Function InstallShowingInvisibleParameters() As String
-        Dim lPath As String = StartTests.CopyInstallation()
-        Dim lConfig As String = IO.Path.Combine(lPath, "XMLData", "ExampleDeviceDtm.xml")
-        IO.File.WriteAllText(lConfig, IO.File.ReadAllText(lConfig).Replace("ShowInvisibleParameter"">False", "ShowInvisibleParameter"">True"))
-        Return lPath
+    Private Function StartGuiOn(ByVal aPath As String, ByVal aContext As CDtmContext) As GuiStandIn.CGui
+        Dim lDtm As New CExampleDtm(aContext, aPath, True)
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Environment("Tag3", m_Frame))
+        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).InitNew(String.Empty))
+        Dim lGui As GuiStandIn.CGui = GuiStandIn.CGui.CreateInNewDomain()
+        lGui.Connect(lDtm.MarshalRemotingRoot())
+        Return lGui
     End Function
 
     <Fact>
@@ -166,12 +168,10 @@ Public Class RemotingTests
         Dim lCall As New CRTFunctionCall() With {.FunctionId = 2}
         Assert.DoesNotContain("Alarm mask", m_Context.FunctionMan.GetDocumentationXML(lCall))
         Dim lShowing As New CDtmContext()
-        Dim lPath As String = InstallShowingInvisibleParameters()
-        Dim lDtm As New CExampleDtm(lShowing, lPath, True)
-        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Environment("Tag3", m_Frame))
-        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).InitNew(String.Empty))
-        Dim lGui As GuiStandIn.CGui = GuiStandIn.CGui.CreateInNewDomain()
-        lGui.Connect(lDtm.MarshalRemotingRoot())
+        Dim lPath As String = StartTests.CopyInstallation()
+        Dim lConfig As String = IO.Path.Combine(lPath, "XMLData", "ExampleDeviceDtm.xml")
+        IO.File.WriteAllText(lConfig, IO.File.ReadAllText(lConfig).Replace("ShowInvisibleParameter"">False", "ShowInvisibleParameter"">True"))
+        Dim lGui As GuiStandIn.CGui = StartGuiOn(lPath, lShowing)
         Assert.True(CBool(lGui.ShowData(GetType(IGUIApplicationArea))("ShowInvisibleParameter")))
         Assert.Contains("Alarm mask", lShowing.FunctionMan.GetDocumentationXML(lCall))
         IO.Directory.Delete(lPath, True)
@@ -184,23 +184,32 @@ Public Class RemotingTests
     End Sub
 
     <Fact>
-    Public Sub IdentificationData_ExistingImageGivesItsPath_MissingOneIsEmptyAndLogged()
+    Public Sub IdentificationData_ImagesGiveTheirPaths_AMissingOneIsEmptyAndLogged_AMissingIconLeftOut()
         Dim lData As Hashtable = m_Gui.ShowData(GetType(IGUIIdentificationData))
         Assert.Equal("Example Device", lData("Line1Text"))
         Assert.Equal("250/200/1", lData("Line2Text"))
         Assert.Equal("Example pressure transmitter", lData("Line3Text"))
         Assert.True(IO.File.Exists(CStr(lData("CompanyImagePath"))))
         Assert.EndsWith("Company.png", CStr(lData("CompanyImagePath")))
-        Assert.Equal(String.Empty, lData("DeviceImagePath"))
-        Assert.Contains("Image 'DEVICE_IMAGE' of table Maintable not found.", m_Frame.ErrorLog)
+        Assert.True(IO.File.Exists(CStr(lData("DeviceImagePath"))))
         Assert.Equal("http://www.example.com/", lData("CompanyImageUrlPath"))
+        Assert.DoesNotContain(m_Frame.ErrorLog, Function(aLine) aLine.Contains("not found"))
+
+        Dim lPath As String = StartTests.CopyInstallation()
+        IO.File.Delete(IO.Path.Combine(lPath, "XMLData", "Images", "Device.png"))
+        IO.File.Delete(IO.Path.Combine(lPath, "XMLData", "Icons", "Function.ico"))
+        Dim lGui As GuiStandIn.CGui = StartGuiOn(lPath, New CDtmContext())
+        Assert.Equal(String.Empty, lGui.ShowData(GetType(IGUIIdentificationData))("DeviceImagePath"))
+        Assert.Contains("Image 'DEVICE_IMAGE' of table Maintable not found.", m_Frame.ErrorLog)
+        Assert.Equal(New Object() {"1"}, CType(lGui.ShowData(GetType(IGUIApplicationArea))("ParameterImageList"), Hashtable).Keys.Cast(Of Object).ToArray())
+        IO.Directory.Delete(lPath, True)
     End Sub
 
     <Fact>
-    Public Sub ApplicationDataAndTables_ExistingIconsOnly_TranslatedMainTable_CommonTable()
+    Public Sub ApplicationDataAndTables_Icons_TranslatedMainTable_CommonTable()
         Dim lData As Hashtable = m_Gui.ShowData(GetType(IGUIApplicationArea))
         Dim lIcons As Hashtable = CType(lData("ParameterImageList"), Hashtable)
-        Assert.Equal(New Object() {"1"}, lIcons.Keys.Cast(Of Object).ToArray())
+        Assert.Equal(New Object() {"1", "2"}, lIcons.Keys.Cast(Of Object).OrderBy(Function(aKey) aKey).ToArray())
         Assert.EndsWith("Parameter.ico", CStr(lIcons("1")))
         Assert.False(CBool(lData("ShowInvisibleParameter")))
 

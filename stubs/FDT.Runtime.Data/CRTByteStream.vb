@@ -56,9 +56,12 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         End Function
 
         ''' <summary>
-        ''' Writes the anSize low bytes of an integer.
+        ''' Writes an integer in anSize bytes, signed (two's complement) or not; a value outside
+        ''' that width is refused with an OverflowException.
         ''' </summary>
-        Private Sub WriteInteger(ByVal aValue As Long, ByVal anSize As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
+        Private Sub WriteInteger(ByVal aValue As Long, ByVal anSize As Integer, ByVal abSigned As Boolean, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
+            Dim lnLow As Long = If(abSigned, -(1L << (8 * anSize - 1)), 0L)
+            If aValue < lnLow OrElse aValue > lnLow + (1L << (8 * anSize)) - 1 Then Throw New System.OverflowException()
             Dim lBytes As Byte() = System.BitConverter.GetBytes(aValue)
             System.Array.Resize(lBytes, anSize)
             WriteNumber(lBytes, abLittleEndian, abBitOrderMSB0)
@@ -114,31 +117,31 @@ Namespace MIDETRA.DTM.FDT.Runtime.Comm
         End Sub
 
         Public Sub WriteI1(ByVal aValue As Short, ByVal abBitOrderMSB0 As Boolean)
-            WriteInteger(aValue, 1, True, abBitOrderMSB0)
+            WriteInteger(aValue, 1, True, True, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteI2(ByVal aValue As Short, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            WriteInteger(aValue, 2, abLittleEndian, abBitOrderMSB0)
+            WriteInteger(aValue, 2, True, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteI3(ByVal aValue As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            WriteInteger(aValue, 3, abLittleEndian, abBitOrderMSB0)
+            WriteInteger(aValue, 3, True, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteI4(ByVal aValue As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            WriteInteger(aValue, 4, abLittleEndian, abBitOrderMSB0)
+            WriteInteger(aValue, 4, True, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteUI2(ByVal aValue As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            WriteInteger(aValue, 2, abLittleEndian, abBitOrderMSB0)
+            WriteInteger(aValue, 2, False, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteUI3(ByVal aValue As Integer, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            WriteInteger(aValue, 3, abLittleEndian, abBitOrderMSB0)
+            WriteInteger(aValue, 3, False, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteUI4(ByVal aValue As Long, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)
-            WriteInteger(aValue, 4, abLittleEndian, abBitOrderMSB0)
+            WriteInteger(aValue, 4, False, abLittleEndian, abBitOrderMSB0)
         End Sub
 
         Public Sub WriteSingle(ByVal aValue As Single, ByVal abLittleEndian As Boolean, ByVal abBitOrderMSB0 As Boolean)

@@ -314,8 +314,15 @@ Namespace MIDETRA.DTM.Model.DataServer
             Return lTags
         End Function
 
+        ''' <summary>
+        ''' True when a parameter of the _MAINPARAMETER block refers to the parameter of that name
+        ''' by its IDName.
+        ''' </summary>
         Public Function IsReferencedMainParameter(ByVal astrName As String) As Boolean
-            Throw New NotImplementedException()
+            For Each lDesc As System.Xml.XmlElement In m_Database.Document.SelectNodes("/DataModel/Blocks/Block[@Name='_MAINPARAMETER']/Parameter")
+                If lDesc.GetAttribute("IDName") = astrName Then Return True
+            Next
+            Return False
         End Function
 
         ''' <summary>
@@ -620,6 +627,15 @@ Namespace MIDETRA.DTM.Model.DataServer
             If lJob.m_Timer IsNot Nothing Then lJob.m_Timer.Dispose()
             Return False
         End Function
+
+        ''' <summary>
+        ''' Stops the cyclic jobs of every client.
+        ''' </summary>
+        Friend Sub StopAllReadGroupCyclic()
+            For Each lstrClient As String In New System.Collections.Generic.List(Of String)(m_Jobs.Keys)
+                StopReadGroupCyclic(lstrClient, False)
+            Next
+        End Sub
 
         ''' <summary>
         ''' Writes the parameter of that name (a GUI's action) into the device; False for no such parameter.

@@ -445,11 +445,18 @@ Namespace MIDETRA.DTM.Model.DataServer
         End Sub
 
         ''' <summary>
-        ''' The GUI of this server ends: a sub server is stopped (its main server lets it go); the main
-        ''' server serves the other GUIs on.
+        ''' The GUI of this server ends: a sub server is stopped (its main server lets it go, its
+        ''' cyclic jobs end, its running transactions are canceled and it sends no further request);
+        ''' the main server serves the other GUIs on.
         ''' </summary>
         Protected Sub OnTerminateGUI()
-            If m_MainServer IsNot Nothing Then m_MainServer.m_SubServers.Remove(Me)
+            If m_MainServer Is Nothing Then Return
+            m_MainServer.m_SubServers.Remove(Me)
+            CType(m_Mirror, CMirror).StopAllReadGroupCyclic()
+            For Each lList As Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList In New System.Collections.Generic.List(Of Global.MIDETRA.DTM.Model.CommunicationModel.CAsyncCommandList)(m_Transactions.Values)
+                CancelTransaction(lList.Order)
+            Next
+            StopCommunicationModule()
         End Sub
 
         ''' <summary>
