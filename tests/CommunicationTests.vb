@@ -127,9 +127,9 @@ Public Class CommunicationTests
             "<Command Name='WRITE_TYPES' Address='51' Access='Write'><Request>" & lItems & "</Request><Response><Com Name='RESPONSE_CODE' Type='Byte' Default='0' /></Response></Command>"
         lDocument.Save(lDescription)
 
-        Dim lDtm As New CExampleDtm(New CDtmContext(), aPath, True)
-        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Environment("Tag1", aFrame))
-        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).InitNew(String.Empty))
+        Dim lInitialized As Boolean
+        Dim lDtm As CExampleDtm = StartTests.StartDtm(New CDtmContext(), aFrame, True, lInitialized, aPath)
+        Assert.True(lInitialized)
         aDevice = New DeviceStandIn.CDevice(lDescription, 0)
         aChannel = New FrameStandIn.CParentCommunication(aDevice, Hart)
         Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).SetCommunication(aChannel))

@@ -32,16 +32,22 @@ Public Class RemotingTests
     Private ReadOnly m_Context As New CDtmContext()
     Private ReadOnly m_Gui As GuiStandIn.CGui
 
-    ''' <summary>
-    ''' The example DTM started behind the check, and a GUI in its own domain connected to it.
-    ''' </summary>
     Public Sub New()
-        Dim lInitialized As Boolean
-        Dim lDtm As CExampleDtm = StartTests.StartDtm(m_Context, m_Frame, True, lInitialized)
-        Assert.True(lInitialized)
-        m_Gui = GuiStandIn.CGui.CreateInNewDomain()
-        m_Gui.Connect(lDtm.MarshalRemotingRoot())
+        m_Gui = StartGuiOn(StartTests.InstallationPath, m_Context, m_Frame)
     End Sub
+
+    ''' <summary>
+    ''' The example DTM started behind the check on the installation at aPath, and a GUI in its
+    ''' own domain connected to it.
+    ''' </summary>
+    Private Shared Function StartGuiOn(ByVal aPath As String, ByVal aContext As CDtmContext, ByVal aFrame As FrameStandIn.CFrame) As GuiStandIn.CGui
+        Dim lInitialized As Boolean
+        Dim lDtm As CExampleDtm = StartTests.StartDtm(aContext, aFrame, True, lInitialized, aPath)
+        Assert.True(lInitialized)
+        Dim lGui As GuiStandIn.CGui = GuiStandIn.CGui.CreateInNewDomain()
+        lGui.Connect(lDtm.MarshalRemotingRoot())
+        Return lGui
+    End Function
 
     <Fact>
     Public Sub Connect_FirstMarshalStartsServerRemotingOnce_RootLivesForever()
@@ -126,18 +132,6 @@ Public Class RemotingTests
         Assert.True(CBool(m_Gui.ShowNode("GetGroup", "2")("HasEditableParameters")))
     End Sub
 
-    ''' <summary>
-    ''' The example DTM started on the installation at aPath, and a GUI in its own domain connected to it.
-    ''' </summary>
-    Private Function StartGuiOn(ByVal aPath As String, ByVal aContext As CDtmContext) As GuiStandIn.CGui
-        Dim lDtm As New CExampleDtm(aContext, aPath, True)
-        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).Environment("Tag3", m_Frame))
-        Assert.True(CType(lDtm, Jigfdt.Fdt100.IDtm).InitNew(String.Empty))
-        Dim lGui As GuiStandIn.CGui = GuiStandIn.CGui.CreateInNewDomain()
-        lGui.Connect(lDtm.MarshalRemotingRoot())
-        Return lGui
-    End Function
-
     <Fact>
     Public Sub Browse_FlagsFollowUserLevelLocksAndDescription_ParameterView_ShowInvisibleParameterPrintsHiddenItems()
         Dim lNode As Hashtable = m_Gui.ShowNode("GetGroup", "2")
@@ -171,7 +165,7 @@ Public Class RemotingTests
         Dim lPath As String = StartTests.CopyInstallation()
         Dim lConfig As String = IO.Path.Combine(lPath, "XMLData", "ExampleDeviceDtm.xml")
         IO.File.WriteAllText(lConfig, IO.File.ReadAllText(lConfig).Replace("ShowInvisibleParameter"">False", "ShowInvisibleParameter"">True"))
-        Dim lGui As GuiStandIn.CGui = StartGuiOn(lPath, lShowing)
+        Dim lGui As GuiStandIn.CGui = StartGuiOn(lPath, lShowing, New FrameStandIn.CFrame())
         Assert.True(CBool(lGui.ShowData(GetType(IGUIApplicationArea))("ShowInvisibleParameter")))
         Assert.Contains("Alarm mask", lShowing.FunctionMan.GetDocumentationXML(lCall))
         IO.Directory.Delete(lPath, True)
@@ -198,9 +192,10 @@ Public Class RemotingTests
         Dim lPath As String = StartTests.CopyInstallation()
         IO.File.Delete(IO.Path.Combine(lPath, "XMLData", "Images", "Device.png"))
         IO.File.Delete(IO.Path.Combine(lPath, "XMLData", "Icons", "Function.ico"))
-        Dim lGui As GuiStandIn.CGui = StartGuiOn(lPath, New CDtmContext())
+        Dim lFrame As New FrameStandIn.CFrame()
+        Dim lGui As GuiStandIn.CGui = StartGuiOn(lPath, New CDtmContext(), lFrame)
         Assert.Equal(String.Empty, lGui.ShowData(GetType(IGUIIdentificationData))("DeviceImagePath"))
-        Assert.Contains("Image 'DEVICE_IMAGE' of table Maintable not found.", m_Frame.ErrorLog)
+        Assert.Contains("Image 'DEVICE_IMAGE' of table Maintable not found.", lFrame.ErrorLog)
         Assert.Equal(New Object() {"1"}, CType(lGui.ShowData(GetType(IGUIApplicationArea))("ParameterImageList"), Hashtable).Keys.Cast(Of Object).ToArray())
         IO.Directory.Delete(lPath, True)
     End Sub

@@ -25,10 +25,11 @@ Public Class StartTests
     End Function
 
     ''' <summary>
-    ''' The frame's part: a context, the concrete DTM, Environment and InitNew.
+    ''' The frame's part: a context, the concrete DTM (on the example's installation, or on the
+    ''' one at astrPath), Environment and InitNew.
     ''' </summary>
-    Friend Shared Function StartDtm(ByVal aContext As CDtmContext, ByVal aFrame As FrameStandIn.CFrame, ByVal abSuppressModelVerify As Boolean, ByRef aInitialized As Boolean) As CExampleDtm
-        Dim lDtm As New CExampleDtm(aContext, InstallationPath, abSuppressModelVerify)
+    Friend Shared Function StartDtm(ByVal aContext As CDtmContext, ByVal aFrame As FrameStandIn.CFrame, ByVal abSuppressModelVerify As Boolean, ByRef aInitialized As Boolean, Optional ByVal astrPath As String = Nothing) As CExampleDtm
+        Dim lDtm As New CExampleDtm(aContext, If(astrPath, InstallationPath), abSuppressModelVerify)
         Dim lFdtDtm As Jigfdt.Fdt100.IDtm = lDtm
         Assert.True(lFdtDtm.Environment("Tag1", aFrame))
         aInitialized = lFdtDtm.InitNew(String.Empty)
