@@ -42,11 +42,11 @@ Public Class CDtmCommandList
 
 		Dim aSDCTable As MIDETRA.DTM.Model.DataModel.CSDCDependTable
 		aSDCTable = aMirror.SDCDependTable
+		m_Comms = New Collection
 		If aSDCTable Is Nothing Then
 			Exit Sub
 		End If
 
-		m_Comms = New Collection
 
 		Dim lTransIdList As ICS.Libraries.ProcessModel.CProcessTransIdList
 		lTransIdList = aCommandList.TransIdList

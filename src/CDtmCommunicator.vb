@@ -112,15 +112,16 @@ Imports MIDETRA.DTM.GUI.Interface.Remoting
         Implements GUI.Interface.Remoting.IGUICommunicator.CommState
 
         Get
+            Dim lState As GUI.Interface.Remoting.ConnectionStates = FDTConnectionToGUIConnection(m_Communicator.CommState)
             'When we are offline, we need to repair the shared variable now.
             If SharedDisturbed Then
-                ' The flag is cleared before the mapping below runs, so the mapping already
-                ' sees it reset when communication is off.
+                ' The flag is cleared after the mapping above, so this read still reports the
+                ' disturbed disconnection.
                 If m_Communicator.CommState = FDT.Runtime.CRTCommunicator.RTCommunicatorCommState.CommOff Then
                     SharedDisturbed = False
                 End If
             End If
-            Return FDTConnectionToGUIConnection(m_Communicator.CommState)
+            Return lState
         End Get
     End Property
 

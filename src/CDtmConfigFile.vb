@@ -119,9 +119,9 @@ Public Class CDtmConfigFile
                     resu = [Enum].Parse(aDefaultValue.GetType(), CStr(resu))
                 Else
 
-                    ' Other types use Convert.ChangeType, e.g. "60" becomes 60 for an Integer
-                    ' default.
-                    resu = Convert.ChangeType(resu, aDefaultValue.GetType())
+                    ' Other types use Convert.ChangeType in the invariant culture, e.g. "60"
+                    ' becomes 60 for an Integer default and "2.5" becomes 2.5 for a Double.
+                    resu = Convert.ChangeType(resu, aDefaultValue.GetType(), Globalization.CultureInfo.InvariantCulture)
                 End If
             Catch ex As Exception
                 Me.m_Tracer.ReportMessage(Reflection.MethodBase.GetCurrentMethod, ex.Message, _

@@ -199,10 +199,8 @@ Imports ICS.Libraries.Core
         Implements GUI.Interface.Remoting.IGUIDataState.InstanceDataSetState
 
         Get
-            ' Reads the context's data state directly, not m_DataState or the stored
-            ' m_DataSetState, so a copy reports the live state. The context must have a data
-            ' state or this throws.
-            Return FDTDataStateToGUIInstanceDataSetState(m_RTContext.DtmDataState.DataSetState)
+            ' Read through DataSetState, so a copy reports its own state.
+            Return FDTDataStateToGUIInstanceDataSetState(DataSetState)
         End Get
     End Property
 

@@ -220,16 +220,17 @@ Friend Class CDtmFunctionProvider
                     Dim nDummy As Integer
                     Dim nConvert As ICS.Libraries.Core.CVariantValue.eConvertValue
 
-                    ' A parse failure does not stop the build. It is only traced, and whatever
-                    ' nDummy holds afterwards is still used as the default tree id.
+                    ' A parse failure does not stop the build. It is only traced, and the default
+                    ' tree id stays -1.
                     nConvert = DirectCast(DirectCast(paramDefFunction, CProcessTag).Value, ICS.Libraries.Core.CVariantValue).GetConvertValue(nDummy)
                     If nConvert <> ICS.Libraries.Core.CVariantValue.eConvertValue.Ok Then
                         m_DataServer.DtmServerContext.Tracer.ReportMessage(System.Reflection.MethodBase.GetCurrentMethod, _
                                                                            String.Format("Failed to parse content of field {0} as integer.", "_MAIN.DTM_DEFAULT_FUNCTION"), _
                                                                            String.Empty, _
                                                                            MIDETRA.DTM.Global.Tracing.ITracer.RTSeverity.Warning)
+                    Else
+                        lCtmFunctionInfo.DefaultFunctionTreeId = nDummy
                     End If 'default function not an integer 
-                    lCtmFunctionInfo.DefaultFunctionTreeId = nDummy
 
 
                 End If

@@ -592,9 +592,9 @@ Public Class CDtmMirror
         Else
             m_Server.GUIEvent(IGUIObserver.GuiManEventType.CancleReadWriteParameter, Nothing)
             If StopReadGroupCyclic(astrGuiId, False) Then
-                Return False
-            Else
                 Return True
+            Else
+                Return False
             End If
         End If
     End Function

@@ -141,7 +141,7 @@ Public Class CDtmParameter
 				Dim lVariableNode As XmlElement = .AddElement(lstrBitPrefix & "Variable", lEnumeratorVariableNode, "x-schema:FDTDataTypesSchema.xml")
 				lEnumeratorEntry = .AddElement("EnumeratorEntry", lVariableNode, "x-schema:FDTDataTypesSchema.xml")
 				.AddAttribute("index", .ValueToString(lVarValue), lEnumeratorEntry)
-				.AddAttribute("name", Me.Value, lEnumeratorEntry)
+				.AddAttribute("name", GetClassDisplayValue(), lEnumeratorEntry)
 
 				WriteEnumeratorEntries(lEnumeratorVariableNode)
 			Else

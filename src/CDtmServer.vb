@@ -348,6 +348,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 					iconName = tIconList.GetName(i)
 					htIconList.Add(tIconList.GetID(i), iconName)
 				Next
+				tIconList.Close()
 			End If
 
                Return htIconList

@@ -110,6 +110,15 @@ Public Class GuiServerTests
     End Sub
 
     <Fact>
+    Public Sub SubServer_ShowsTheDataSetStateOfItsOwnCopy()
+        Server().DtmServerContext.DtmDataState.DataSetState = CRTDtmDataState.RTDtmDataSetState.DataVerifiedWaiting
+        Dim lServer As MIDETRA.DTM.Remoting.CRemoteStub = CType(m_Gui.FunctionDataServer(ObserveCall()), MIDETRA.DTM.Remoting.CRemoteStub)
+        Server().DtmServerContext.DtmDataState.DataSetState = CRTDtmDataState.RTDtmDataSetState.DataChangedSinceDownload
+
+        Assert.Equal(InstanceDataSetStates.DataVerifiedWaiting, CType(lServer.CreateStub(GetType(IGUIDataState)), IGUIDataState).InstanceDataSetState)
+    End Sub
+
+    <Fact>
     Public Sub OriginalDataServer_ReadFromTheGui_IsTheDataServerItself()
         Assert.Same(m_Dtm.DataServer, m_Gui.OriginalDataServer)
     End Sub

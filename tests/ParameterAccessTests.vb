@@ -63,6 +63,7 @@ Public Class ParameterAccessTests
         Assert.Equal({"Linear", "Square root"}, lEntries.Cast(Of XmlElement)().Select(Function(e) e.GetAttribute("name")).ToArray())
         Dim lEntry As XmlElement = Fdt(lEnumVariable, "fdt:Value/fdt:Variant/fdt:EnumeratorVariable/fdt:Variable/fdt:EnumeratorEntry")
         Assert.Equal("0", lEntry.GetAttribute("index"))
+        Assert.Equal("Linear", lEntry.GetAttribute("name"))
         lEntry.SetAttribute("index", "1")
         Assert.True(lEnum.ReadFromDtmVariable(lEnumVariable))
         Assert.Equal(CByte(1), lEnum.Value)

@@ -58,6 +58,22 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub ConfigValue_WithADecimalPoint_IsReadTheSameInACommaCulture()
+        Dim lPath As String = CopyInstallation()
+        Dim lConfig As String = IO.Path.Combine(lPath, "XMLData", "ExampleDeviceDtm.xml")
+        IO.File.WriteAllText(lConfig, IO.File.ReadAllText(lConfig).Replace("<Section Name=""FDT"">", "<Section Name=""FDT""><Entry Name=""Ratio"">2.5</Entry>"))
+        Dim lInitialized As Boolean
+        Dim lDtm As CExampleDtm = StartDtm(New CDtmContext(), New FrameStandIn.CFrame(), True, lInitialized, lPath)
+        Dim lCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal(2.5, lDtm.DTMConfigFile.GetConfigValue("FDT.Ratio", 0.0))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = lCulture
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Start_WithTheCheckInForce_IsRefused()
         Dim lFrame As New FrameStandIn.CFrame()
         Dim lInitialized As Boolean

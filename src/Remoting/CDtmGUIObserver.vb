@@ -128,7 +128,9 @@ Namespace Remoting
 					If aEventParameter Is Nothing Then
 						' A communication in progress event without a parameter clears the counter
 						' outright, however many starts were counted.
-						m_CommunicationInProgressStateCounter = 0
+						SyncLock m_CounterLock
+							m_CommunicationInProgressStateCounter = 0
+						End SyncLock
 					End If
 			End Select
 		End Sub

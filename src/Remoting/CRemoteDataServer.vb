@@ -492,10 +492,10 @@ Namespace Remoting
         End Function
 
         ''' <summary>
-        ''' The parameter is passed on as received, whereas EditParameter converts it first.
+        ''' The parameter is converted as in EditParameter before it reaches the mirror.
         ''' </summary>
         Public Function DoParameterAction(ByVal astrGuiId As String, ByVal aParameter As IGUIParameter) As Boolean Implements IGUIMirror.DoParameterAction
-            Return m_Mirror.DoParameterAction(astrGuiId, aParameter)
+            Return m_Mirror.DoParameterAction(astrGuiId, CRemoteParameter.GetProxyInterface(aParameter))
         End Function
 
         Public ReadOnly Property Environment() As IGUIAppEnvironment Implements IGUIMirror.Environment
@@ -558,7 +558,7 @@ Namespace Remoting
 
         Public Function EditParameter(ByVal astrInvokeId As String, ByVal aParameter As IGUIParameter, ByVal aValue As String) As Boolean Implements IGUIMirror.EditParameter
             ' The parameter is converted through CRemoteParameter.GetProxyInterface before it
-            ' reaches the mirror. DoParameterAction does no such conversion.
+            ' reaches the mirror, as in DoParameterAction.
             Dim lParameter As IGUIParameter = CRemoteParameter.GetProxyInterface(aParameter)
             Return m_Mirror.EditParameter(astrInvokeId, lParameter, aValue)
         End Function

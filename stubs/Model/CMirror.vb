@@ -615,17 +615,16 @@ Namespace MIDETRA.DTM.Model.DataServer
         End Function
 
         ''' <summary>
-        ''' Stops the client's cyclic job (a read that runs still ends). As its caller
-        ''' (IGUIMirror.CyclicRefreshGroupParameter) reads it, the result tells of a failure: False
-        ''' once a running job is stopped, True when the client has none to stop.
+        ''' Stops the client's cyclic job (a read that runs still ends): True once a running job
+        ''' is stopped, False when the client has none to stop.
         ''' </summary>
         Public Function StopReadGroupCyclic(ByVal astrClient As String, ByVal abNotify As Boolean) As Boolean
             Dim lJob As CTransGroup.CJob = Nothing
-            If Not m_Jobs.TryGetValue(astrClient, lJob) Then Return True
+            If Not m_Jobs.TryGetValue(astrClient, lJob) Then Return False
             m_Jobs.Remove(astrClient)
             lJob.m_bStopped = True
             If lJob.m_Timer IsNot Nothing Then lJob.m_Timer.Dispose()
-            Return False
+            Return True
         End Function
 
         ''' <summary>
