@@ -193,6 +193,7 @@ Public Class CDtmDataModel
             End If
 
             Dim dataServer As CDtmServer = GetDataServer(CProcessTransServer.MainServerId)
+            If dataServer Is Nothing Then Return
 
             Dim aPar As IRTParameter = dataServer.GetParameter(strDeviceDataName)
 

@@ -180,10 +180,9 @@ Public Class CDtmParameter
 				aValue = .ReadAttribute(lstrXmlAttrName, lVariableNode)
 
         If (lstrXmlNodeName = "fdt:TimeData") Then
-          ' Parsed with the current culture, then re-emitted in the RFC1123 pattern with the
-          ' invariant culture. The write side parses with the invariant culture and converts to
-          ' UTC first.
-          Dim globalScopeTagStartDate As DateTime = DateTime.Parse(aValue)
+          ' Parsed with the invariant culture and kept in UTC, as the write side wrote it, then
+          ' re-emitted in the RFC1123 pattern (GMT) with the invariant culture.
+          Dim globalScopeTagStartDate As DateTime = DateTime.Parse(aValue, CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal)
           aValue = globalScopeTagStartDate.ToString(DateTimeFormatInfo.CurrentInfo.RFC1123Pattern, CultureInfo.InvariantCulture)
         End If
 

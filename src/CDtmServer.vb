@@ -554,9 +554,10 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 	End Function
 
 	''' <summary>
-	''' Finishes for ids without a registered group are ignored. Otherwise the group is always
-	''' removed, cleared and the GUI reset in Finally, even if evaluation throws. A message is
-	''' shown only for FailedMaxRetryCount.
+	''' Finishes for ids without a registered group are ignored. Otherwise the group is removed
+	''' before its end is told, so a new run under the same id gets a group of its own; it is
+	''' cleared and the GUI reset in Finally, even if evaluation throws. A message is shown only
+	''' for FailedMaxRetryCount.
 	''' </summary>
 	Private Sub OnTransGroupFinished(ByVal aInvokeId As String, ByVal aAsyncCommandList As CAsyncCommandList)
 		Dim strInvokeId As String = aAsyncCommandList.ServerInvokeId
@@ -564,6 +565,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 		If Not m_TransGroups.Contains(aInvokeId) Then Exit Sub
 
 		Dim tg As CRTTransactionGroup = CType(m_TransGroups(aInvokeId), CRTTransactionGroup)
+		m_TransGroups.Remove(aInvokeId)
 
 		Try
 			'Check result of transactionGroup
@@ -576,7 +578,6 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 				String.Format("Communication task with {0} commands is processed and will be commited to data model.", aAsyncCommandList.Count), ITracer.RTSeverity.Normal)
 			ExecuteCompleted(aAsyncCommandList, tr)
 		Finally
-			m_TransGroups.Remove(aInvokeId)
 			tg.Clear()
 			ResetGuiCommInProgress()
 		End Try
@@ -778,14 +779,14 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
        End Function
 
 	''' <summary>
-	''' A client transaction is removed here and its client notified. bOk is False only for a
-	''' cancel during the parameters phase, and True for every other end state.
+	''' A client transaction is removed here and its client notified. bOk is False for a transfer
+	''' that finished with an error and for a cancel during the parameters phase.
 	''' </summary>
 	Protected Overrides Function IDeviceProvider_OnTransactionDone(ByVal aProgress As CCommunicationProgress) As Boolean
 		Dim bResult As Boolean = MyBase.IDeviceProvider_OnTransactionDone(aProgress)
 		With RtContext.DtmInterface.InQueue
 			If m_ClientTransactions.ContainsKey(aProgress.InvokeId) Then
-                   Dim bOk As Boolean = Not (aProgress.State = CCommunicationProgress.eState.Canceled AndAlso aProgress.Phase = CCommunicationProgress.ePhase.parameters)
+                   Dim bOk As Boolean = Not (aProgress.State = CCommunicationProgress.eState.FinishedWithError OrElse (aProgress.State = CCommunicationProgress.eState.Canceled AndAlso aProgress.Phase = CCommunicationProgress.ePhase.parameters))
                    Dim crt As CClientTransaction = CType(m_ClientTransactions(aProgress.InvokeId), CClientTransaction)
                    m_ClientTransactions.Remove(aProgress.InvokeId)
                    .AsyncInvoke(crt.Client, "OnProcessFinished", aProgress.InvokeId, bOk)

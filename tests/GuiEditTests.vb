@@ -298,6 +298,54 @@ Public Class GuiEditTests
         Assert.Single(Events(lObserver, IGUIObserver.GuiManEventType.CancleReadWriteParameter))
     End Sub
 
+    ''' <summary>
+    ''' A GUI "G1" that reads group 2 once more as soon as it hears its first read is done.
+    ''' </summary>
+    Private Class CReadAgainGui
+        Inherits MarshalByRefObject
+        Implements IGUIObserver
+
+        Public Mirror As IGUIMirror
+        Public ReadOnly Done As New List(Of Object)
+
+        Public Function GUIEvent(ByVal aEvent As IGUIObserver.GuiManEventType, Optional ByVal aEventParameter As Object = Nothing) As Boolean Implements IGUIObserver.GUIEvent
+            If aEvent = IGUIObserver.GuiManEventType.DoneReadGroupParameter Then
+                Done.Add(aEventParameter)
+                If Done.Count = 1 Then Mirror.ReadGroupParameter("G1", "2", String.Empty, False)
+            End If
+            Return True
+        End Function
+
+        Public ReadOnly Property InvokeId As String Implements IGUIObserver.InvokeId
+            Get
+                Return "G1"
+            End Get
+        End Property
+
+        Public ReadOnly Property FunctionId As String Implements IGUIObserver.FunctionId
+            Get
+                Return "2"
+            End Get
+        End Property
+
+        Public Function Release() As Integer Implements IGUIObserver.Release
+            Return 0
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub ReadGroupParameter_StartedAgainWhenTheGuiHearsTheEnd_RunsToItsOwnEnd()
+        Dim lChannel As FrameStandIn.CParentCommunication = Online()
+        Dim lGui As New CReadAgainGui With {.Mirror = CType(Server.DtmMirror, IGUIMirror)}
+        m_Dtm.DataServer.RegisterGuiObserver(CType(0, IGUIObserver.eControlingContext), lGui)
+
+        Assert.True(lGui.Mirror.ReadGroupParameter("G1", "2", String.Empty, False))
+        lChannel.Deliver()
+
+        Assert.Equal(2, lGui.Done.Count)
+        Assert.False(m_Context.Communicator.CommunicationIsBusy)
+    End Sub
+
     <Fact>
     Public Sub ReadGroupParameter_WithChildren_ReadsThem_CancelStopsOnlyARunningOne()
         Dim lChannel As FrameStandIn.CParentCommunication = Online()

@@ -110,6 +110,15 @@ Public Class ReadWriteTests
     End Sub
 
     <Fact>
+    Public Sub Read_TheDeviceAnswersAnError_EndsTheRunNotOk()
+        m_Device.FailStatus = 16
+        Assert.True(m_Context.DataModel.TriggerReadWrite("R1", m_Context.DataModel.GetParameterList(New String() {"UPPER_RANGE"}), False, String.Empty, m_Progress))
+        m_Channel.Deliver()
+
+        Assert.Equal("Finished R1 False", m_Progress.Calls.Last())
+    End Sub
+
+    <Fact>
     Public Sub ReadDeviceStatus_UpdatesTheStatusOnly()
         m_Device.Values("_MAIN.FDT_DEVICE_STATUS") = CByte(4)
         m_Device.Values("_PARAMETER.PV") = 12.25F
