@@ -47,7 +47,6 @@ Public Class CDtmCommandList
 			Exit Sub
 		End If
 
-
 		Dim lTransIdList As ICS.Libraries.ProcessModel.CProcessTransIdList
 		lTransIdList = aCommandList.TransIdList
 		pCommList = aCommandList

@@ -302,34 +302,20 @@ Public Class GuiEditTests
     ''' A GUI "G1" that reads group 2 once more as soon as it hears its first read is done.
     ''' </summary>
     Private Class CReadAgainGui
-        Inherits MarshalByRefObject
-        Implements IGUIObserver
+        Inherits GuiStandIn.CGuiObserver
 
         Public Mirror As IGUIMirror
-        Public ReadOnly Done As New List(Of Object)
 
-        Public Function GUIEvent(ByVal aEvent As IGUIObserver.GuiManEventType, Optional ByVal aEventParameter As Object = Nothing) As Boolean Implements IGUIObserver.GUIEvent
-            If aEvent = IGUIObserver.GuiManEventType.DoneReadGroupParameter Then
-                Done.Add(aEventParameter)
-                If Done.Count = 1 Then Mirror.ReadGroupParameter("G1", "2", String.Empty, False)
+        Public Sub New()
+            MyBase.New("G1", "2")
+        End Sub
+
+        Public Overrides Function GUIEvent(ByVal aEvent As IGUIObserver.GuiManEventType, Optional ByVal aEventParameter As Object = Nothing) As Boolean
+            MyBase.GUIEvent(aEvent, aEventParameter)
+            If GuiEditTests.Events(Me, IGUIObserver.GuiManEventType.DoneReadGroupParameter).Length = 1 AndAlso aEvent = IGUIObserver.GuiManEventType.DoneReadGroupParameter Then
+                Mirror.ReadGroupParameter("G1", "2", String.Empty, False)
             End If
             Return True
-        End Function
-
-        Public ReadOnly Property InvokeId As String Implements IGUIObserver.InvokeId
-            Get
-                Return "G1"
-            End Get
-        End Property
-
-        Public ReadOnly Property FunctionId As String Implements IGUIObserver.FunctionId
-            Get
-                Return "2"
-            End Get
-        End Property
-
-        Public Function Release() As Integer Implements IGUIObserver.Release
-            Return 0
         End Function
     End Class
 
@@ -342,7 +328,7 @@ Public Class GuiEditTests
         Assert.True(lGui.Mirror.ReadGroupParameter("G1", "2", String.Empty, False))
         lChannel.Deliver()
 
-        Assert.Equal(2, lGui.Done.Count)
+        Assert.Equal(2, Events(lGui, IGUIObserver.GuiManEventType.DoneReadGroupParameter).Length)
         Assert.False(m_Context.Communicator.CommunicationIsBusy)
     End Sub
 

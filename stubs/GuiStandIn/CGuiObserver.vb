@@ -21,7 +21,7 @@ Namespace GuiStandIn
         ''' <summary>
         ''' Keeps the event; the GUI takes every event (True).
         ''' </summary>
-        Public Function GUIEvent(ByVal aEvent As MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver.GuiManEventType, Optional ByVal aEventParameter As Object = Nothing) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver.GUIEvent
+        Public Overridable Function GUIEvent(ByVal aEvent As MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver.GuiManEventType, Optional ByVal aEventParameter As Object = Nothing) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver.GUIEvent
             Events.Add(New KeyValuePair(Of MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver.GuiManEventType, Object)(aEvent, aEventParameter))
             Return True
         End Function
