@@ -170,7 +170,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
                Else
                    'Image not found
                    Dim msg As String
-                   msg = String.Format(CStr(GetLanguageText("GuiIdMsgNoImagePath")), aKey, aTable)
+                   msg = String.Format(GetLanguageText("GuiIdMsgNoImagePath"), aKey, aTable)
                    m_DtmServerContext.LogErrorMessage(msg)
 			End If
 		Catch ex As Exception
@@ -188,7 +188,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 			Else
 				'Image not found
 				Dim msg As String
-				msg = String.Format(CStr(GetLanguageText("GuiIdMsgNoImagePath")), aKey, aTable)
+				msg = String.Format(GetLanguageText("GuiIdMsgNoImagePath"), aKey, aTable)
                    m_DtmServerContext.LogErrorMessage(msg)
 			End If
 		Catch ex As Exception
@@ -242,18 +242,18 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 	''' </summary>
 	Private Sub ShowCommErrorMessage(ByVal aOrder As COrder)
 		Dim bWithValidate As Boolean = aOrder.ValidateType <> COrder.eValidateType.None
-		Dim strCommErrMsg As String = String.Empty
+		Dim strCommErrMsgKey As String = String.Empty
 		If bWithValidate Then
-			strCommErrMsg = "comm_err_at_device_validation"
+			strCommErrMsgKey = "comm_err_at_device_validation"
 		Else
 			If aOrder.IsRead Then
-				strCommErrMsg = "comm_err_at_param_upload"
+				strCommErrMsgKey = "comm_err_at_param_upload"
 			Else
-				strCommErrMsg = "comm_err_at_param_download"
+				strCommErrMsgKey = "comm_err_at_param_download"
 			End If
 		End If
 		Dim strCommErrMsgText As String
-		strCommErrMsgText = m_DtmServerContext.GetRuntimeDictionaryMessage(strCommErrMsg)
+		strCommErrMsgText = m_DtmServerContext.GetRuntimeDictionaryMessage(strCommErrMsgKey)
            Dim wp As IWorkProgress = aOrder.Progress
            ' The message goes to the order's progress at 100 percent in every case. The message
            ' box appears only when the container's error mode is MessageBox.
@@ -277,7 +277,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 			If tModelbase Is Nothing OrElse Not tModelbase.IsOpen Then
 				Return Nothing
 			End If
-			Dim CommonTable As CTrovisTable = CType(tModelbase.ModelDatabase.GetCommonTable(aTableName), CTrovisTable)
+			Dim CommonTable As CTrovisTable = tModelbase.ModelDatabase.GetCommonTable(aTableName)
 
 			If CommonTable IsNot Nothing Then
                    Dim dtmTable As New CDtmTable(CommonTable)
@@ -341,7 +341,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 			Dim tIconList As New CTrovisIconTable
 
 			' AndAlso skips Open when the name is empty.
-			If (IconListName <> String.Empty) AndAlso (CType(tIconList, CTrovisTable).Open(tModelbase.ModelDatabase, IconListName)) Then
+			If (IconListName <> String.Empty) AndAlso (tIconList.Open(tModelbase.ModelDatabase, IconListName)) Then
 				Dim i As Integer
 				Dim iconName As String
 				For i = 0 To tIconList.RowCount - 1
@@ -533,7 +533,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
                If trgr = CRTTransactionGroup.RTTransactionGroupStatus.RTGroupOk Then
                    'NOSUBSERVER private function handling
                    'Update GUI only when it´s not a private function call
-                   trgr = tg.ExecuteRequests(Me, aCommandList, True, True, (Not Me.IsSubserver Or bIsOnlineFct), False, strAuditTrailText)
+                   trgr = tg.ExecuteRequests(Me, aCommandList, True, True, (Not Me.IsSubServer Or bIsOnlineFct), False, strAuditTrailText)
                End If
 
                If trgr = CRTTransactionGroup.RTTransactionGroupStatus.RTGroupOk Then
@@ -560,8 +560,6 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 	''' for FailedMaxRetryCount.
 	''' </summary>
 	Private Sub OnTransGroupFinished(ByVal aInvokeId As String, ByVal aAsyncCommandList As CAsyncCommandList)
-		Dim strInvokeId As String = aAsyncCommandList.ServerInvokeId
-		Dim strTagID As String = aAsyncCommandList.ClientInvokeId
 		If Not m_TransGroups.Contains(aInvokeId) Then Exit Sub
 
 		Dim tg As CRTTransactionGroup = CType(m_TransGroups(aInvokeId), CRTTransactionGroup)
@@ -628,9 +626,8 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
            End If
 
            'Some commands can´t be assigned to an category 
-           Dim strUnassignesStatusText As String = DtmMirror.GetDictonaryText(CCommErrorTable.GetCommErrorKey(101))
-           Dim cstUnassignedStatus As CCommandStatus = New CCommErrorCommandStatus(101, strUnassignesStatusText)
-           aAsyncCommandList.SetUnassignedStatus(cstUnassignedStatus)
+           Dim strUnassignedStatusText As String = DtmMirror.GetDictonaryText(CCommErrorTable.GetCommErrorKey(101))
+           aAsyncCommandList.SetUnassignedStatus(New CCommErrorCommandStatus(101, strUnassignedStatusText))
 
            Dim Order As COrder = aAsyncCommandList.Order
 
@@ -684,7 +681,6 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 			End If
 		Catch ex As Exception
 			m_DtmServerContext.Tracer.ReportException(ex)
-			Exit Try
 		Finally
 			m_DtmServerContext.Tracer.LeaveMethod(bResult)
 		End Try
@@ -707,7 +703,6 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 			End If
 		Catch ex As Exception
 			m_DtmServerContext.Tracer.ReportException(ex)
-			Exit Try
 		Finally
 			m_DtmServerContext.Tracer.LeaveMethod(bResult)
 		End Try
@@ -817,7 +812,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
            DtmMirr.SuppressValidation = CBool(aConfigFile.GetConfigValue("Model.SuppressValidation", False))
            Dim aServers As CProcessTransServer() = Me.GetSubServers
            Dim i As Integer
-           Dim serv As CdtmServer
+           Dim serv As CDtmServer
 
            For i = 0 To aServers.Length - 1
                serv = CType(aServers(i), CDtmServer)
@@ -830,20 +825,20 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 	End Function
 
 	Public Sub ReadFromPropBag(ByVal aPropBag As CRTPropertyBag)
-		Dim aDataModel As CDtmMirror = DtmMirror
-		If aDataModel Is Nothing Then
+		Dim DtmMirr As CDtmMirror = DtmMirror
+		If DtmMirr Is Nothing Then
 			Exit Sub
 		End If
-		aDataModel.ReadFromPropBag(aPropBag)
+		DtmMirr.ReadFromPropBag(aPropBag)
 		InstanceDataSetLoaded = True
 	End Sub
 
 	Public Sub WriteToPropBag(ByVal aPropBag As CRTPropertyBag)
-		Dim aDataModel As CDtmMirror = DtmMirror
-		If aDataModel Is Nothing Then
+		Dim DtmMirr As CDtmMirror = DtmMirror
+		If DtmMirr Is Nothing Then
 			Exit Sub
 		End If
-		aDataModel.WriteToPropBag(aPropBag)
+		DtmMirr.WriteToPropBag(aPropBag)
 		'Remove loading of values from device. Because databinding loaded values into parametermirror
 		'and the lockstate would be overwritten. if device values were loaded use ram values.
 		ParameterLoadedFromDevice = False
@@ -910,7 +905,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 			If tModelbase Is Nothing OrElse Not tModelbase.IsOpen Then
 				Return Nothing
 			End If
-               Dim tModelDatabase As CTrovisModelDatabase = CType(tModelbase.ModelDatabase, CTrovisModelDatabase)
+               Dim tModelDatabase As CTrovisModelDatabase = tModelbase.ModelDatabase
                Return tModelDatabase.CreateSpecificDictionary(CDictionaryDesc.LCIDToThreeLetterISO(anLCID))
 		End SyncLock
 
@@ -963,7 +958,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
                End If
 
 			Dim strResult As String = String.Empty
-			Dim tModelDatabase As CTrovisModelDatabase = CType(tModelbase.ModelDatabase, CTrovisModelDatabase)
+			Dim tModelDatabase As CTrovisModelDatabase = tModelbase.ModelDatabase
                Dim veTable As CTrovisVersionTable = tModelDatabase.Database.GetThisVersionTable
 
                If veTable Is Nothing Then Return String.Empty
@@ -980,10 +975,9 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
        ''' mirror's environment, a CDtmAppEnvironment.
        ''' </summary>
        Public Function DoSaveRequest(ByVal aRequestedBy As AutoSaveRequestLevels) As Boolean
-           Dim dtmConifg As CDtmAppEnvironment = CType(DtmMirror.Environment, CDtmAppEnvironment)
-           If dtmConifg IsNot Nothing Then
-               Dim eAutoSaveRequest As AutoSaveRequestLevels = AutoSaveRequestLevels.None
-               eAutoSaveRequest = CInt(dtmConifg.GetConfigValue("FDT.AutoSaveRequest", AutoSaveRequestLevels.None))
+           Dim dtmConfig As CDtmAppEnvironment = CType(DtmMirror.Environment, CDtmAppEnvironment)
+           If dtmConfig IsNot Nothing Then
+               Dim eAutoSaveRequest As AutoSaveRequestLevels = CInt(dtmConfig.GetConfigValue("FDT.AutoSaveRequest", AutoSaveRequestLevels.None))
 
 
                If (eAutoSaveRequest And aRequestedBy) = AutoSaveRequestLevels.None Then
@@ -1083,9 +1077,8 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
            Dim crt As CClientTransaction = New CClientTransaction(aInvokeId, listener)
            m_ClientTransactions.Add(aInvokeId, crt)
 
-           Dim smr As CMirror = CType(Me.Mirror, CMirror)
            'Synchronizing and Reading Online-States in devices
-           Dim bOk As Boolean = smr.DoOnlineDiagnosis(aInvokeId)
+           Dim bOk As Boolean = CType(Me.Mirror, CMirror).DoOnlineDiagnosis(aInvokeId)
            If Not bOk Then
                m_ClientTransactions.Remove(aInvokeId)
            End If
@@ -1109,8 +1102,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
            m_ClientTransactions.Add(aInvokeId, crt)
 
            'Convert parameter array to processTagList
-           Dim selCond As CProcessSelectFromNames = New CProcessSelectFromNames(aParameters)
-           Dim ptl As CProcessTagList = DtmMirror.SelectParameters(selCond)
+           Dim ptl As CProcessTagList = DtmMirror.SelectParameters(New CProcessSelectFromNames(aParameters))
 
            Dim bOk As Boolean = False
            If abWrite Then
@@ -1197,11 +1189,11 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 		m_DtmServerContext.Tracer.EnterMethod(MethodBase.GetCurrentMethod, aInvokeId, aExtraData)
 		Try
 			'Call returning from TransactionGroup
-			Dim aOrder As CAsyncCommandList = CType(aExtraData, CAsyncCommandList)
-               If aOrder.IsComplete Then
-                   OnOnlineParametersFinished(aInvokeId, aOrder)
+			Dim aCommandList As CAsyncCommandList = CType(aExtraData, CAsyncCommandList)
+               If aCommandList.IsComplete Then
+                   OnOnlineParametersFinished(aInvokeId, aCommandList)
                Else
-                   OnTransGroupFinished(aInvokeId, aOrder)
+                   OnTransGroupFinished(aInvokeId, aCommandList)
                End If
 		Catch ex As Exception
 			m_DtmServerContext.Tracer.ReportException(ex)
@@ -1294,8 +1286,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 		End If
 
 		'get the subserver object
-		Dim subSrv As CDtmServer = CType(GetSubServer(sid), CDtmServer)
-		Return subSrv
+		Return CType(GetSubServer(sid), CDtmServer)
 
 	End Function
 
@@ -1304,15 +1295,13 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 	''' returns True.
 	''' </summary>
 	Private Function IGUIDataServer_RegisterGuiObserver(ByVal anContext As IGUIObserver.eControlingContext, ByVal aGuiObserver As IGUIObserver) As Boolean Implements IGUIDataServer.RegisterGuiObserver
-           Dim aTrigger As CDtmTrigger = New CDtmTrigger(aGuiObserver)
-		RegisterGlobalUpdate(anContext, aTrigger)
+           RegisterGlobalUpdate(anContext, New CDtmTrigger(aGuiObserver))
            If anContext = IGUIObserver.eControlingContext.bcEmu Then Return True
            Return m_GuiObserver.Register(aGuiObserver)
        End Function
 
 	Private Function IGUIDataServer_DeregisterGuiObserver(ByVal anContext As IGUIObserver.eControlingContext, ByVal aGuiObserver As IGUIObserver) As Boolean Implements IGUIDataServer.DeregisterGuiObserver
-           Dim aTrigger As CDtmTrigger = New CDtmTrigger(aGuiObserver)
-		DeregisterGlobalUpdate(anContext, aTrigger)
+           DeregisterGlobalUpdate(anContext, New CDtmTrigger(aGuiObserver))
            If anContext = IGUIObserver.eControlingContext.bcEmu Then Return True
            Return m_GuiObserver.Deregister(aGuiObserver)
        End Function
@@ -1375,9 +1364,9 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
                        End If
                    Next
                End If
-               Dim SuppressValidation As Boolean = CBool(DtmMirror.Environment.GetConfigValue("GUI.ShowInvisibleParameter", False))
+               Dim bShowInvisibleParameter As Boolean = CBool(DtmMirror.Environment.GetConfigValue("GUI.ShowInvisibleParameter", False))
 
-               Return New CGUIApplicationData(IconList, SuppressValidation)
+               Return New CGUIApplicationData(IconList, bShowInvisibleParameter)
 
            End Get
        End Property
@@ -1464,7 +1453,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
            RtContext.FDTContainer.OnApplicationClosed(astrInvokeId)
            'we do not need any event. Sets application state to "e.Cancel = False"
 
-           Return (Not abIsDeviceDataSource) OrElse True
+           Return True
        End Function
 
 	Private Function IGUIDataServer_DoSaveRequest() As Boolean Implements IGUIDataServer.DoSaveRequest
@@ -1481,7 +1470,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
        ''' "12:3", and the information is released.
        ''' </summary>
        Private Sub CheckGuiFunctionCountAndSelectSubNode(ByVal aFuncCall As CDtmFunctionCall, ByVal aOldGuiCount As Integer)
-           If m_GuiObserver Is Nothing OrElse aFuncCall Is Nothing OrElse aFuncCall.NodeId = -1 Then
+           If m_GuiObserver Is Nothing OrElse aFuncCall Is Nothing OrElse aFuncCall.NodeId = CDtmFunctionCall.CEmptyNode Then
                Exit Sub
            End If
 
@@ -1516,7 +1505,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
                m_DtmServerContext.Tracer.ReportMessage(String.Format("Invalid functionId: '{0,1}'. The functionId could not be converted to an integer!", aFunctionId), ITracer.RTSeverity.Error)
                Return False
            End If
-		nNodeId = -1
+		nNodeId = CDtmFunctionCall.CEmptyNode
 		If (aNodeId <> String.Empty) AndAlso Not Integer.TryParse(aNodeId, nNodeId) Then
 			'invalid nodeid
                m_DtmServerContext.Tracer.ReportMessage(String.Format("Invalid nodeId: '{0,1}'. The nodeId could not be converted to an integer!", aNodeId), ITracer.RTSeverity.Error)
@@ -1532,7 +1521,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
 
            ' The function call information is released at once only when the container refuses
            ' the request.
-           Dim bOK As Boolean = RtContext.FDTContainer.OpenActiveXControlRequest(RtContext.SystemTag, aFUncCall.CreateXML(RtContext))
+           Dim bOK As Boolean = RtContext.FDTContainer.OpenActiveXControlRequest(RtContext.SystemTag, aFuncCall.CreateXML(RtContext))
            'Release Memory which should only be stored over the transaction when the Private function only has two return parameters 
            'error- and statuscode or the Activex control started successfully.
            If Not bOK Then
@@ -1546,7 +1535,7 @@ Imports MIDETRA.DTM.DeviceDTM.Business.Remoting
                ' With at least one GUI already open for the function, the result is True even if
                ' the request was refused. The sub-node check is queued only when a node id was
                ' given.
-               If aFuncCall.NodeId <> -1 Then
+               If aFuncCall.NodeId <> CDtmFunctionCall.CEmptyNode Then
                    'force that the second activity is also selected at the current node after the gui
                    'was reinitialization.
                    With RtContext.DtmInterface.InQueue
