@@ -248,7 +248,7 @@ Public MustInherit Class CDtmCommand
 
 #Region "stream r/w functionality"
 
-    Private Function GetResponsedParameter(ByVal aCommandPar As CCommandParameter) As CCommandParameter
+    Private Function GetSuspendedResponseParameter(ByVal aCommandPar As CCommandParameter) As CCommandParameter
         Dim nIdx1, nIdx2 As Integer
         Dim pCurCmd As CCommand
         Dim pCurResp As CCommandParameter
@@ -297,7 +297,7 @@ Public MustInherit Class CDtmCommand
                 If pParValue Is CProcessValue.Empty Then
                     commandPar.ConversionError = CCommandParameter.ConvertErrorType.ParValueEmpty
                     If commandPar.IsConstant Then
-                        m_RtContext.Tracer.ReportMessage(String.Format("Value of constant is empty, can not be written."), ITracer.RTSeverity.Error)
+                        m_RtContext.Tracer.ReportMessage("Value of constant is empty, can not be written.", ITracer.RTSeverity.Error)
                     Else
                         m_RtContext.Tracer.ReportMessage(String.Format("Value of parameter '{0}' is empty, can not be written.", commandPar.ServerKey), ITracer.RTSeverity.Error)
                     End If
@@ -307,7 +307,7 @@ Public MustInherit Class CDtmCommand
             Catch exc As Exception
                 commandPar.ConversionError = CCommandParameter.ConvertErrorType.ReadAccessParValueFailed
                 If commandPar.IsConstant Then
-                    m_RtContext.Tracer.ReportMessage(String.Format("Accessing to constant failed."), ITracer.RTSeverity.Error)
+                    m_RtContext.Tracer.ReportMessage("Accessing to constant failed.", ITracer.RTSeverity.Error)
                 Else
                     m_RtContext.Tracer.ReportMessage(String.Format("Accessing to value of parameter '{0}' failed.", commandPar.ServerKey), ITracer.RTSeverity.Error)
                 End If
@@ -325,14 +325,14 @@ Public MustInherit Class CDtmCommand
 
                     Case CCommandDataType.eDataType.eBit
                         Dim nIdx As Integer = 0
-                        Dim nBitPos As Long = 0
+                        Dim nBitValue As Long = 0
 
-                        nBitPos = Convert.ToInt64(pParValue)
+                        nBitValue = Convert.ToInt64(pParValue)
 
                         ' A bit field of BitSizeOf bits accepts 0 to 2^BitSizeOf - 1. For
                         ' example, 3 bits accept 0..7, and 8 is rejected before anything is
                         ' written.
-                        If nBitPos >= 2 ^ .BitSizeOf Then
+                        If nBitValue >= 2 ^ .BitSizeOf Then
                             commandPar.ConversionError = CCommandParameter.ConvertErrorType.ValueNotIntegerType
                             Return False
                         End If
@@ -344,7 +344,7 @@ Public MustInherit Class CDtmCommand
                             ' 3-bit field at position 0 fills bits 0..2 and leaves position 3.
                             ' A following 2-bit field then fills bits 3..4 and leaves position
                             ' 5. A byte is only written out when a field spills past bit 7.
-                            m_nCurBits = CByte(m_nCurBits Or ((nBitPos >> nIdx) << m_nCurBitsPos) And &HFF)
+                            m_nCurBits = CByte(m_nCurBits Or ((nBitValue >> nIdx) << m_nCurBitsPos) And &HFF)
                             nIdx += 8 - m_nCurBitsPos
                             If .BitSizeOf <= nIdx Then
                                 m_nCurBitsPos = 8 - (nIdx - .BitSizeOf)
@@ -405,12 +405,12 @@ Public MustInherit Class CDtmCommand
                         ' Fixed length pads to SizeOf. Both variable-length forms truncate.
                         ' The trailing form uses a space as fill character, the others use
                         ' NUL.
-                        Dim bPadd As Boolean = (.StringAttr = CCommandDataType.eStringAttr.eFixedLen)
+                        Dim bPad As Boolean = (.StringAttr = CCommandDataType.eStringAttr.eFixedLen)
                         Dim bTruncate As Boolean = (.StringAttr = CCommandDataType.eStringAttr.eVarLenTillZeroChar)
                         Dim bTrim As Boolean = (.StringAttr = CCommandDataType.eStringAttr.eVarLenTrailingLZ)
 
                         If Not writeStream.WriteString(Convert.ToString(pParValue), _
-                                                       TransformEncodingType(.Encoding), .SizeOf, bPadd, bTruncate Or bTrim, CChar(IIf(bTrim, " ", vbNullChar)), True) Then
+                                                       TransformEncodingType(.Encoding), .SizeOf, bPad, bTruncate Or bTrim, CChar(IIf(bTrim, " ", vbNullChar)), True) Then
                             commandPar.ConversionError = CCommandParameter.ConvertErrorType.StringLargerThanMaxSize
                             Return False
                         End If
@@ -479,7 +479,7 @@ Public MustInherit Class CDtmCommand
 
                         Case CCommandDataType.eDataType.eBit
                             Dim nIdx As Integer = 0
-                            Dim nBitPos As Long = 0
+                            Dim nBitValue As Long = 0
 
                             Do
                                 If m_nCurBitsPos = 0 Then m_nCurBits = readStream.ReadUI1(False)
@@ -488,7 +488,7 @@ Public MustInherit Class CDtmCommand
                                 ' example, byte 10110101 read as a 3-bit field and then a
                                 ' 2-bit field yields 101 (5) and then 10 (2). A new byte is
                                 ' read only when m_nCurBitsPos is back at 0.
-                                nBitPos = nBitPos Or (((m_nCurBits >> m_nCurBitsPos) << nIdx) And (2 ^ .BitSizeOf) - 1)
+                                nBitValue = nBitValue Or (((m_nCurBits >> m_nCurBitsPos) << nIdx) And (2 ^ .BitSizeOf) - 1)
                                 nIdx += 8 - m_nCurBitsPos
                                 If .BitSizeOf <= nIdx Then
                                     m_nCurBitsPos = 8 - (nIdx - .BitSizeOf)
@@ -498,7 +498,7 @@ Public MustInherit Class CDtmCommand
                                 m_nCurBits = 0
                             Loop
 
-                            pParValue = nBitPos
+                            pParValue = nBitValue
 
                             ' After the last bit field of a group the leftover bits of the
                             ' current byte are dropped, so the next response value is read
@@ -546,11 +546,11 @@ Public MustInherit Class CDtmCommand
                             pParValue = pDate.ToString(DateTimeFormatInfo.CurrentInfo.RFC1123Pattern, CultureInfo.InvariantCulture)
 
                         Case CCommandDataType.eDataType.eString
-                            Dim bPadd As Boolean = (.StringAttr = CCommandDataType.eStringAttr.eFixedLen)
+                            Dim bPad As Boolean = (.StringAttr = CCommandDataType.eStringAttr.eFixedLen)
                             Dim bTruncate As Boolean = (.StringAttr = CCommandDataType.eStringAttr.eVarLenTillZeroChar)
                             Dim bTrim As Boolean = (.StringAttr = CCommandDataType.eStringAttr.eVarLenTrailingLZ)
 
-                            pParValue = readStream.ReadString(TransformEncodingType(.Encoding), .SizeOf, bPadd Or bTruncate Or bTrim, _
+                            pParValue = readStream.ReadString(TransformEncodingType(.Encoding), .SizeOf, bPad Or bTruncate Or bTrim, _
                                                               CChar(IIf(bTrim, " ", vbNullChar)), True, True)
 
                         Case CCommandDataType.eDataType.eHexstring
@@ -597,13 +597,13 @@ Public MustInherit Class CDtmCommand
             Else
                 If commandPar.ConversionError = CCommandParameter.ConvertErrorType.ReceivedValueTooShort Then
                     If commandPar.IsConstant Then
-                        m_RtContext.Tracer.ReportMessage(String.Format("The device responded with too few bytes for a constant!"), ITracer.RTSeverity.Warning)
+                        m_RtContext.Tracer.ReportMessage("The device responded with too few bytes for a constant!", ITracer.RTSeverity.Warning)
                     Else
                         m_RtContext.Tracer.ReportMessage(String.Format("The device responded with too few bytes for parameter '{0}'!", commandPar.ServerKey), ITracer.RTSeverity.Warning)
                     End If
                 Else
                     If commandPar.IsConstant Then
-                        m_RtContext.Tracer.ReportMessage(String.Format("The device responded with an invalid value for a constant."), ITracer.RTSeverity.Error)
+                        m_RtContext.Tracer.ReportMessage("The device responded with an invalid value for a constant.", ITracer.RTSeverity.Error)
                     ElseIf commandPar.DataType.DeviceType = CCommandDataType.eDataType.eDateAndTime Then
                         m_RtContext.Tracer.ReportMessage(String.Format("The device responded with an invalid date for parameter '{0}'.", commandPar.ServerKey), ITracer.RTSeverity.Error)
                     Else
@@ -649,7 +649,7 @@ Public MustInherit Class CDtmCommand
             ' In case of downloading parameter value of a suspended command, the command parameter is gotten 
             ' from command response if possible
             If DownloadMode AndAlso pCommParSusp.NotRequested AndAlso Not pCommParSusp.IsConstant Then
-                pCommParSusp = GetResponsedParameter(pCommParSusp)
+                pCommParSusp = GetSuspendedResponseParameter(pCommParSusp)
 
                 pIsSuspended = True
 
@@ -703,7 +703,7 @@ Public MustInherit Class CDtmCommand
         Dim bByteNotAligned As Boolean
 
         ' Retry in case of busy response until retry count is reached
-        If CType(m_Command.ResponseCode, CProcessTagErrorCode).[Class] = CProcessTagErrorCode.eClass.eBusy Then
+        If m_Command.ResponseCode.[Class] = CProcessTagErrorCode.eClass.eBusy Then
             nBusyRetryCounter = nBusyRetryCounter + 1
             If nBusyRetryCounter <= BusyRetryCount Then
                 m_RtContext.Communicator.RepeatCurrentTransaction(BusyRetryDelay)
@@ -764,14 +764,12 @@ Public MustInherit Class CDtmCommand
     Protected Function GetDictonaryText(ByVal astrKey As String) As String
         ' CType throws InvalidCastException if the runtime context holds a data model of
         ' another type.
-        Dim oDtmModel As CDtmDataModel = CType(m_RtContext.DataModel, CDtmDataModel)
-        Return oDtmModel.GetDictonaryText(astrKey)
+        Return CType(m_RtContext.DataModel, CDtmDataModel).GetDictonaryText(astrKey)
     End Function
 
     ' Get text from dictionary for communication error code
     Protected Function GetCommErrorText(ByVal aCommErr As Integer) As String
-        Dim strErrKey As String = CCommErrorTable.GetCommErrorKey(aCommErr)
-        Return GetDictonaryText(strErrKey)
+        Return GetDictonaryText(CCommErrorTable.GetCommErrorKey(aCommErr))
     End Function
 
     ' Transform encoding information from parameter to byte stream coding type

@@ -261,9 +261,7 @@ Public Class CDtmDataModel
         ' trigger the operation.
         If Not TypeOf aParameterList Is CDtmParameterList Then Return False
 
-        Dim dtmParameterList As CDtmParameterList = CType(aParameterList, CDtmParameterList)
-
-        Return dtmParameterList.DtmServer.CancelReadWrite(aInvokeId)
+        Return CType(aParameterList, CDtmParameterList).DtmServer.CancelReadWrite(aInvokeId)
 
     End Function
 
@@ -273,9 +271,7 @@ Public Class CDtmDataModel
         ' Like TriggerReadWrite, foreign list types return False.
         If Not TypeOf aParameterList Is CDtmParameterList Then Return False
 
-        Dim dtmParameterList As CDtmParameterList = CType(aParameterList, CDtmParameterList)
-
-        Return dtmParameterList.DtmServer.ReadDeviceStatus(aInvokeId, aCallback)
+        Return CType(aParameterList, CDtmParameterList).DtmServer.ReadDeviceStatus(aInvokeId, aCallback)
 
     End Function
 
@@ -320,11 +316,9 @@ Public Class CDtmDataModel
 
         Dim dataServer As CDtmServer = GetDataServer(CProcessTransServer.MainServerId)
 
-        Dim selector As New CSelectConditionSet
-
         ' The returned Guid identifies the new sub server. It is the id to pass to
         ' GetDataServer or to the dataset overloads of GetParameterList.
-        Return dataServer.StartSubServer(selector)
+        Return dataServer.StartSubServer(New CSelectConditionSet)
 
     End Function
 
@@ -546,9 +540,7 @@ Public Class CDtmDataModel
     Public Function GetDictonaryText(ByVal astrKey As String) As String
         Dim dataServer As CDtmServer = GetDataServer(CProcessTransServer.MainServerId)
 
-        Dim serverMirror As CDtmMirror = dataServer.DtmMirror
-
-        Return serverMirror.GetDictonaryText(astrKey)
+        Return dataServer.DtmMirror.GetDictonaryText(astrKey)
     End Function
 
 #End Region

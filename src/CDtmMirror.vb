@@ -30,7 +30,7 @@ Public Class CDtmMirror
     ''' </summary>
     Private m_GuiPrintFunctionCall As New Hashtable
     Public Sub New(ByVal aServer As CDtmServer)
-        MyBase.New(DirectCast(aServer, Model.DataServer.CTransServer))
+        MyBase.New(aServer)
         m_Server = aServer
         m_DtmServerContext = aServer.DtmServerContext
     End Sub
@@ -39,7 +39,7 @@ Public Class CDtmMirror
     ''' context in the clone provider.
     ''' </summary>
     Protected Sub New(ByVal aMirror As CDtmMirror, ByVal aServer As CDtmServer, ByVal aProvider As ICloneProvider)
-        MyBase.New(aMirror, DirectCast(aServer, Model.DataServer.CTransServer), aProvider)
+        MyBase.New(aMirror, aServer, aProvider)
         m_Server = aServer
         m_DtmServerContext = aServer.DtmServerContext
         aProvider.Register(aMirror.m_DtmServerContext, m_DtmServerContext)
@@ -438,7 +438,7 @@ Public Class CDtmMirror
         Return GetRootGroupOfFunction(astrFuncId)
     End Function
 
-    Private Sub GUIMirrorReStoreRecording(ByVal astrInvokeId As String) Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIMirror.RestoreRecorded
+    Private Sub GUIMirrorRestoreRecorded(ByVal astrInvokeId As String) Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIMirror.RestoreRecorded
         ' Restores the values recorded for this invoke id.
         RestoreFromHistory(New CHistoryClient(astrInvokeId))
     End Sub
@@ -493,8 +493,7 @@ Public Class CDtmMirror
         ' Or is used instead of OrElse so that the group registration runs even when the
         ' controlling registration already succeeded. The result is true if either one
         ' succeeded.
-        Dim daReturn As Boolean = RegisterControling(CDtmParameter.eControlingContext.CxcontGui, astrGroupId, daTrigger)
-        Return daReturn Or Me.RegisterGroup(astrGroupId, astrAspect, daTrigger, abNotify)
+        Return RegisterControling(CDtmParameter.eControlingContext.CxcontGui, astrGroupId, daTrigger) Or Me.RegisterGroup(astrGroupId, astrAspect, daTrigger, abNotify)
     End Function
 
     Private Function GUIMirrorDeregisterGroup(ByVal astrGroupId As String, _
@@ -503,8 +502,7 @@ Public Class CDtmMirror
                                              ByVal abNotify As Boolean) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIMirror.DeregisterGroup
         Dim daTrigger As New CDtmTrigger(aTrigger)
         ' Or makes both deregistrations run regardless of the first result.
-        Dim daReturn As Boolean = DeregisterControling(CDtmParameter.eControlingContext.CxcontGui, astrGroupId, daTrigger)
-        Return daReturn Or Me.DeregisterGroup(astrGroupId, astrAspect, daTrigger, abNotify)
+        Return DeregisterControling(CDtmParameter.eControlingContext.CxcontGui, astrGroupId, daTrigger) Or Me.DeregisterGroup(astrGroupId, astrAspect, daTrigger, abNotify)
     End Function
 
     Private Function GUIMirrorReadGroupParameter(ByVal astrGuiId As String, _
@@ -553,7 +551,7 @@ Public Class CDtmMirror
             Return False
         End If
 
-        m_DtmServerContext.Tracer.ReportMessage("CDtmMirror.IGUIMirror_DoParameterAction: CMirror.WriteParameter was successful called", Global.MIDETRA.DTM.Global.Tracing.ITracer.RTSeverity.Normal)
+        m_DtmServerContext.Tracer.ReportMessage("CDtmMirror.IGUIMirror_DoParameterAction: CMirror.WriteParameter was successful called", ITracer.RTSeverity.Normal)
 
         m_Server.GUIEvent(IGUIObserver.GuiManEventType.DoneWriteParameter, Nothing)
         Return True
@@ -591,11 +589,7 @@ Public Class CDtmMirror
             End If
         Else
             m_Server.GUIEvent(IGUIObserver.GuiManEventType.CancleReadWriteParameter, Nothing)
-            If StopReadGroupCyclic(astrGuiId, False) Then
-                Return True
-            Else
-                Return False
-            End If
+            Return StopReadGroupCyclic(astrGuiId, False)
         End If
     End Function
 
@@ -607,12 +601,12 @@ Public Class CDtmMirror
 
         Dim daFunctionCall As CDtmPrintFunctionCall
         ' The node key must parse as a 32-bit integer, otherwise nothing is stored or printed.
-        Dim daTemp As CVariantValue = CVariantValue.Parse(astrNodeKey, TypeCode.Int32)
-        If daTemp.IsEmpty Then
+        Dim daNodeKey As CVariantValue = CVariantValue.Parse(astrNodeKey, TypeCode.Int32)
+        If daNodeKey.IsEmpty Then
             Return False
         End If
         Dim daGroupId As Integer
-        If Not daTemp.GetValue(daGroupId) Then
+        If Not daNodeKey.GetValue(daGroupId) Then
             Return False
         End If
 
@@ -634,7 +628,7 @@ Public Class CDtmMirror
         Return True
     End Function
 
-    Private Function GUIMirrorIsDataSetModifiedGui(ByVal astrGuiId As String, ByVal astrFuncId As String) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIMirror.IsDatasetModifiedByGui
+    Private Function GUIMirrorIsDatasetModifiedByGui(ByVal astrGuiId As String, ByVal astrFuncId As String) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIMirror.IsDatasetModifiedByGui
         Dim daGroup As CDtmGroup = GetRootGroupOfFunction(astrFuncId)
         ' The cheap IsModified check avoids walking all blocks when the group has no changes.
         If Not daGroup.IsModified Then
@@ -658,8 +652,7 @@ Public Class CDtmMirror
                 ' group give PartialValid. Otherwise a PartialInvalid state is raised to
                 ' PartialValid, and any other state is kept.
                 Dim daGroup As MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode = GetRootGroupOfFunction(astrFuncId)
-                Dim daValidData As Boolean = daGroup.IsValidModified(True, Me.UserLevel)
-                If daValidData Then
+                If daGroup.IsValidModified(True, Me.UserLevel) Then
                     .DataSetState = FDT.Runtime.CRTDtmDataState.RTDtmDataSetState.PartialValid
                 Else
                     If .DataSetState = FDT.Runtime.CRTDtmDataState.RTDtmDataSetState.PartialInvalid Then
@@ -702,7 +695,7 @@ Public Class CDtmMirror
         End If
         Dim daParameter As CDtmParameter = DirectCast(aParameter, CDtmParameter)
 
-        m_DtmServerContext.Tracer.ReportMessage("CDtmDataModel.EditParameter before call parameter.EditValueWait", Global.MIDETRA.DTM.Global.Tracing.ITracer.RTSeverity.Normal)
+        m_DtmServerContext.Tracer.ReportMessage("CDtmDataModel.EditParameter before call parameter.EditValueWait", ITracer.RTSeverity.Normal)
         Dim daSuccess As Boolean = daParameter.EditValue(astrInvokeId, aValue, Me)
         ' A stored error on the parameter is cleared only after a successful edit.
         If daSuccess Then
@@ -749,8 +742,7 @@ Public Class CDtmMirror
 
     Private Function GUIMirrorGetParameter(ByVal astrName As String) As MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIMirror.GetParameter
         ' The lookup result must be a CDtmParameter, otherwise the cast fails.
-        Dim daParam As CDtmParameter = DirectCast(GetParameter(astrName), CDtmParameter)
-        Return daParam
+        Return DirectCast(GetParameter(astrName), CDtmParameter)
     End Function
 
     Private Function GUIMirrorCancelReadWriteParameter(ByVal astrGuiId As String) As Boolean Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIMirror.CancelReadWriteParameter
