@@ -42,7 +42,7 @@ Public Class CDtmDocParameterList
     Private m_Mirror As CDtmMirror
     Private m_XmlHelpers As CRTXmlHelpers
 
-    Private m_DictTextNoPrvFktnPrntOut As String
+    Private m_DictTextNoPrivFktnParamsPrintOut As String
 
 #End Region  'Member Declarations
 
@@ -61,18 +61,18 @@ Public Class CDtmDocParameterList
 
         m_XmlHelpers = aXmlHelpers
 
-        Dim lRootNode As IGUINavigationNode = m_Mirror.GetGroup(aFuncCall.FunctionId.ToString())
+        Dim lRootNode As CDtmGroup = m_Mirror.GetGroup(aFuncCall.FunctionId.ToString())
 
         If lRootNode Is Nothing Then
             ' CType fails if the root group is not a CDtmGroup.
             lRootNode = CType(Me.m_Mirror.GetRootGroup, Business.CDtmGroup)
         End If
 
-        m_RootNode = CType(lRootNode, CDtmGroup)
+        m_RootNode = lRootNode
 
         Initialize()
 
-        m_DictTextNoPrvFktnPrntOut = m_Mirror.GetDictonaryText("Fdt.DTMDocumentation.NoPrivFktnParamsPrintOut")
+        m_DictTextNoPrivFktnParamsPrintOut = m_Mirror.GetDictonaryText("Fdt.DTMDocumentation.NoPrivFktnParamsPrintOut")
 
     End Sub  'New
 
@@ -100,7 +100,7 @@ Public Class CDtmDocParameterList
         m_CurrNodeItem = aDtmDocParameterList.m_CurrNodeItem
         m_CurrSeparator = aDtmDocParameterList.m_CurrSeparator
 
-        m_DictTextNoPrvFktnPrntOut = aDtmDocParameterList.m_DictTextNoPrvFktnPrntOut
+        m_DictTextNoPrivFktnParamsPrintOut = aDtmDocParameterList.m_DictTextNoPrivFktnParamsPrintOut
 
     End Sub  'New (Sub list)
 
@@ -283,10 +283,6 @@ Public Class CDtmDocParameterList
 
         End If
 
-        If GetNextNodeItem Is Nothing Then
-            Return Nothing
-        End If
-
     End Function  'GetNextNodeItem (Private)
 
 #End Region  'CDtmDocParameterList.GetNextNodeItem (Private)
@@ -333,8 +329,7 @@ Public Class CDtmDocParameterList
             Return Nothing
         End If
 
-        ' DirectCast requires every CDtmGroup here to be a CProcessGroup.
-        If DirectCast(aNode, CProcessGroup).ChildCount = 0 Then
+        If aNode.ChildCount = 0 Then
             Return Nothing
         End If
 
@@ -347,10 +342,10 @@ Public Class CDtmDocParameterList
         Dim lItems As Boolean = False
         lCurrentLevel = m_Mirror.UserLevel
 
-        For lIdx As Integer = 0 To DirectCast(aNode, CProcessGroup).ChildCount - 1
+        For lIdx As Integer = 0 To aNode.ChildCount - 1
 
             ' CType fails if a child is not a CDtmGroup.
-            GetFirstChildNode = CType(DirectCast(aNode, CProcessGroup).GetChild(lIdx), CDtmGroup)
+            GetFirstChildNode = CType(aNode.GetChild(lIdx), CDtmGroup)
 
             If lItems Then
                 Return GetFirstChildNode
@@ -836,7 +831,7 @@ Public Class CDtmDocParameterList
                     ' Nothing is passed as the separator so the separator's own name appears only
                     ' once.
                     FullName = GetNodeItemFullName(m_CurrentNode, Nothing, m_CurrNodeItem)
-                    CRTParameterPath.SupplyTrailingSeparator(Fullname)
+                    CRTParameterPath.SupplyTrailingSeparator(FullName)
                     Return FullName
                 Else
 
@@ -886,8 +881,7 @@ Public Class CDtmDocParameterList
                     Return "--- " + GetNodeItemLabel(m_CurrNodeItem) + " ---"
                 Else
                     ' The group's label path, relative to the printout root.
-                    Dim strLabelPath As String = m_CurrentNode.UiLabelPath(m_RootNode)
-                    Return strLabelPath
+                    Return m_CurrentNode.UiLabelPath(m_RootNode)
                 End If
             End If
 

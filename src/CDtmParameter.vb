@@ -72,22 +72,22 @@ Public Class CDtmParameter
 			End If
 
 			Dim lstrDocValue As String = String.Empty
-			Dim llngBitNumeric As Long = 0
+			Dim llngBitMask As Long = 0
 			For lintIndexValueList As Integer = LBound(lstrBitValueList) To UBound(lstrBitValueList)
-				llngBitNumeric = 0
+				llngBitMask = 0
 				' Bit 63 cannot be computed as 2 ^ 63 because that overflows a Long, so it maps to
 				' Int64.MinValue, the sign bit. Indexes above 63 stay 0 and are skipped.
 				If lintIndexValueList >= 0 And lintIndexValueList < 63 Then
-					llngBitNumeric = CLng(2 ^ lintIndexValueList)
+					llngBitMask = CLng(2 ^ lintIndexValueList)
 				ElseIf lintIndexValueList = 63 Then
-					llngBitNumeric = Int64.MinValue
+					llngBitMask = Int64.MinValue
 				End If
 
-				If llngBitNumeric <> 0 And Not lstrBitValueList(lintIndexValueList) = String.Empty Then
+				If llngBitMask <> 0 And Not lstrBitValueList(lintIndexValueList) = String.Empty Then
 					If Len(lstrDocValue) > 0 Then
 						lstrDocValue &= ", "
 					End If
-					If (llngBitValue And llngBitNumeric) Then
+					If (llngBitValue And llngBitMask) Then
 						lstrDocValue &= "[x] " & lstrBitValueList(lintIndexValueList)
 					Else
 						lstrDocValue &= "[ ] " & lstrBitValueList(lintIndexValueList)
@@ -116,8 +116,8 @@ Public Class CDtmParameter
 				' A string time value is parsed with the invariant culture and converted to UTC
 				' before it is serialized.
 				If (lstrXmlNodeName = "fdt:TimeData" AndAlso TypeOf (lVarValue) Is String) Then
-					Dim globalScopeTagStartDate As DateTime = Convert.ToDateTime(lVarValue.ToString, CultureInfo.InvariantCulture)
-					lVarValue = globalScopeTagStartDate.ToUniversalTime
+					Dim ldatTimeValue As DateTime = Convert.ToDateTime(lVarValue.ToString, CultureInfo.InvariantCulture)
+					lVarValue = ldatTimeValue.ToUniversalTime
 				End If
 				.AddAttribute(lstrXmlAttrName, .ValueToString(lVarValue), lVariableNode)
 			ElseIf Me.Semantic.Type = "bitEnumerator" Or Me.Semantic.Type = "enumerator" Then
@@ -182,8 +182,8 @@ Public Class CDtmParameter
         If (lstrXmlNodeName = "fdt:TimeData") Then
           ' Parsed with the invariant culture and kept in UTC, as the write side wrote it, then
           ' re-emitted in the RFC1123 pattern (GMT) with the invariant culture.
-          Dim globalScopeTagStartDate As DateTime = DateTime.Parse(aValue, CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal)
-          aValue = globalScopeTagStartDate.ToString(DateTimeFormatInfo.CurrentInfo.RFC1123Pattern, CultureInfo.InvariantCulture)
+          Dim ldatTimeValue As DateTime = DateTime.Parse(aValue, CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal)
+          aValue = ldatTimeValue.ToString(DateTimeFormatInfo.CurrentInfo.RFC1123Pattern, CultureInfo.InvariantCulture)
         End If
 
 			ElseIf Me.Semantic.Type = "bitEnumerator" Or Me.Semantic.Type = "enumerator" Then
@@ -197,11 +197,11 @@ Public Class CDtmParameter
 				End If
 
 				Dim lstrBitPrefix As String = CStr(IIf(lblnIsBitEnum, "Bit", ""))
-				Dim lVariableNode As XmlNode = .SelectSingleNode(aDOMNode, "fdt:" & lstrBitPrefix & "EnumeratorVariable/fdt:" & lstrBitPrefix & _
+				Dim lEnumeratorEntryNode As XmlNode = .SelectSingleNode(aDOMNode, "fdt:" & lstrBitPrefix & "EnumeratorVariable/fdt:" & lstrBitPrefix & _
 																 "Variable/fdt:EnumeratorEntry")
 				' Only the index is read, not the name. ValueFromString must resolve it, first by
 				' conversion and then as a raw class value.
-				aValue = .ReadAttribute("index", lVariableNode)
+				aValue = .ReadAttribute("index", lEnumeratorEntryNode)
 			Else
 				Return False
 			End If
@@ -212,17 +212,17 @@ Public Class CDtmParameter
 	Private Function WriteRanges(ByVal aDOMNode As XmlElement, ByVal bItemListRanges As Boolean) As Boolean
 		'we dont support ranges not associated with numeric variables
 		'at the moment.
-		Dim llngCount As Integer = Me.RangeCount
+		Dim lintRangeCount As Integer = Me.RangeCount
 		' Ranges are written only for single values. A count of zero, an enumeration, a bitfield
 		' or a non-numeric single value returns False with nothing added.
-		If llngCount <= 0 Then Return False
+		If lintRangeCount <= 0 Then Return False
 
 		Select Case Style
 			Case ParameterStyle.Enumeration, ParameterStyle.Bitfield
 				Return False 'ranges exist only in single value
 
 			Case ParameterStyle.SingleValue
-				If IsNumeric = False Then Return False 'string data type has no ranges
+				If Not IsNumeric Then Return False 'string data type has no ranges
 
 		End Select
 
@@ -245,7 +245,7 @@ Public Class CDtmParameter
 
       ' RangeMinValues and RangeMaxValues must both have at least RangeCount entries. A Nothing
       ' entry produces an empty bound element.
-      For lIndex As Integer = 0 To llngCount - 1
+      For lIndex As Integer = 0 To lintRangeCount - 1
 				Dim ldomRange As XmlElement
 				If bItemListRanges Then
 					ldomRange = .AddElement("RangeDescription", lDOMRangeNode, aDOMNode.NamespaceURI)
@@ -275,11 +275,11 @@ Public Class CDtmParameter
 					' A bound that is not numeric is written as StringData only for FDT 1.2.1.
 					' Otherwise the LowerRange element stays empty.
 					If IsXmlNumeric(lstrMinValue) Then
-            Dim ldomLowerRange1 As XmlElement = .AddElement("NumberData", ldomLowerRange, "x-schema:FDTDataTypesSchema.xml")
-            .AddAttribute("number", lstrMinValue, ldomLowerRange1, "x-schema:FDTDataTypesSchema.xml")
+            Dim ldomLowerBound As XmlElement = .AddElement("NumberData", ldomLowerRange, "x-schema:FDTDataTypesSchema.xml")
+            .AddAttribute("number", lstrMinValue, ldomLowerBound, "x-schema:FDTDataTypesSchema.xml")
           ElseIf supports121 Then
-            Dim ldomLowerRange1 As XmlElement = .AddElement("StringData", ldomLowerRange, "x-schema:FDTDataTypesSchema.xml")
-            .AddAttribute("string", lstrMinValue, ldomLowerRange1, "x-schema:FDTDataTypesSchema.xml")
+            Dim ldomLowerBound As XmlElement = .AddElement("StringData", ldomLowerRange, "x-schema:FDTDataTypesSchema.xml")
+            .AddAttribute("string", lstrMinValue, ldomLowerBound, "x-schema:FDTDataTypesSchema.xml")
           End If
         End If
 
@@ -303,11 +303,11 @@ Public Class CDtmParameter
 					' Same rule as the lower bound: non-numeric bounds become StringData only
 					' under FDT 1.2.1, else UpperRange is left empty.
 					If IsXmlNumeric(lstrMaxValue) Then
-            Dim ldomUpperRange1 As XmlElement = .AddElement("NumberData", ldomUpperRange, "x-schema:FDTDataTypesSchema.xml")
-            .AddAttribute("number", lstrMaxValue, ldomUpperRange1, "x-schema:FDTDataTypesSchema.xml")
+            Dim ldomUpperBound As XmlElement = .AddElement("NumberData", ldomUpperRange, "x-schema:FDTDataTypesSchema.xml")
+            .AddAttribute("number", lstrMaxValue, ldomUpperBound, "x-schema:FDTDataTypesSchema.xml")
           ElseIf supports121 Then
-            Dim ldomUpperRange1 As XmlElement = .AddElement("StringData", ldomUpperRange, "x-schema:FDTDataTypesSchema.xml")
-            .AddAttribute("string", lstrMaxValue, ldomUpperRange1, "x-schema:FDTDataTypesSchema.xml")
+            Dim ldomUpperBound As XmlElement = .AddElement("StringData", ldomUpperRange, "x-schema:FDTDataTypesSchema.xml")
+            .AddAttribute("string", lstrMaxValue, ldomUpperBound, "x-schema:FDTDataTypesSchema.xml")
           End If
         End If
       Next
@@ -547,7 +547,7 @@ Public Class CDtmParameter
 
 #Region "IRTParameter2"
 	Public Function ReadFromDtmVariable(ByVal aDOMNode As System.Xml.XmlElement) As Boolean Implements IRTParameter2.ReadFromDtmVariable
-		Dim lobjExeption As Exception = Nothing
+		Dim lobjException As Exception = Nothing
 		Try
 			With m_DtmServerContext.XmlHelpers
 				Dim nsm As XmlNamespaceManager = .GetFdtNamespaceManager(aDOMNode.OwnerDocument)
@@ -568,26 +568,23 @@ Public Class CDtmParameter
 			' The data is marked persistent only after a successful read.
 			m_DtmServerContext.DtmDataState.DataPersistState = IRTPersist.RTDataPersistState.Persistent
 		Catch loex As InvalidCastException
-			lobjExeption = loex
+			lobjException = loex
 		Catch loex As ArithmeticException
-			lobjExeption = loex
+			lobjException = loex
 		End Try
 		' Only cast and arithmetic errors are wrapped in CRTXmlException. Any other exception
 		' propagates unchanged.
-		If (lobjExeption IsNot Nothing) Then
-			Throw New CRTXmlHelpers.CRTXmlException("Cannot convert value for parameter '" & FullName & "' from DTM node.", lobjExeption)
+		If (lobjException IsNot Nothing) Then
+			Throw New CRTXmlHelpers.CRTXmlException("Cannot convert value for parameter '" & FullName & "' from DTM node.", lobjException)
 		End If
 		Return True
 	End Function
 
 	Public Function WriteToDocVariable(ByVal aDOMNode As System.Xml.XmlElement) As Boolean Implements IRTParameter2.WriteToDocVariable
 		With m_DtmServerContext.XmlHelpers
-			Dim lDOMNodeAttributeName As XmlAttribute
-			lDOMNodeAttributeName = .AddAttribute("name", Me.Label, aDOMNode, "x-schema:FDTDataTypesSchema.xml")
+			.AddAttribute("name", Me.Label, aDOMNode, "x-schema:FDTDataTypesSchema.xml")
 
-			Dim lstrDisplayValue As String = String.Empty
-			lstrDisplayValue = DocValue()
-			.AddAttribute("display", lstrDisplayValue, aDOMNode, "x-schema:FDTDataTypesSchema.xml")
+			.AddAttribute("display", DocValue(), aDOMNode, "x-schema:FDTDataTypesSchema.xml")
 
 			.AddAttribute("descriptor", Me.Help, aDOMNode, "x-schema:FDTDataTypesSchema.xml")
 
@@ -601,9 +598,9 @@ Public Class CDtmParameter
 			'outside the terminal
 			If Not Me.Unit Is Nothing AndAlso Not Me.Unit.Equals(String.Empty) Then
 				Dim ldomDisplayUnit As XmlElement = .AddElement("Unit", aDOMNode)
-				Dim ldomEnumerators As XmlElement = .AddElement("EnumeratorVariable", ldomDisplayUnit)
-				Dim ldomEnumEntries As XmlElement = .AddElement("Variable", ldomEnumerators)
-				Dim ldomEnumEntry As XmlElement = .AddElement("EnumeratorEntry", ldomEnumEntries)
+				Dim ldomEnumVariable As XmlElement = .AddElement("EnumeratorVariable", ldomDisplayUnit)
+				Dim ldomVariable As XmlElement = .AddElement("Variable", ldomEnumVariable)
+				Dim ldomEnumEntry As XmlElement = .AddElement("EnumeratorEntry", ldomVariable)
 				' The unit is written as a one-entry enumerator, with index 1 and a single-space
 				' descriptor.
 				.AddAttribute("index", 1, ldomEnumEntry, "x-schema:FDTDataTypesSchema.xml")
@@ -623,30 +620,29 @@ Public Class CDtmParameter
 
 		' The value is written as a typed Variant only for FDT 1.2.1, with a non-empty semantic
 		' type and a writeable parameter. Every other case falls back to the Display string.
-		Dim l_bWriteAsVariable As Boolean = False
+		Dim l_bWriteAsVariant As Boolean = False
 
 		With m_DtmServerContext.XmlHelpers
 			If (Me.Semantic IsNot Nothing) Then
 				'...semantic information
         Dim supports121 As Boolean = m_DtmServerContext.RTContext.DtmInterface.DtmFdtVersion.Includes(CRTFdtVersionInfo.FdtVersion121)
         If supports121 Then
-          Dim declaredDomains As String() = Me.Semantic.Domains
-          For Each domain As String In declaredDomains
+          For Each domain As String In Me.Semantic.Domains
             If Me.Semantic.DomainValue(domain) <> String.Empty Then
               Dim ldomSemantic As XmlElement = .AddElement("SemanticInformation", aDOMNode)
               .AddAttribute("applicationDomain", domain, ldomSemantic)
               .AddAttribute("semanticId", Me.Semantic.DomainValue(domain), ldomSemantic)
             End If
           Next
-          l_bWriteAsVariable = (Me.Semantic.Type <> String.Empty)
+          l_bWriteAsVariant = (Me.Semantic.Type <> String.Empty)
         End If
       End If
 
       Dim ldomValue As XmlElement = .AddElement("Value", aDOMNode)
-			If (l_bWriteAsVariable AndAlso Me.IsWriteable) Then
+			If (l_bWriteAsVariant AndAlso Me.IsWriteable) Then
         '...value as a variant
         Dim ldomVariantNode As XmlElement = .AddElement("Variant", ldomValue)
-				If (WriteToVariantNode(ldomVariantNode) = False) Then
+				If Not WriteToVariantNode(ldomVariantNode) Then
 					Return False
 				End If
 			Else
@@ -698,7 +694,7 @@ Public Class CDtmParameter
 				Dim ldomVariant As XmlElement = CType(.SelectSingleNode(aDOMNode, "fdt:Variant"), XmlElement)
 				' Unlike ReadFromDtmVariable, conversion errors here return False instead of
 				' throwing.
-				If (ReadFromVariantNode(ldomVariant) = False) Then
+				If Not ReadFromVariantNode(ldomVariant) Then
 					Return False
 				End If
 			End With
@@ -719,7 +715,7 @@ Public Class CDtmParameter
 
 			'...does the parameter contain an error code?
 			'...group error
-			If (bDeviceAccess AndAlso (MyBase.ErrorCode IsNot Nothing) AndAlso (MyBase.ErrorCode.IsSucceeded = False) AndAlso _
+			If (bDeviceAccess AndAlso (MyBase.ErrorCode IsNot Nothing) AndAlso (Not MyBase.ErrorCode.IsSucceeded) AndAlso _
 				(Me.IsCommunicationError OrElse _
 				Me.IsCommandError OrElse _
 				Me.IsDeviceError)) Then
@@ -734,7 +730,7 @@ Public Class CDtmParameter
 			Else
 				'...value
 				Dim lVariantValueNode As XmlElement = .AddElement("Variant", aDOMNode)
-				If (Me.WriteToVariantNode(lVariantValueNode) = False) Then
+				If Not Me.WriteToVariantNode(lVariantValueNode) Then
 					Return False
 				End If
 			End If
@@ -812,7 +808,7 @@ Public Class CDtmParameter
 
 #Region "IGUIParameter"
 
-	Private ReadOnly Property GetValueString(ByVal aNode As IGUINavigationNode) As String Implements IGUIParameter.UiLabel
+	Private ReadOnly Property UiLabel(ByVal aNode As IGUINavigationNode) As String Implements IGUIParameter.UiLabel
 		Get
 			Return MyBase.GetUiLabel(Me(aNode))
 		End Get
@@ -872,7 +868,7 @@ Public Class CDtmParameter
     End Get
   End Property
 
-	Private ReadOnly Property LastValidValue(ByVal aNode As IGUINavigationNode) As String Implements IGUIParameter.PersistentValue
+	Private ReadOnly Property PersistentValue(ByVal aNode As IGUINavigationNode) As String Implements IGUIParameter.PersistentValue
 		Get
       Return aNode.GetParameterPersistentValue(MyBase.Name)
 		End Get
@@ -895,8 +891,7 @@ Public Class CDtmParameter
 			' Returns Nothing when Range.IsTotal. Otherwise returns the display text of the
 			' absolute maximum.
 			If Me.Range.IsTotal Then Return Nothing
-			Dim lprocMax As CProcessValue = Me.Range.AbsoluteMax
-			Return GetClassDisplayValue(lprocMax)
+			Return GetClassDisplayValue(Me.Range.AbsoluteMax)
 		End Get
 	End Property
 
@@ -905,8 +900,7 @@ Public Class CDtmParameter
 			' Returns Nothing when Range.IsTotal. Otherwise returns the display text of the
 			' absolute minimum.
 			If Me.Range.IsTotal Then Return Nothing
-			Dim lprocMin As CProcessValue = Me.Range.AbsoluteMin
-			Return GetClassDisplayValue(lprocMin)
+			Return GetClassDisplayValue(Me.Range.AbsoluteMin)
 		End Get
 	End Property
 
@@ -1060,9 +1054,9 @@ Public Class CDtmParameter
 			' An empty range means not uppercase.
 			If lprocRange.Count = 0 Then Return False
 
-			For lRange As Integer = 0 To MyBase.Range.Count - 1
-				Dim lprocMin As CProcessValue = lprocRange.GetMin(lRange)
-				Dim lprocMax As CProcessValue = lprocRange.GetMax(lRange)
+			For lRangeIndex As Integer = 0 To lprocRange.Count - 1
+				Dim lprocMin As CProcessValue = lprocRange.GetMin(lRangeIndex)
+				Dim lprocMax As CProcessValue = lprocRange.GetMax(lRangeIndex)
         ' True only when every bound of every range is a string lying within "A".."Z".
         If lprocMin.DataType <> TypeCode.String OrElse lprocMax.DataType <> TypeCode.String Then Return False
 
