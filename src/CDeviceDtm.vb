@@ -57,12 +57,12 @@ Public MustInherit Class CDeviceDtm
         Set(ByVal Value As CDtmDataModel)
             ' Unhook and unregister the old model before replacing it. Otherwise a recreated model
             ' would leave a stale handler and a second persist registration.
-            If (Not (Me.DataModel) Is Nothing) Then
+            If (Not Me.DataModel Is Nothing) Then
                 RemoveHandler Me.DataModel.DataModelRecreated, AddressOf Me.OnDataModelRecreated
                 RTContext.DtmDataState.UnregisterPersistObject(Me.DataModel)
             End If
             RTContext.DataModel = Value
-            If (Not (Value) Is Nothing) Then
+            If (Not Value Is Nothing) Then
                 ' The model is registered for persistence under its full type name.
                 RTContext.DtmDataState.RegisterPersistObject(Value, Value.GetType.FullName, Nothing, Nothing)
                 AddHandler Value.DataModelRecreated, AddressOf Me.OnDataModelRecreated
@@ -108,7 +108,7 @@ Public MustInherit Class CDeviceDtm
         Dim DefaultFunctionID As String
 
         Parameter = GetInstanceParameter("_MAIN.DTM_DEFAULT_FUNCTION")
-        If (Parameter Is Nothing = True) Then
+        If (Parameter Is Nothing) Then
             Exit Sub
         End If
         DefaultFunctionID = Parameter.Value.ToString
@@ -121,7 +121,7 @@ Public MustInherit Class CDeviceDtm
         Dim Parameter As CDtmParameter
 
         Parameter = GetInstanceParameter("_MAIN.DTM_DEFAULT_FUNCTION")
-        If (Parameter Is Nothing = True) Then
+        If (Parameter Is Nothing) Then
             Exit Sub
         End If
         ' An empty id writes nothing. The stored parameter value is then compared instead.
@@ -143,7 +143,7 @@ Public MustInherit Class CDeviceDtm
         If (Me.DataModel Is Nothing) Then Return Nothing
         DataServer = Me.DataModel.GetDataServer(CProcessTransServer.MainServerId)
         If (DataServer Is Nothing) Then Return Nothing
-        Mirror = CType(DataServer.DtmMirror, CDtmMirror)
+        Mirror = DataServer.DtmMirror
         If (Mirror Is Nothing) Then Return Nothing
         Return CType(Mirror.GetParameter(aName), CDtmParameter)
 
@@ -214,9 +214,9 @@ Public MustInherit Class CDeviceDtm
         'Post instance settings to the process cell
         DataServer = Me.DataModel.GetDataServer(CProcessTransServer.MainServerId)
         ' Init fails without a main data server. A missing mirror only skips the instance info.
-        If (DataServer Is Nothing = True) Then Return False
-        Mirror = CType(DataServer.DtmMirror, CDtmMirror)
-        If (Mirror Is Nothing = False) Then Mirror.SetInstanceInfo(RTContext.SystemTag, RTContext.DtmDeviceInfo.DeviceName)
+        If (DataServer Is Nothing) Then Return False
+        Mirror = DataServer.DtmMirror
+        If (Mirror IsNot Nothing) Then Mirror.SetInstanceInfo(RTContext.SystemTag, RTContext.DtmDeviceInfo.DeviceName)
         DataServer.SetGUIObserver(m_GuiObserver)
         ' RestoreData is sent only after the observer is attached to the data server.
         m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.RestoreData, Nothing)
@@ -232,15 +232,15 @@ Public MustInherit Class CDeviceDtm
     Public Overrides Sub DtmEvent(ByVal aEvent As RTDtmEventType, Optional ByVal aEventParameter As Object = Nothing)
         Dim DataServer As CDtmServer
         Dim Mirror As CDtmMirror
-        Dim EnabledFeaturesRead As Boolean
-        Dim WasOnLine As Boolean
-        Dim IsOnLine As Boolean
+        Dim DataAccepted As Boolean
+        Dim EndUpload As Boolean
+        Dim BeginUpload As Boolean
         Dim BeginUpDownload As Boolean
         Dim EndUpDownload As Boolean
         Dim NewFdtState As RTDtmFdtState
 
         DataServer = Me.DataModel.GetDataServer(CProcessTransServer.MainServerId)
-        Mirror = CType(DataServer.DtmMirror, CDtmMirror)
+        Mirror = DataServer.DtmMirror
         Select Case (aEvent)
             Case RTDtmEventType.rtDestroy
                 m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.DtmExit, Nothing)
@@ -257,26 +257,26 @@ Public MustInherit Class CDeviceDtm
             Case RTDtmEventType.UIHandlerApplicationDataSentNotify
                 ' A missing parameter counts as True. Only an explicit False restores the mirror
                 ' from history and skips validation and state updates.
-                If (aEventParameter Is Nothing = False) AndAlso (CBool(aEventParameter) = False) Then
-                    EnabledFeaturesRead = False
+                If (aEventParameter IsNot Nothing) AndAlso (CBool(aEventParameter) = False) Then
+                    DataAccepted = False
                 Else
-                    EnabledFeaturesRead = True
+                    DataAccepted = True
                 End If
-                If (EnabledFeaturesRead = False) Then
+                If (DataAccepted = False) Then
                     Mirror.RestoreFromHistory(CType(New CProcessHistoryClient(DataServer.DtmServerContext.ClientKey), IHistoryLinkOriginator))
                 Else
                     CType(Mirror, CProcessMirror).ClearHistory(CType(New CProcessHistoryClient(DataServer.DtmServerContext.ClientKey), IHistoryLinkOriginator), Nothing)
                     DataServer.DoGlobalValidate(CCallContext.eAction.OpenDeviceEdit)
                     ' Invalid modified values leave the data set in FloatingCheck instead of
                     ' Ready. It is marked dirty either way.
-                    If (Mirror.IsInvalidModified(True) = True) Then
+                    If (Mirror.IsInvalidModified(True)) Then
                         RTContext.DtmDataState.DataSetState = CRTDtmDataState.RTDtmDataSetState.FloatingCheck
                     Else
                         RTContext.DtmDataState.DataSetState = CRTDtmDataState.RTDtmDataSetState.Ready
                     End If
                     RTContext.DtmDataState.DataPersistState = IRTPersist.RTDataPersistState.IsDirty
                     ' The GUI gets DataSetChanged only when DoSaveRequest returns False.
-                    If (DataServer.DoSaveRequest = False) Then If (m_GuiObserver Is Nothing = False) Then m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.DataSetChanged, Nothing)
+                    If (DataServer.DoSaveRequest = False) Then If (m_GuiObserver IsNot Nothing) Then m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.DataSetChanged, Nothing)
                 End If
                 ' This runs for both outcomes, so the key never outlives one data-sent
                 ' notification.
@@ -311,11 +311,11 @@ Public MustInherit Class CDeviceDtm
             Case RTDtmEventType.ComPlugInUploadNotify
                 ' The value returned by the counter update is passed to the GUIs as the event
                 ' argument.
-                IsOnLine = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.InProgress)
-                m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.CommunicationInProgress, IsOnLine)
+                BeginUpload = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.InProgress)
+                m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.CommunicationInProgress, BeginUpload)
             Case RTDtmEventType.ComPlugInUploadFinishedNotify
-                WasOnLine = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.IsOffline)
-                m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.CommunicationInProgress, WasOnLine)
+                EndUpload = m_GuiObserver.SetCommunicationInProgressCounter(CommunicationInProgressStates.IsOffline)
+                m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.CommunicationInProgress, EndUpload)
 
                 m_GuiObserver.GUIEvent(IGUIObserver.GuiManEventType.DataUpload, aEventParameter)
                 ' CBool of Nothing is False, so a save request happens only for an explicit True.
@@ -376,7 +376,7 @@ Public MustInherit Class CDeviceDtm
     Protected Overrides Function IDtm_SetCommunication(ByVal communication As IFdtCommunication) As Boolean
         Dim DataServer As CDtmServer
         Dim Mirror As CDtmMirror
-        Dim DataSet As CSDCDependTable
+        Dim SdcTable As CSDCDependTable
         Dim SupportedProtocols As MIDETRA.DTM.FDT.Runtime.CRTDtmProtocols
         Dim BusCat As MIDETRA.DTM.FDT.Runtime.CRTDtmInit.RTBusCategory
         Dim BusCategoryIndex As Integer
@@ -405,8 +405,8 @@ Public MustInherit Class CDeviceDtm
             'Get DataServer
             DataServer = Me.DataModel.GetDataServer(CProcessTransServer.MainServerId)
             If (DataServer Is Nothing) Then Exit Try
-            Mirror = CType(DataServer.DtmMirror, CDtmMirror)
-            DataSet = Mirror.SDCDependTable
+            Mirror = DataServer.DtmMirror
+            SdcTable = Mirror.SDCDependTable
             ' Communication is refused while communication parameters hold unsaved modifications.
             If (Me.DataModel.IsCommunicationParameterModified()) Then
                 RTContext.LogErrorMessage(DataServer.GetLanguageText("CommSetFailedDueModParams"))
@@ -414,7 +414,7 @@ Public MustInherit Class CDeviceDtm
             End If
 
             SupportedProtocols = New MIDETRA.DTM.FDT.Runtime.CRTDtmProtocols
-            If (SupportedProtocols.ReadXML(communication.GetSupportedProtocols, RTContext) = True) AndAlso (RTContext.DtmDeviceInfo.BusCategoryObjects Is Nothing = False) Then
+            If SupportedProtocols.ReadXML(communication.GetSupportedProtocols, RTContext) AndAlso (RTContext.DtmDeviceInfo.BusCategoryObjects IsNot Nothing) Then
                 ' Device bus categories are tried in their stored order. The first Protocol or
                 ' Unknown category that matches any supported protocol wins, and later categories
                 ' are ignored.
@@ -431,17 +431,17 @@ Public MustInherit Class CDeviceDtm
                         If (ProtoIndex >= 0) Then
                             'A matching protocol was found
                             'Create the protocol object from Id (Should be easy) and revision only
-                            If (DataSet Is Nothing = False) Then
+                            If (SdcTable IsNot Nothing) Then
                                 ' The protocol revision comes from the SDC table. It is empty when
                                 ' there is no table.
-                                ProtoVersion = DataSet.GetItem("PROTOCOL_REVISION")
+                                ProtoVersion = SdcTable.GetItem("PROTOCOL_REVISION")
                             Else
                                 ProtoVersion = String.Empty
                             End If
                             ' The active bus category must be set before the factory creates the
                             ' protocol object.
                             Me.DataModel.ProtocolFactory.ActiveBusCategory = BusCat.BusCategoryGUID
-                            m_CommObj = CType(Me.DataModel.ProtocolFactory.CreateCommProtocolObject(ProtoVersion), MIDETRA.DTM.FDT.Runtime.Comm.CRTCommProtocol)
+                            m_CommObj = Me.DataModel.ProtocolFactory.CreateCommProtocolObject(ProtoVersion)
                             Exit For
                         End If
                     End If
@@ -478,7 +478,7 @@ Public MustInherit Class CDeviceDtm
             End If
 
             'If retries is set in the sdc, apply communication retries
-            If (DataSet Is Nothing = False) AndAlso (DataSet.GetItemValue("COMM_ERR_RETRIES", ErrorRetries)) Then
+            If (SdcTable IsNot Nothing) AndAlso (SdcTable.GetItemValue("COMM_ERR_RETRIES", ErrorRetries)) Then
                 RTContext.Communicator.CommunicationErrorRetries = ErrorRetries
             End If
 
@@ -505,7 +505,7 @@ Public MustInherit Class CDeviceDtm
             DataServer = Me.DataModel.GetDataServer(CProcessTransServer.MainServerId)
             ' If stopping the module fails, the base is not released and m_CommObj is kept.
             ' Without a data server this step is skipped.
-            If (DataServer Is Nothing = False) AndAlso (DataServer.StopCommunicationModule() = False) Then
+            If (DataServer IsNot Nothing) AndAlso (DataServer.StopCommunicationModule() = False) Then
                 Exit Try
             End If
             If (MyBase.IDtm_ReleaseCommunication() = False) Then Exit Try
@@ -564,8 +564,6 @@ Public MustInherit Class CDeviceDtm
                         ' use default value
                         aPropBag.WriteProperty(key, paramDesc.DefaultValue, Nothing)
                     End If
-                    ' Cleared so each loop iteration starts without a leftover descriptor.
-                    paramDesc = Nothing
                 End If
             Next
         End If

@@ -94,7 +94,7 @@ Public MustInherit Class CDtmBusiness
 
         m_TraceService.LogName = "MIDETRA_DTM-Master"
         ' 256 KB, matching the default of Trace.EnsuredLogSizeInKB below.
-        m_TraceService.EnsuredLogSize = 1024 * 256
+        m_TraceService.EnsuredLogSize = 1024 * TRACE_ENSURED_LOGSIZE_IN_KB_DEF
 
         ''read trace parameters from configuration file
         Dim assemblyName As String = System.Reflection.Assembly.GetAssembly(Me.GetType).GetName.Name
@@ -142,13 +142,13 @@ Public MustInherit Class CDtmBusiness
         m_TraceService.LogName = nameLogFile
 
         ' The setting is in kilobytes: 512 gives 524288 bytes; the default 256 gives 262144.
-        m_TraceService.EnsuredLogSize = CType(1024 * CType(Me.m_DtmConfig.GetConfigValue("Trace.EnsuredLogSizeInKB", 256), Integer), Integer)
+        m_TraceService.EnsuredLogSize = 1024 * CType(Me.m_DtmConfig.GetConfigValue("Trace.EnsuredLogSizeInKB", TRACE_ENSURED_LOGSIZE_IN_KB_DEF), Integer)
 
         'overwrite the default value for 750 args
         If RTContext.Tracer IsNot Nothing Then
             ' Arguments longer than this are shortened in trace output; the default is 750
             ' characters.
-            RTContext.Tracer.MaxArgumentLength = CType(Me.m_DtmConfig.GetConfigValue("Trace.MaxArgumentLength", 750), Integer)
+            RTContext.Tracer.MaxArgumentLength = CType(Me.m_DtmConfig.GetConfigValue("Trace.MaxArgumentLength", TRACE_MAX_ARGUMENT_LENGTH_DEF), Integer)
         End If
 
         'initialize iFDT's Async flags
@@ -157,7 +157,7 @@ Public MustInherit Class CDtmBusiness
         RTContext.AcceptCommRequestWhileGoingOffline = CType(Me.m_DtmConfig.GetConfigValue("FDT.AcceptCommRequestWhileGoingOffline", True), Boolean)
 
         'load the watchdog timer for the communicator iFDT
-        RTContext.Communicator.WatchDogTimeout = CType(Me.m_DtmConfig.GetConfigValue("FDT.CommunicationTimeout", 60), Integer) * 1000
+        RTContext.Communicator.WatchDogTimeout = CType(Me.m_DtmConfig.GetConfigValue("FDT.CommunicationTimeout", FDT_COMMUNICATION_TIMEOUT_DEF), Integer) * 1000
 
         RTContext.DtmDataState.TransientAfterDataSetStateChanged = CType(m_DtmConfig.GetConfigValue("FDT.TransientAfterDataSetStateChange", True), Boolean)
 
@@ -180,8 +180,7 @@ Public MustInherit Class CDtmBusiness
         ' In Visual Basic the backslash is literal and "" is one quote. Each listed character is
         ' replaced, e.g. "A/B:C" becomes "A_B_C".
         Dim notAllowedChars As String = "\/:*?\""<>|"
-        Dim nbChars As Integer = notAllowedChars.Length()
-        For i As Integer = 0 To nbChars - 1
+        For i As Integer = 0 To notAllowedChars.Length - 1
             If (aFileName.IndexOf(notAllowedChars.Chars(i)) >= 0) Then
                 aFileName = aFileName.Replace(notAllowedChars.Chars(i), aSubstituteChar)
             End If
@@ -241,8 +240,7 @@ Public MustInherit Class CDtmBusiness
         ' ( just take care of this issue: the business-assembly resides in a sub-folder called Business and reading the assembly gets from VS-reference settings a copy of the original assembly )
         ' --------------------------------------------------------------------------------------------------------------
         Dim uriCodeBase As New Uri(System.Reflection.Assembly.GetAssembly(Me.GetType.BaseType).CodeBase)
-        Dim relativeFromFolder As String = System.IO.Path.GetDirectoryName(uriCodeBase.LocalPath)        ' --- CodeBase is the location of the assembly BEFORE the call of shadow-copy ---
-        Dim baseFolder As String = relativeFromFolder
+        Dim baseFolder As String = System.IO.Path.GetDirectoryName(uriCodeBase.LocalPath)        ' --- CodeBase is the location of the assembly BEFORE the call of shadow-copy ---
         Dim subTreeSharedXMLFiles As String
         ' At each level XMLData\Runtime is tried first, then FDT\Runtime\XMLData. An empty result
         ' means neither was found up to the root.
@@ -375,7 +373,7 @@ Public MustInherit Class CDtmBusiness
             If (LanguageId <> m_CurrentFrameLanguageId) Then
                 bRc = MyBase.IDtm_SetLanguage(LanguageId)
 
-                If bRc = True Then
+                If bRc Then
                     ' iFDT may set DTM.SetLanguage(LanguageId) based on the
                     ' language ID(s) stored in XML from persistency. If bRc = TRUE, then do not delay.
                     m_CurrentFrameLanguageId = RTContext.CurrentLanguageId
@@ -389,7 +387,7 @@ Public MustInherit Class CDtmBusiness
 
             ' When the request was not applied and the context differs from the remembered DTM
             ' language, that language is set again. The result of this call does not change bRc.
-            If (bDelaySetLanguage = True) AndAlso (RTContext.CurrentLanguageId <> m_CurrentDTMLanguageId) Then
+            If bDelaySetLanguage AndAlso (RTContext.CurrentLanguageId <> m_CurrentDTMLanguageId) Then
                 ' Do not call RTContext.SetLanguage()! As mentioned in the DTM Design, IDtm_SetLanguage()
                 ' is not called by iFDT. But DTM can send DTM.SetLanguage after FDT_DTM_STATUS_INIT
                 ' and details of the procedure how to process this call are known only by the DTM.

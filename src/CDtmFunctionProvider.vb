@@ -193,43 +193,43 @@ Friend Class CDtmFunctionProvider
     ''' are evaluated with it.
     ''' </summary>
     Private Function CreateFunctionInfo() As CRTDtmFunctionInfo
-        Dim lCtmFunctionInfo As New CRTDtmFunctionInfo
-        lCtmFunctionInfo.DefaultFunctionTreeId = -1
-        lCtmFunctionInfo.DocumentsLabel = String.Empty
-        lCtmFunctionInfo.Items = New CRTDtmFunctionInfo.CFunctionItem() {}
+        Dim lDtmFunctionInfo As New CRTDtmFunctionInfo
+        lDtmFunctionInfo.DefaultFunctionTreeId = -1
+        lDtmFunctionInfo.DocumentsLabel = String.Empty
+        lDtmFunctionInfo.Items = New CRTDtmFunctionInfo.CFunctionItem() {}
 
 
-        Dim lDtm As CDtmMirror = m_DataServer.DtmMirror
-        If lDtm IsNot Nothing Then
+        Dim lMirror As CDtmMirror = m_DataServer.DtmMirror
+        If lMirror IsNot Nothing Then
             '-----------------------------------------------------------------------------------------------------
             'init user level
             '-----------------------------------------------------------------------------------------------------
-            m_UserLevel = lDtm.UserLevel
+            m_UserLevel = lMirror.UserLevel
 
             '-----------------------------------------------------------------------------------------------------
             'init documents name and default function
             '-----------------------------------------------------------------------------------------------------
-            Dim lMainDepTable As CMainDependTable = lDtm.MainDependTable
+            Dim lMainDepTable As CMainDependTable = lMirror.MainDependTable
             If lMainDepTable IsNot Nothing Then
-                lCtmFunctionInfo.DocumentsLabel = lMainDepTable.GetItem("DTM_DOCUMENTS_LABEL")
+                lDtmFunctionInfo.DocumentsLabel = lMainDepTable.GetItem("DTM_DOCUMENTS_LABEL")
 
-                Dim paramDefFunction As CDtmParameter = DirectCast(lDtm.GetParameter("_MAIN.DTM_DEFAULT_FUNCTION"), CDtmParameter)
+                Dim paramDefFunction As CDtmParameter = DirectCast(lMirror.GetParameter("_MAIN.DTM_DEFAULT_FUNCTION"), CDtmParameter)
                 ' A Value of Nothing converts to Nothing, which VB compares equal to an empty
                 ' string. It is skipped like an empty value, and the default stays -1.
                 If paramDefFunction IsNot Nothing AndAlso CStr(paramDefFunction.Value) <> "" Then
-                    Dim nDummy As Integer
+                    Dim nDefaultFunctionTreeId As Integer
                     Dim nConvert As ICS.Libraries.Core.CVariantValue.eConvertValue
 
                     ' A parse failure does not stop the build. It is only traced, and the default
                     ' tree id stays -1.
-                    nConvert = DirectCast(DirectCast(paramDefFunction, CProcessTag).Value, ICS.Libraries.Core.CVariantValue).GetConvertValue(nDummy)
+                    nConvert = DirectCast(DirectCast(paramDefFunction, CProcessTag).Value, ICS.Libraries.Core.CVariantValue).GetConvertValue(nDefaultFunctionTreeId)
                     If nConvert <> ICS.Libraries.Core.CVariantValue.eConvertValue.Ok Then
                         m_DataServer.DtmServerContext.Tracer.ReportMessage(System.Reflection.MethodBase.GetCurrentMethod, _
                                                                            String.Format("Failed to parse content of field {0} as integer.", "_MAIN.DTM_DEFAULT_FUNCTION"), _
                                                                            String.Empty, _
                                                                            MIDETRA.DTM.Global.Tracing.ITracer.RTSeverity.Warning)
                     Else
-                        lCtmFunctionInfo.DefaultFunctionTreeId = nDummy
+                        lDtmFunctionInfo.DefaultFunctionTreeId = nDefaultFunctionTreeId
                     End If 'default function not an integer 
 
 
@@ -237,15 +237,15 @@ Friend Class CDtmFunctionProvider
             End If 'have maindeptable
 
             ' Without a root group, Items stays the empty array set above.
-            Dim lRootGroup As CDtmGroup = CType(lDtm.GetRootGroup(), CDtmGroup)
+            Dim lRootGroup As CDtmGroup = CType(lMirror.GetRootGroup(), CDtmGroup)
             If lRootGroup IsNot Nothing Then
                 Dim lFunctionItems As New ArrayList
                 TraverseGroups(lRootGroup, lFunctionItems)
-                lCtmFunctionInfo.Items = DirectCast(lFunctionItems.ToArray(GetType(CRTDtmFunctionInfo.CFunctionItem)), CRTDtmFunctionInfo.CFunctionItem())
+                lDtmFunctionInfo.Items = DirectCast(lFunctionItems.ToArray(GetType(CRTDtmFunctionInfo.CFunctionItem)), CRTDtmFunctionInfo.CFunctionItem())
             End If
         End If 'have datamirror
 
-        Return lCtmFunctionInfo
+        Return lDtmFunctionInfo
     End Function 'CreateFunctionInfo
 
     Public Function GetDtmFunctions() As CRTDtmFunctionInfo
@@ -427,14 +427,14 @@ Partial Friend Class CDtmInfoProvider
     Private Function CreateDeviceTypeIdentInfos() As Hashtable
         Dim lInfos As New Hashtable
 
-        Dim lVersiontable As CTrovisTable = m_DataServer.GetDtmTable("_VERSION")
-        If lVersiontable IsNot Nothing Then
+        Dim lVersionTable As CTrovisTable = m_DataServer.GetDtmTable("_VERSION")
+        If lVersionTable IsNot Nothing Then
             Try 'protection against emtpy or malformed deviceTypeGuid
-                For lIndex As Integer = 0 To lVersiontable.RowCount - 1
+                For lIndex As Integer = 0 To lVersionTable.RowCount - 1
                     '-----------------------------------------------
                     'read device ident
-                    Dim lDeviceTypeGuid As New Guid(lVersiontable.GetItemString(lIndex, "deviceTypeGuid"))
-                    Dim lstrDevIdentTable As String = lVersiontable.GetItemString(lIndex, "_DEVIDENT")
+                    Dim lDeviceTypeGuid As New Guid(lVersionTable.GetItemString(lIndex, "deviceTypeGuid"))
+                    Dim lstrDevIdentTable As String = lVersionTable.GetItemString(lIndex, "_DEVIDENT")
 
                     Dim lZenvitecTable As CDtmTable = Nothing
                     ' Only names starting with _DEVIDENT are looked up. Any other name leaves
@@ -447,8 +447,8 @@ Partial Friend Class CDtmInfoProvider
                             ' with no rows gives an empty array.
                             lDeviceIdentInfo.IdentValues = New FDT.Runtime.RTDeviceTypeIdentValue(lZenvitecTable.RowCount - 1) {}
 
-                            Dim lMainTable As Hashtable = GetMainTable(lVersiontable, lIndex)
-                            lDeviceIdentInfo.ProtocolInfo = GetProtocolInfo(lVersiontable, lIndex, lMainTable)
+                            Dim lMainTable As Hashtable = GetMainTable(lVersionTable, lIndex)
+                            lDeviceIdentInfo.ProtocolInfo = GetProtocolInfo(lVersionTable, lIndex, lMainTable)
                             ' Without a protocol name the row gets no entry and no warning,
                             ' and the table is still closed.
                             If Not lDeviceIdentInfo.ProtocolInfo.Name = "" Then
@@ -458,8 +458,8 @@ Partial Friend Class CDtmInfoProvider
                                         ' Value and RegExpr go through TryResolve, so they may
                                         ' refer to the version row or be translated. Name is
                                         ' taken as written.
-                                        .Value = TryResolve(lVersiontable, lIndex, lZenvitecTable.GetItemString(lIdentIndex, "Value"))
-                                        .RegExpr = TryResolve(lVersiontable, lIndex, lZenvitecTable.GetItemString(lIdentIndex, "RegExpr"))
+                                        .Value = TryResolve(lVersionTable, lIndex, lZenvitecTable.GetItemString(lIdentIndex, "Value"))
+                                        .RegExpr = TryResolve(lVersionTable, lIndex, lZenvitecTable.GetItemString(lIdentIndex, "RegExpr"))
                                     End With 'lDeviceIdentInfo.IdentValues
                                 Next lIdentIndex 'loop over _DEVIDENT rows
 
@@ -483,7 +483,7 @@ Partial Friend Class CDtmInfoProvider
                 m_DataServer.DtmServerContext.Tracer.ReportException(ex, System.Reflection.MethodBase.GetCurrentMethod)
             Finally
                 ' The version table is closed on every path, including an aborted loop.
-                lVersiontable.Close()
+                lVersionTable.Close()
             End Try
         End If 'have version table
 

@@ -142,9 +142,7 @@ Public Class CDtmGroup
   ''' </summary>
   Protected ReadOnly Property IGUINavigationNode_ChildNode(ByVal aChildNodeIndex As Integer) As MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode.ChildNode
     Get
-      Dim Node As CDtmGroup = CType(Me.GetChild(aChildNodeIndex), CDtmGroup)
-
-      Return Node
+      Return CType(Me.GetChild(aChildNodeIndex), CDtmGroup)
     End Get
   End Property
 

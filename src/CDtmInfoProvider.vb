@@ -31,19 +31,19 @@ Partial Friend Class CDtmInfoProvider
     Private Function CreateDeviceVersionInfo() As FDT.Runtime.RTDeviceVersionInfo()
         Dim lVersions As New ArrayList
 
-        Dim lVersiontable As CTrovisTable = m_DataServer.GetDtmTable("_VERSION")
-        If lVersiontable IsNot Nothing Then
+        Dim lVersionTable As CTrovisTable = m_DataServer.GetDtmTable("_VERSION")
+        If lVersionTable IsNot Nothing Then
             Try
-                For lIndex As Integer = 0 To lVersiontable.RowCount - 1
+                For lIndex As Integer = 0 To lVersionTable.RowCount - 1
                     Dim lVersionInfo As New FDT.Runtime.RTDeviceVersionInfo
-                    lVersionInfo.DeviceTypeId = lVersiontable.GetItemString(lIndex, "DeviceTypeId")
-                    lVersionInfo.ManufacturerId = lVersiontable.GetItemString(lIndex, "ManufacturerId")
-                    lVersionInfo.DeviceVersion = lVersiontable.GetItemString(lIndex, "DeviceVersion")
-                    lVersionInfo.SubDeviceType = lVersiontable.GetItemString(lIndex, "SubDeviceType")
-                    lVersionInfo.Name = TryResolve(lVersiontable, lIndex, lVersiontable.GetItemString(lIndex, "Name"))
+                    lVersionInfo.DeviceTypeId = lVersionTable.GetItemString(lIndex, "DeviceTypeId")
+                    lVersionInfo.ManufacturerId = lVersionTable.GetItemString(lIndex, "ManufacturerId")
+                    lVersionInfo.DeviceVersion = lVersionTable.GetItemString(lIndex, "DeviceVersion")
+                    lVersionInfo.SubDeviceType = lVersionTable.GetItemString(lIndex, "SubDeviceType")
+                    lVersionInfo.Name = TryResolve(lVersionTable, lIndex, lVersionTable.GetItemString(lIndex, "Name"))
 
                     Dim lstrBusCategory As String = CDtmDefaultProtocolFactory.ConvertProtocolNameToBusCategoryId( _
-                        GetProtocolInfo(lVersiontable, lIndex, GetMainTable(lVersiontable, lIndex)).Name)
+                        GetProtocolInfo(lVersionTable, lIndex, GetMainTable(lVersionTable, lIndex)).Name)
                     If lstrBusCategory = "" Then
                         lVersionInfo.BusCategories = New String() {}
                     Else
@@ -53,7 +53,7 @@ Partial Friend Class CDtmInfoProvider
                     lVersions.Add(lVersionInfo)
                 Next lIndex 'loop over _VERSION rows
             Finally
-                lVersiontable.Close()
+                lVersionTable.Close()
             End Try
         End If 'have version table
 

@@ -80,7 +80,7 @@ Imports ICS.Libraries.EventLog
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private ReadOnly Property GUISeparator_Visible( _
+    Private ReadOnly Property GUISeparator_UiLabel( _
         ByVal aNode As IGUINavigationNode) As String _
         Implements IGUISeparator.UiLabel
         Get
@@ -245,12 +245,11 @@ End Class
 
         If (nKeyCol >= 0 AndAlso nEntryCol >= 0) Then
             Dim nRow As Integer
-            Dim strKey, strValue As String
+            Dim strKey As String
             For nRow = 0 To RowCount - 1
                 strKey = GetItemString(nRow, nKeyCol)
                 If strKey <> String.Empty Then
-                    strValue = GetItemString(nRow, nEntryCol)
-                    AddPair(oTable, strKey, strValue)
+                    AddPair(oTable, strKey, GetItemString(nRow, nEntryCol))
                 End If
             Next
         End If
