@@ -99,8 +99,7 @@ Public Class CDtmDefaultProtocolFactory
 				Trace.WriteLine(ex.Message)
 			End Try
 		Else
-			Dim aMsg As String = "Unknown protocol, couldn't create class factory for bus category " & aBusCat
-			Trace.WriteLine(aMsg)
+			Trace.WriteLine("Unknown protocol, couldn't create class factory for bus category " & aBusCat)
 		End If
 		Return aBusProtocol
 	End Function

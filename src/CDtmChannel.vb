@@ -94,9 +94,7 @@ Public Class CDtmChannel
   ''' <returns>Channel's fdt100 path</returns>
   Public Function Fdt100GetChannelPath() As String Implements IRTChannel.Fdt100GetChannelPath
     ' Example: system tag "Dev1" and channel "Ch1" give "Dev1/Ch1".
-    Dim resu As String = m_RtContext.SystemTag + "/" + m_ChannelParameter.FDTChannelElement.Id
-
-    Return resu
+    Return m_RtContext.SystemTag + "/" + m_ChannelParameter.FDTChannelElement.Id
   End Function
 
   ''' <summary>

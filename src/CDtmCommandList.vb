@@ -31,14 +31,14 @@ Public Class CDtmCommandList
 	
 	Public Sub New(ByVal aCommandList As CAsyncCommandList, ByVal aComModule As CCommunicationModule, ByVal aMirror As CDtmMirror, ByVal aRtContext As CRTContext)
 		MyBase.New()
-		Dim pType As Boolean
+		Dim pIsWrite As Boolean
 		Dim pCommand As CCommand
 		Dim pCommList As CCommandList
 		Dim lDtmCommand As CDtmCommand
 
 		Dim pDataModel As CDtmDataModel
 		pDataModel = aRtContext.DataModel
-		pType = aCommandList.Order.IsWrite
+		pIsWrite = aCommandList.Order.IsWrite
 
 		Dim aSDCTable As MIDETRA.DTM.Model.DataModel.CSDCDependTable
 		aSDCTable = aMirror.SDCDependTable
@@ -56,22 +56,22 @@ Public Class CDtmCommandList
 			pCommList = aCommandList.GetCommands(CCommand.eClass.eANY)
 		End If
 		
-		Dim lCommand As Integer
+		Dim lCommandIndex As Integer
 		Dim lNotReqList As CCommandList
 		Dim lPNotReqList As ICS.Libraries.ProcessModel.CProcessTransIdList
-		Dim lElement As Integer
+		Dim lElementIndex As Integer
 		
-		For lCommand = 0 To pCommList.Count - 1
-			pCommand = pCommList.[Me](lCommand)
+		For lCommandIndex = 0 To pCommList.Count - 1
+			pCommand = pCommList.[Me](lCommandIndex)
 			
 			' Reset for every command, so that a command which is already complete is created
 			' without the previous command's not-requested list.
 			lNotReqList = Nothing
 			' With a write order only read-type commands go on, and with a read order only
 			' write-type commands go on. Every other command jumps to NextCommand.
-			If pType AndAlso pCommand.IsTypeOf(CCommand.eType.eRead) Then
+			If pIsWrite AndAlso pCommand.IsTypeOf(CCommand.eType.eRead) Then
 				'Kein IsWrite und IsRead. Dieses Kommando funktioniert bei DTMs!!!!
-			ElseIf pType OrElse (Not pCommand.IsTypeOf(CCommand.eType.eWrite)) Then 
+			ElseIf pIsWrite OrElse (Not pCommand.IsTypeOf(CCommand.eType.eWrite)) Then 
 				GoTo NextCommand
 			End If
 			If Not pCommand.IsCompletely(lTransIdList) Then
@@ -81,27 +81,27 @@ Public Class CDtmCommandList
 				' For a read command, each not-requested part becomes its own command, added
 				' ahead of the main command. For a write command the missing values are taken
 				' from the mirror and set on the command instead.
-				If pType And pCommand.IsTypeOf(CCommand.eType.eRead) Then
-					For lElement = 0 To lNotReqList.Count - 1
-						lDtmCommand = pDataModel.ProtocolFactory.CreateCommandObject(lNotReqList.[Me](lElement), False, aRtContext, Nothing) 'KEINE VARIABLENLISTE INUTZEN
+				If pIsWrite And pCommand.IsTypeOf(CCommand.eType.eRead) Then
+					For lElementIndex = 0 To lNotReqList.Count - 1
+						lDtmCommand = pDataModel.ProtocolFactory.CreateCommandObject(lNotReqList.[Me](lElementIndex), False, aRtContext, Nothing) 'KEINE VARIABLENLISTE INUTZEN
 						FillCommandSettings(lDtmCommand, aSDCTable)
 						m_Comms.Add(lDtmCommand)
-					Next lElement
+					Next lElementIndex
 				Else
 					Dim lVar As ICS.Libraries.ProcessModel.CProcessTagList
 					lVar = aMirror.GetParameters(lPNotReqList)
-					Dim lCount As Integer
-					For lCount = 0 To lVar.Count - 1
-						pCommand.SetValue(lVar(lCount).TransId, lVar(lCount).Value)
-					Next lCount
+					Dim lTagIndex As Integer
+					For lTagIndex = 0 To lVar.Count - 1
+						pCommand.SetValue(lVar(lTagIndex).TransId, lVar(lTagIndex).Value)
+					Next lTagIndex
 				End If
 			End If
 			' lNotReqList is Nothing here when the command was already complete.
-			lDtmCommand = pDataModel.ProtocolFactory.CreateCommandObject(pCommand, pType, aRtContext, lNotReqList) 'KEINE VARIABLENLISTE INUTZEN
+			lDtmCommand = pDataModel.ProtocolFactory.CreateCommandObject(pCommand, pIsWrite, aRtContext, lNotReqList) 'KEINE VARIABLENLISTE INUTZEN
 			FillCommandSettings(lDtmCommand, aSDCTable)
 			m_Comms.Add(lDtmCommand)
 NextCommand: 
-		Next lCommand
+		Next lCommandIndex
 		' Position 0 with no current command means First has not run yet.
 		m_nPosition = 0
 		m_Current = Nothing
@@ -116,8 +116,7 @@ NextCommand:
 		Dim lIndex As Integer
 		
 		For lIndex = m_Comms.Count To 1 Step -1
-			If Not m_Comms.Item(lIndex) Is aElement Then
-			Else
+			If m_Comms.Item(lIndex) Is aElement Then
 				LookupElementIndex = lIndex
 				Exit Function
 			End If

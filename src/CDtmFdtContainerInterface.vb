@@ -155,32 +155,30 @@ Public Class CDtmFunctionMan
     ''' </summary>
     Public Overrides Function GetDocumentationXML(ByVal aFuncCall As CRTFunctionCall) As String
 
-        Dim lRTXmlDoc As CRTDtmDocumentation
-
         'this is needed as the mirror needed isn't the main mirror, but the mirror of
         'the sub server, that the function requested with aFuncCall belongs to
 
         Dim lDataModel       As CDtmDataModel
         Dim lMainServer      As CDtmServer
-        Dim lFuncInfoServer  As CDtmPrintFunctionCall
+        Dim lPrintRequest    As CDtmPrintFunctionCall
         Dim lFuncInfo        As CRTFunctionInfo
-        Dim lMainProcesServer As CDtmServer
+        Dim lMainProcessServer As CDtmServer
         Dim lSubServers      As ICS.Libraries.ProcessModel.CProcessTransServer()
         Dim lSubServer       As CDtmServer
 
         lDataModel = CType(Me.RTContext.DataModel, CDtmDataModel)
-        lMainProcesServer = lDataModel.GetDataServer(CProcessTransServer.MainServerId)
+        lMainProcessServer = lDataModel.GetDataServer(CProcessTransServer.MainServerId)
 
-        lMainServer = lMainProcesServer
+        lMainServer = lMainProcessServer
 
         'at first we have to find the correct function, it could be a sub-device
         'or belongs still to the main device (which is assumed)
-        lFuncInfoServer = lMainServer.DtmMirror.GetGUIPrintRequest(aFuncCall.FunctionId)
+        lPrintRequest = lMainServer.DtmMirror.GetGUIPrintRequest(aFuncCall.FunctionId)
 
-        If lFuncInfoServer Is Nothing Then
+        If lPrintRequest Is Nothing Then
 
             'if not found in the main server, we check all subservers
-            lSubServers = DirectCast(lMainProcesServer, ICS.Libraries.ProcessModel.CProcessTransServer).GetSubServers
+            lSubServers = lMainProcessServer.GetSubServers
 
             ' The first sub server whose mirror knows the function id wins, and later sub servers
             ' are not checked.
@@ -189,9 +187,9 @@ Public Class CDtmFunctionMan
                 ' CType requires every sub server to be a CDtmServer, or an InvalidCastException
                 ' is thrown.
                 lSubServer = CType(lSubProcessServer, CDtmServer)
-                lFuncInfoServer = lSubServer.DtmMirror.GetGUIPrintRequest(aFuncCall.FunctionId)
+                lPrintRequest = lSubServer.DtmMirror.GetGUIPrintRequest(aFuncCall.FunctionId)
 
-                If lFuncInfoServer IsNot Nothing Then
+                If lPrintRequest IsNot Nothing Then
                     'ok got our server
                     lMainServer = lSubServer
                     Exit For
@@ -216,7 +214,7 @@ Public Class CDtmFunctionMan
         If CRTFunctionCall.IsOnlineApplicationId(lFuncInfo.ApplicationId) Then
 
             ' If the request resolved to a sub server, printing goes ahead without asking.
-            If lMainServer Is lMainProcesServer Then 'check only for main server, not for subservers
+            If lMainServer Is lMainProcessServer Then 'check only for main server, not for subservers
 
                 ' Button2 is the default, so pressing Enter cancels. Only Cancel aborts; any other
                 ' result continues.
@@ -237,21 +235,19 @@ Public Class CDtmFunctionMan
 
         ' No mirror had a print request, so a default one is built from the call. PrintChilds is
         ' set so child groups are printed too, and lMainServer is still the main server here.
-        If lFuncInfoServer Is Nothing Then
-            lFuncInfoServer = New CDtmPrintFunctionCall(aFuncCall)
-            lFuncInfoServer.PrintChilds = True
+        If lPrintRequest Is Nothing Then
+            lPrintRequest = New CDtmPrintFunctionCall(aFuncCall)
+            lPrintRequest.PrintChilds = True
 
         End If
 
         'take the function infos and get main mirror:
-        Dim lParameterList As IRTParameterList = New CDtmDocParameterList(lFuncInfoServer, lMainServer.DtmMirror, RTContext.XmlHelpers)
+        Dim lParameterList As IRTParameterList = New CDtmDocParameterList(lPrintRequest, lMainServer.DtmMirror, RTContext.XmlHelpers)
         ' This is built on lMainServer, which may be the sub server found above.
         Dim lVolatileParameterList As IRTParameterList = New CDtmParameterList(String.Empty, lMainServer)
 
-        lRTXmlDoc = New CRTDtmDocumentation
-
         'now call the original function
-        Return lRTXmlDoc.CreateXML(RTContext, "DTMDoc", lParameterList, lVolatileParameterList)
+        Return New CRTDtmDocumentation().CreateXML(RTContext, "DTMDoc", lParameterList, lVolatileParameterList)
 
     End Function 'GetDocumentationXML
 

@@ -168,7 +168,7 @@ Public Class CDtmParameterList : Implements FDT.Runtime.IRTParameterList
             Dim lNames(m_ParametersArr.Count - 1) As String
             For i As Int32 = 0 To m_ParametersArr.Count - 1
                 Dim lParameter As CDtmParameter = CType(m_ParametersArr.Item(i), CDtmParameter)
-                lNames.SetValue(lParameter.FullName, i)
+                lNames(i) = lParameter.FullName
             Next i
             Return lNames
         End Get
@@ -184,9 +184,8 @@ Public Class CDtmParameterList : Implements FDT.Runtime.IRTParameterList
             If Not pObj Is Nothing Then
                 ' Assume that we find parameter-objects only in this list
                 If pObj.GetType.Equals(GetType(CDtmParameter)) Then
-                    Dim pFBParameter As CDtmParameter = CType(pObj, CDtmParameter)
                     m_nPosition = 0
-                    Return pFBParameter
+                    Return CType(pObj, CDtmParameter)
                 End If
             End If
         End If
