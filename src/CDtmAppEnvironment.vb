@@ -45,11 +45,9 @@ Public Class CDtmAppEnvironment
 	End Sub
 	
 	Public Overrides Function CreateEventLog() As IEventLog
-		Dim pTrace As Boolean
            ' Tracing of data model errors is on unless the configuration sets this key to false.
            ' In that case no event log is created and Nothing is returned.
-           pTrace = CBool(GetConfigValue("Trace.TraceDataModelErrors", True))
-           If Not pTrace Then Return Nothing
+           If Not CBool(GetConfigValue("Trace.TraceDataModelErrors", True)) Then Return Nothing
            Return New CDtmEventTracer(m_RtContext.Tracer.TraceService)
        End Function
 
@@ -134,7 +132,7 @@ Public Class CDtmAppEnvironment
            ' returned. Callers must handle None as well as the button results.
            If m_RtContext.FDTContainer Is Nothing OrElse m_RtContext.FDTContainer.FdtContainer Is Nothing Then
                LogErrorMessage(aMsgText)
-               Return (System.Windows.Forms.DialogResult.None)
+               Return System.Windows.Forms.DialogResult.None
            End If
                Return m_RtContext.DisplayMessage(aMsgText, aTitle, aButtons, aIcon, aDefButton, aHelpFile, _
                                                  aHelpContext)

@@ -44,11 +44,11 @@ Public Class CDtmBlock
 	''' the exact, case-sensitive paths "_PARAMETER" and "FDT".
 	''' </summary>
 	Public Shared Function IsFilteredBlock(ByVal astrParameterPath As String, ByVal aBlock As CProcessBlock) As Boolean
-		Static s_mainFilters() As String = {"_PARAMETER", "FDT"}
+		Static s_unfilteredPaths() As String = {"_PARAMETER", "FDT"}
 		
 		If aBlock.Name = "_MAINPARAMETER" Then
 			IsFilteredBlock = True
-		ElseIf Array.IndexOf(s_mainFilters, astrParameterPath) >= 0 Then 
+		ElseIf Array.IndexOf(s_unfilteredPaths, astrParameterPath) >= 0 Then 
 			IsFilteredBlock = False
 		Else
 			IsFilteredBlock = True

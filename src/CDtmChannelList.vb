@@ -49,7 +49,7 @@ Public Class CDtmChannelList
   End Function
 
   Public Function NextOf(ByVal aCurrent As IRTChannel) As IRTChannel Implements IRTChannelList.NextOf
-    Dim Position As Integer
+    Dim position As Integer
     ' Matching by reference to the last returned channel reuses the cached index; any other
     ' channel costs a linear search.
     If (aCurrent Is m_Current) Then

@@ -49,7 +49,7 @@ Public Class CDtmConfigFile
         Me.m_Entries = New Hashtable()
 
         ' The check ignores case: "MyDtm" becomes "MyDtm.xml", "MyDtm.XML" is kept.
-        If aConfigFileName.ToLower().EndsWith(ConfigFileExtension) = False Then
+        If Not aConfigFileName.ToLower().EndsWith(ConfigFileExtension) Then
             aConfigFileName = aConfigFileName & ConfigFileExtension
         End If
 
@@ -58,13 +58,13 @@ Public Class CDtmConfigFile
         Dim userFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
         configFile = System.IO.Path.Combine(userFolder, aConfigFileName)
         ' A copy on the desktop takes precedence over the one in the configuration path.
-        If System.IO.File.Exists(configFile) = False Then
+        If Not System.IO.File.Exists(configFile) Then
             'then look in the installation path
             configFile = System.IO.Path.Combine(aConfigFilePath, aConfigFileName)
         End If
 
         ' With no file the dictionary stays empty and every lookup returns its default.
-        If (System.IO.File.Exists(configFile) = True) Then
+        If System.IO.File.Exists(configFile) Then
             Me.ParseConfiguration(configFile)
         End If
     End Sub
@@ -107,34 +107,34 @@ Public Class CDtmConfigFile
             Return aDefaultValue
         End If
 
-        Dim resu As Object = Me.m_Entries(aKey)
-        If (resu Is Nothing) Then
-            resu = aDefaultValue
-        ElseIf (resu.GetType().Equals(aDefaultValue.GetType()) = False) Then
+        Dim result As Object = Me.m_Entries(aKey)
+        If (result Is Nothing) Then
+            result = aDefaultValue
+        ElseIf Not result.GetType().Equals(aDefaultValue.GetType()) Then
             Try
                 ' --- the default value is stronger than the value given in the configuration ---
-                If aDefaultValue.GetType.IsEnum = True Then
+                If aDefaultValue.GetType.IsEnum Then
                     ' Enum values are parsed from their text, for example a member name;
                     ' Enum.Parse is case-sensitive here.
-                    resu = [Enum].Parse(aDefaultValue.GetType(), CStr(resu))
+                    result = [Enum].Parse(aDefaultValue.GetType(), CStr(result))
                 Else
 
                     ' Other types use Convert.ChangeType in the invariant culture, e.g. "60"
                     ' becomes 60 for an Integer default and "2.5" becomes 2.5 for a Double.
-                    resu = Convert.ChangeType(resu, aDefaultValue.GetType(), Globalization.CultureInfo.InvariantCulture)
+                    result = Convert.ChangeType(result, aDefaultValue.GetType(), Globalization.CultureInfo.InvariantCulture)
                 End If
             Catch ex As Exception
                 Me.m_Tracer.ReportMessage(Reflection.MethodBase.GetCurrentMethod, ex.Message, _
                                            "reading key " + aKey, ITracer.RTSeverity.Exception)
                 ' An unconvertible value falls back to the default, which is then cached in its
                 ' place.
-                resu = aDefaultValue
+                result = aDefaultValue
             End Try
 
             'add the value with good type to the list
-            Me.m_Entries(aKey) = resu
+            Me.m_Entries(aKey) = result
         End If
 
-        Return resu
+        Return result
     End Function
 End Class

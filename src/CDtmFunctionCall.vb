@@ -45,8 +45,7 @@ Imports MIDETRA.DTM.Global.Tracing
             If m_FunctionCall.ApplicationID = CRTFunctionCall.RTFdtApplicationId.FdtNoApplication Then
                 ' Only a call whose XML carried no application id gets one from the cached
                 ' function info; an explicit id is kept.
-                Dim fm As CRTDtmFunctions = m_FunctionMan.DtmFunctions
-                Dim oFunctionInfo As CRTDtmFunctions.CRTFunctionInfo = fm.GetCachedFunctionInfo(m_FunctionCall.FunctionId)
+                Dim oFunctionInfo As CRTDtmFunctions.CRTFunctionInfo = m_FunctionMan.DtmFunctions.GetCachedFunctionInfo(m_FunctionCall.FunctionId)
                 If Not (oFunctionInfo Is Nothing) Then
                     m_FunctionCall.ApplicationID = oFunctionInfo.ApplicationId
                 End If

@@ -129,23 +129,23 @@ Friend Class CDtmPropertyStore : Implements IPropertyStore
             SyncLock m_SyncRoot
                 If m_Listeners Is Nothing Then Return
 
-                Dim SendMessageCallbackX As New AsyncCallback(AddressOf Me.SendMessageCallback)
+                Dim lCallback As New AsyncCallback(AddressOf Me.SendMessageCallback)
 
                 For Each entry As DictionaryEntry In m_Listeners
                     Dim receiverId As String = CStr(entry.Key)
                     If receiverId <> aOriginatorId Then
-                        Dim function_ As DAsyncReceiver = DirectCast(entry.Value, DAsyncReceiver)
+                        Dim lReceiver As DAsyncReceiver = DirectCast(entry.Value, DAsyncReceiver)
                         Dim lCallBackData As New AsyncCallBackData
-                        lCallBackData.ReceiverDelegate = function_
+                        lCallBackData.ReceiverDelegate = lReceiver
                         lCallBackData.ReceiverId = receiverId
 
                         m_Tracer.ReportMessage(String.Format("Sending message to listener {0}.", receiverId), ITracer.RTSeverity.Info)
 
-                        function_.BeginInvoke(
+                        lReceiver.BeginInvoke(
                             aOriginatorId,
                             receiverId,
                             aMsg,
-                            SendMessageCallbackX,
+                            lCallback,
                             lCallBackData)
                     End If
                 Next
