@@ -107,7 +107,7 @@ Namespace Remoting
         '*****************************************************************
         Public ReadOnly Property RegisteredGuis() As GUI.Interface.Remoting.IGUIObserver()
             Get
-                Dim Result As GUI.Interface.Remoting.IGUIObserver() = New GUI.Interface.Remoting.IGUIObserver() {}
+                Dim Result As GUI.Interface.Remoting.IGUIObserver()
 
                 SyncLock m_GuiObserver
                     ' With no registered GUI this is ReDim Result(-1), which gives an empty array,

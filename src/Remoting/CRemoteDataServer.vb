@@ -559,8 +559,7 @@ Namespace Remoting
         Public Function EditParameter(ByVal astrInvokeId As String, ByVal aParameter As IGUIParameter, ByVal aValue As String) As Boolean Implements IGUIMirror.EditParameter
             ' The parameter is converted through CRemoteParameter.GetProxyInterface before it
             ' reaches the mirror, as in DoParameterAction.
-            Dim lParameter As IGUIParameter = CRemoteParameter.GetProxyInterface(aParameter)
-            Return m_Mirror.EditParameter(astrInvokeId, lParameter, aValue)
+            Return m_Mirror.EditParameter(astrInvokeId, CRemoteParameter.GetProxyInterface(aParameter), aValue)
         End Function
 
         Public Sub StopRecording(ByVal astrInvokeId As String) Implements IGUIMirror.StopRecording

@@ -13,7 +13,6 @@ Namespace Remoting
         Public Sub New(ByVal aExternalControl As IDtmExternalControl)
             m_CreatorTable = New CRemoteStub.TItem() {New CRemoteStub.TItem(GetType(MIDETRA.DTM.Model.PrivateFunctions.IFunctionDepend), AddressOf CreateFunctionDepend) _
                                                      }
-            m_ExternalControl = Nothing
             m_ExternalControl = aExternalControl
         End Sub
         ''' <summary>

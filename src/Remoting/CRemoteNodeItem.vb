@@ -17,7 +17,6 @@ Namespace Remoting
    m_CreatorTable = New CRemoteStub.TItem() {New CRemoteStub.TItem(GetType(MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter), AddressOf CreateParameter), _
                                              New CRemoteStub.TItem(GetType(MIDETRA.DTM.GUI.Interface.Remoting.IGUISeparator), AddressOf CreateSeparator) _
                                              }
-   m_NodeItem = Nothing
    m_NodeItem = aNodeItem
   End Sub
   ''' <summary>

@@ -21,8 +21,8 @@ Namespace Remoting
   End Sub
   Protected Overrides Function Attach(ByVal aStub As CRemoteStub) As Boolean
    ' A stub that does not implement IGUIObserver is refused here, before the base class sees it.
-   If TypeOf aStub Is MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver = False Then Return False
-   m_Observer = CType(aStub, Global.MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver)
+   If Not TypeOf aStub Is MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver Then Return False
+   m_Observer = CType(aStub, MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver)
    Return MyBase.Attach(aStub)
   End Function
   Public Overrides ReadOnly Property DispatchInterface() As Object
@@ -39,7 +39,7 @@ Namespace Remoting
    If TypeOf aGuiObserver Is CRemoteStub Then
     Dim lObserverStub As CRemoteStub = CType(aGuiObserver, CRemoteStub)
     Dim lProxy As New CRemoteObserver(aChannelId)
-    If lProxy.CreateFromStub(lObserverStub) = True Then Return lProxy
+    If lProxy.CreateFromStub(lObserverStub) Then Return lProxy
    End If
    Return aGuiObserver
   End Function

@@ -17,7 +17,6 @@ Namespace Remoting
             ' CreateExternalControl. No other child type is offered.
             m_CreatorTable = New CRemoteStub.TItem() {New CRemoteStub.TItem(GetType(IDtmExternalControl), AddressOf CreateExternalControl) _
                                                      }
-            m_Parameter = Nothing
             m_Parameter = aParameter
         End Sub
         ''' <summary>
@@ -41,8 +40,7 @@ Namespace Remoting
         ''' IGUIParameter.
         ''' </summary>
         Public Shared Function GetProxyInterface(ByVal aInterface As MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter) As MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter
-            Dim lInterface As Object = CRemoteObject.GetSourceInterface(aInterface, GetType(MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter))
-            Return CType(lInterface, MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter)
+            Return CType(CRemoteObject.GetSourceInterface(aInterface, GetType(MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter)), MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter)
         End Function
         ''' <summary>
         ''' Returns the wrapped parameter itself, not this stub.
@@ -162,8 +160,7 @@ Namespace Remoting
             Get
                 ' The node is mapped through CRemoteNavigationNode.GetProxyInterface before the
                 ' wrapped parameter sees it. ToolTipText does the same.
-                Dim lNode As MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode = CRemoteNavigationNode.GetProxyInterface(aNode)
-                Return m_Parameter.PersistentValue(lNode)
+                Return m_Parameter.PersistentValue(CRemoteNavigationNode.GetProxyInterface(aNode))
             End Get
         End Property
         Public ReadOnly Property RangeCount() As Integer Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter.RangeCount
@@ -227,8 +224,7 @@ Namespace Remoting
         End Property
         Public ReadOnly Property ToolTipText(ByVal aNode As MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode) As String Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter.ToolTipText
             Get
-                Dim lNode As MIDETRA.DTM.GUI.Interface.Remoting.IGUINavigationNode = CRemoteNavigationNode.GetProxyInterface(aNode)
-                Return m_Parameter.ToolTipText(lNode)
+                Return m_Parameter.ToolTipText(CRemoteNavigationNode.GetProxyInterface(aNode))
             End Get
         End Property
         Public ReadOnly Property Unit() As String Implements MIDETRA.DTM.GUI.Interface.Remoting.IGUIParameter.Unit

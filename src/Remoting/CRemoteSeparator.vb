@@ -12,7 +12,6 @@ Namespace Remoting
 
         Private m_Separator As MIDETRA.DTM.GUI.Interface.Remoting.IGUISeparator
         Public Sub New(ByVal aSeparator As MIDETRA.DTM.GUI.Interface.Remoting.IGUISeparator)
-            m_Separator = Nothing
             m_Separator = aSeparator
         End Sub
         Public Overrides ReadOnly Property DispatchInterface() As Object
