@@ -5,7 +5,7 @@ Imports MIDETRA.DTM.GUI.Interface.Remoting
 Imports Xunit
 
 ''' <summary>
-''' J3 and J4: the frame sets the parent's channel to the example device; up- and download of the whole data set.
+''' The frame sets the parent's channel to the example device; up- and download of the whole data set.
 ''' </summary>
 Public Class CommunicationTests
 

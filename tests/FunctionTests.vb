@@ -5,7 +5,7 @@ Imports MIDETRA.DTM.GUI.Interface.Remoting
 Imports Xunit
 
 ''' <summary>
-''' J8 and J9: the function menu of the example, default function, invoke functions, user
+''' The function menu of the example, default function, invoke functions, user
 ''' interfaces, documentation and print.
 ''' </summary>
 Public Class FunctionTests

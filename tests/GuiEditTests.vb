@@ -5,7 +5,7 @@ Imports MIDETRA.DTM.Model.DataBinding
 Imports Xunit
 
 ''' <summary>
-''' J13, J16, J18: a GUI in its own application domain edits, records, locks and watches the
+''' A GUI in its own application domain edits, records, locks and watches the
 ''' example DTM's data set through the stubs; the environment and its property stores.
 ''' </summary>
 Public Class GuiEditTests

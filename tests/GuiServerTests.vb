@@ -5,7 +5,7 @@ Imports MIDETRA.DTM.GUI.Interface.Remoting
 Imports Xunit
 
 ''' <summary>
-''' J13, J14, J17, J18, J19: the data server's side of a GUI in its own domain on the example DTM
+''' The data server's side of a GUI in its own domain on the example DTM
 ''' (closing, device state, registration, property stores, sub-servers, remoting root).
 ''' </summary>
 Public Class GuiServerTests

@@ -7,7 +7,7 @@ Imports EventType = MIDETRA.DTM.GUI.Interface.Remoting.IGUIObserver.GuiManEventT
 Imports DtmEvent = MIDETRA.DTM.FDT.Runtime.CRTDtmInterface.RTDtmEventType
 
 ''' <summary>
-''' J12, J17: the frame's notifications reach the GUIs registered with the data server.
+''' The frame's notifications reach the GUIs registered with the data server.
 ''' </summary>
 Public Class NotificationTests
 

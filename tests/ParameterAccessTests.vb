@@ -5,7 +5,7 @@ Imports MIDETRA.DTM.FDT.Runtime
 Imports Xunit
 
 ''' <summary>
-''' J6, J7 and J10: the frame's parameter access, the DTM information and the channels of the
+''' The frame's parameter access, the DTM information and the channels of the
 ''' example DTM, through the runtime's IRTDataModel.
 ''' </summary>
 Public Class ParameterAccessTests

@@ -5,7 +5,7 @@ Imports MIDETRA.DTM.GUI.Interface.Remoting
 Imports Xunit
 
 ''' <summary>
-''' J2: the frame saves and loads the instance data set; J11: language and texts.
+''' The frame saves and loads the instance data set; language and texts.
 ''' </summary>
 Public Class PersistenceTests
 

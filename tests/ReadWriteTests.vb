@@ -4,7 +4,7 @@ Imports MIDETRA.DTM.FDT.Runtime
 Imports Xunit
 
 ''' <summary>
-''' J5 and J19: the frame reads and writes chosen parameters and the device status, and works on datasets.
+''' The frame reads and writes chosen parameters and the device status, and works on datasets.
 ''' </summary>
 Public Class ReadWriteTests
 

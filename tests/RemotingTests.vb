@@ -6,7 +6,7 @@ Imports MIDETRA.DTM.Model.DataBinding
 Imports Xunit
 
 ''' <summary>
-''' J14, J15, J20: a GUI in another application domain connects to the example DTM through its
+''' A GUI in another application domain connects to the example DTM through its
 ''' remoting root and browses the tree through the stubs.
 ''' </summary>
 Public Class RemotingTests

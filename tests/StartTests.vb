@@ -5,7 +5,7 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' J1: the frame starts and closes the example DTM.
+''' The frame starts and closes the example DTM.
 ''' </summary>
 Public Class StartTests
 
